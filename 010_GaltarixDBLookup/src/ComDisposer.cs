@@ -1,0 +1,23 @@
+using System;
+using System.Runtime.InteropServices;
+
+namespace Galtarix.DBLookup
+{
+    internal class ComDisposer : IDisposable
+    {
+        private object comObject;
+
+        public ComDisposer(object comObject)
+        {
+            this.comObject = comObject;
+        }
+
+        public void Dispose()
+        {
+            if (comObject != null)
+            {
+                Marshal.ReleaseComObject(comObject);
+            }
+        }
+    }
+}

@@ -1,0 +1,13 @@
+namespace Galtarix.SAL.Server
+{
+	/// <summary>
+	/// Members have no explicit values, so LEGACYONLY, BOTH and WCFONLY are 0, 1 and 2, and
+	/// reordering them changes any stored value.
+	/// </summary>
+	public enum eSALLicSvrWcfType
+	{
+		LEGACYONLY,
+		BOTH,
+		WCFONLY
+	}
+}
