@@ -258,12 +258,13 @@ namespace VRSRepositoryServer.Services
                     string dvPath = virtualPath.Substring(0, i);
                     path = Path.Combine(RepositoryDirectory, dvPath);
                     reqDataType = RequestedDataType.DeletedProfile;
+                    scannerName = dvPath;
                 }
                 else
                 {
                     path = Path.Combine(RepositoryDirectory, virtualPath);
+                    scannerName = virtualPath;
                 }
-                scannerName = virtualPath;
 
                 if (!IsInsideFolder(path, RepositoryDirectory))
                 {
