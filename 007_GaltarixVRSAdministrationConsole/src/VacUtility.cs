@@ -117,7 +117,7 @@ namespace Galtarix.VRS.Administration.Console
 		/// <param name="strFormat"></param>
 		/// <param name="oArgs"></param>
 		/// <returns></returns>
-		public static bool AdminLog(string strFormat, object[] oArgs)
+		public static bool AdminLog(string strFormat, params object[] oArgs)
 		{
 			// Logging is opt-in: nothing is written unless this file already exists, and it is
 			// never created here.
