@@ -79,14 +79,10 @@ namespace Galtarix.VRS.Administration.Console.Productivity {
         /// </returns>
         public int SetLoadBehavior ( int nLoadBehavior ) {
             int nPreviousLoadBehavior = this.m_nLoadBehavior;
-            // A value equal to the one read from the registry is not stored and does not set the
-            // flag. As a result, reverting a box to its loaded value leaves the previous in-memory
-            // value and the changed flag as they were, and Save will still write that earlier
-            // value.
-            if ( this.m_nReadLoadBehavior != nLoadBehavior ) {
-                this.m_nLoadBehavior = nLoadBehavior;
-                this.m_bChanged = true;
-            }
+            // The new value is always stored; it counts as a change only while it differs from
+            // the value read from the registry.
+            this.m_nLoadBehavior = nLoadBehavior;
+            this.m_bChanged = ( this.m_nReadLoadBehavior != nLoadBehavior );
             // The value returned is the one held before this call, not the value read from the
             // registry.
             return nPreviousLoadBehavior;

@@ -1,0 +1,152 @@
+using System;
+using System.Collections.Generic;
+using System.Drawing;
+using System.IO;
+using System.Text.RegularExpressions;
+using System.Threading;
+using System.Windows.Forms;
+using Galtarix.VRS.Administration.Console.AboutBox;
+using Galtarix.VRS.Administration.Console.Productivity;
+using Galtarix.VRS.Administration.Console.Tools;
+using Galtarix.VRS.UI.Common.Utilities;
+
+namespace Galtarix.VRS.Administration.Console
+{
+	/// <summary>
+	/// The console's main window: the list of panels on the left, the chosen panel beside it.
+	/// Panels refresh when they become visible, so switching hides one and shows the other.
+	/// </summary>
+	public class AdminConsoleForm : Form
+	{
+		/// <summary>
+		/// One panel of the console: its catalogue entry, help topic and control, what is set on
+		/// it before each show and what is done on leaving it.
+		/// </summary>
+		private class PanelEntry
+		{
+			public AdminConsolePanel Panel;
+			public HelpID HelpID;
+			public Control Control;
+			public Action BeforeShow;
+			public Action Leave;
+
+			public override string ToString()
+			{
+				// "ScannerConfigurationPanel" is listed as "Scanner Configuration".
+				return Regex.Replace(Panel.ToString().Replace("Panel", string.Empty), "(?<=[a-z])(?=[A-Z])", " ");
+			}
+		}
+
+		/// <summary>
+		/// Held while the console runs: VacUtility.IsAdminConsoleInRunningMode looks for it.
+		/// </summary>
+		private readonly Mutex m_oRunningMutex = new Mutex(false, "GaltarixVRSAdministrationConsole");
+
+		private readonly List<PanelEntry> m_oPanels = new List<PanelEntry>();
+		private readonly ListBox m_oPanelList = new ListBox();
+		private readonly Panel m_oContent = new Panel();
+		private PanelEntry m_oCurrent;
+
+		private UserControlAboutBox m_oAboutBox;
+
+		public AdminConsoleForm()
+		{
+			VacApplicationSettings oSettings = VacApplicationSettings.GetInstance();
+			oSettings.LoadSettings();
+			LogManager.GetInstance().LogFile = Path.Combine(oSettings.LogFilePath, "VAC.log");
+
+			Text = "VRS Administration Console";
+			ClientSize = new Size(800, 440);
+			KeyPreview = true;
+			m_oPanelList.Dock = DockStyle.Left;
+			m_oPanelList.Width = 180;
+			m_oPanelList.IntegralHeight = false;
+			m_oContent.Dock = DockStyle.Fill;
+			Controls.Add(m_oContent);
+			Controls.Add(m_oPanelList);
+
+			CreatePanels();
+
+			// Listed in catalogue order, whatever the order they were added in.
+			m_oPanels.Sort((oA, oB) => oA.Panel.CompareTo(oB.Panel));
+			m_oPanelList.Items.AddRange(m_oPanels.ToArray());
+			m_oPanelList.SelectedIndexChanged += (sender, e) => ShowPanel((PanelEntry)m_oPanelList.SelectedItem);
+
+			// The last panel used, if it is one of this build's, else About.
+			AdminConsolePanel eLastUsed;
+			if (!Enum.TryParse(oSettings.LastUsedTab, out eLastUsed) || m_oPanels.Find(oEntry => oEntry.Panel == eLastUsed) == null)
+			{
+				eLastUsed = AdminConsolePanel.AboutPanel;
+			}
+			m_oPanelList.SelectedIndex = m_oPanels.FindIndex(oEntry => oEntry.Panel == eLastUsed);
+		}
+
+		/// <summary>
+		/// Creates the console's panels; each joins with one AddPanel call.
+		/// </summary>
+		private void CreatePanels()
+		{
+			AddPanel(AdminConsolePanel.ProductivityPanel, HelpID.ProductivityTab, new AdminConsoleProductivity());
+
+			m_oAboutBox = new UserControlAboutBox();
+			m_oAboutBox.LoadSettings();
+			AddPanel(AdminConsolePanel.AboutPanel, HelpID.AboutTab, m_oAboutBox, () =>
+			{
+				m_oAboutBox.OEMResourceManager = VACResourceManager.GetInstance();
+				m_oAboutBox.LicenseData = GetAboutBoxData();
+			}, m_oAboutBox.SaveSettings);
+		}
+
+		private void AddPanel(AdminConsolePanel ePanel, HelpID eHelpID, Control oControl, Action oBeforeShow = null, Action oLeave = null)
+		{
+			oControl.Dock = DockStyle.Fill;
+			oControl.Visible = false;
+			m_oContent.Controls.Add(oControl);
+			m_oPanels.Add(new PanelEntry { Panel = ePanel, HelpID = eHelpID, Control = oControl, BeforeShow = oBeforeShow, Leave = oLeave });
+		}
+
+		/// <summary>
+		/// The About panel's eight slots (level, state, version, scanner, superb, registration
+		/// name, number and level). Until the Licensing panel joins, only the version of this
+		/// console is known.
+		/// </summary>
+		private static string[] GetAboutBoxData()
+		{
+			return new string[] { string.Empty, string.Empty, Application.ProductVersion, string.Empty, string.Empty, string.Empty, string.Empty, string.Empty };
+		}
+
+		private void ShowPanel(PanelEntry oEntry)
+		{
+			if (m_oCurrent != null)
+			{
+				m_oCurrent.Control.Visible = false;
+				m_oCurrent.Leave?.Invoke();
+			}
+
+			m_oCurrent = oEntry;
+			m_oCurrent.BeforeShow?.Invoke();
+			m_oCurrent.Control.Visible = true;
+		}
+
+		protected override bool ProcessCmdKey(ref Message msg, Keys keyData)
+		{
+			if (keyData == Keys.F1)
+			{
+				VACHelpManager.GetInstance().ShowHelp(m_oCurrent.HelpID, this);
+				return true;
+			}
+
+			return base.ProcessCmdKey(ref msg, keyData);
+		}
+
+		protected override void OnFormClosed(FormClosedEventArgs e)
+		{
+			m_oCurrent.Leave?.Invoke();
+			VacApplicationSettings oSettings = VacApplicationSettings.GetInstance();
+			oSettings.LastUsedTab = m_oCurrent.Panel.ToString();
+			oSettings.SaveSettings();
+			m_oRunningMutex.Dispose();
+			base.OnFormClosed(e);
+		}
+	}
+}
