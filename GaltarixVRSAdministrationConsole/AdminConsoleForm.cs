@@ -112,7 +112,7 @@ namespace Galtarix.VRS.Administration.Console
 		/// </summary>
 		private static string[] GetAboutBoxData()
 		{
-			return new string[] { string.Empty, string.Empty, Application.ProductVersion, string.Empty, string.Empty, string.Empty, string.Empty, string.Empty };
+			return new string[] { string.Empty, string.Empty, typeof(AdminConsoleForm).Assembly.GetName().Version.ToString(), string.Empty, string.Empty, string.Empty, string.Empty, string.Empty };
 		}
 
 		private void ShowPanel(PanelEntry oEntry)
