@@ -55,18 +55,13 @@ namespace Galtarix.Eclipse.Toolkit
 	/// </summary>
 	public static class TextSerializer
 	{
-		private const string cm_strClassVersion = "ClassVersion";
+		internal const string cm_strClassVersion = "ClassVersion";
 
 		public static void WriteFile(string strPath, string strRootName, BaseApplicationSettings oSettings)
 		{
 			XElement oRoot = new XElement(strRootName, new XAttribute(cm_strClassVersion, oSettings.ClassVersion));
 			oSettings.Serialize(new Serializer(oRoot));
 			oRoot.Save(strPath);
-		}
-
-		internal static int ReadClassVersion(XElement oRoot)
-		{
-			return (int)oRoot.Attribute(cm_strClassVersion);
 		}
 	}
 
@@ -84,7 +79,7 @@ namespace Galtarix.Eclipse.Toolkit
 			}
 
 			T oSettings = new T();
-			oSettings.Deserialize(new Deserializer(oRoot), TextSerializer.ReadClassVersion(oRoot));
+			oSettings.Deserialize(new Deserializer(oRoot), (int)oRoot.Attribute(TextSerializer.cm_strClassVersion));
 			return oSettings;
 		}
 	}

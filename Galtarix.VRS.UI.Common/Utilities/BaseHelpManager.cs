@@ -25,7 +25,7 @@ namespace Galtarix.VRS.UI.Common.Utilities
 		{
 			string strContextID;
 			string strPage = GetHelpFileUri(helpID, out strContextID);
-			string strPath = Path.Combine(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Help", GetHelpAppName()), strPage);
+			string strPath = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Help", GetHelpAppName(), strPage);
 			if (!File.Exists(strPath))
 			{
 				LogManager.GetInstance().Log(this, string.Format("Help page {0} (context {1}) not found at {2}", strPage, strContextID, strPath));

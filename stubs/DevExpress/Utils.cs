@@ -45,6 +45,6 @@ namespace DevExpress.Utils
             sm_oToolTip.SetToolTip(oControl, oSuperTip == null ? null : oSuperTip.ToString());
         }
 
-        private static readonly ToolTip sm_oToolTip = new ToolTip();
+        private static readonly ToolTip sm_oToolTip = new ToolTip { ShowAlways = true };
     }
 }
