@@ -381,7 +381,7 @@ namespace Galtarix.Vrs.Ocr
             {
               ClassVersion = profile.ClassVersion,
               Name = profile.Name,
-              ProfileType = Vrs.ProfileType.Docx,
+              ProfileType = ProfileType.Docx,
               Languages = languages.ToArray(),
               OcrEnabled = profile.OcrEnabled,
               EnginePerformance = profile.EnginePerformance,
@@ -408,6 +408,7 @@ namespace Galtarix.Vrs.Ocr
               CharSpacing = profile.CharSpacing,
               ColumnBreaks = profile.ColumnBreaks,
               ConsolidatePages = profile.ConsolidatePages,
+              Crossrefs = profile.Crossrefs,
               DropCaps = profile.DropCaps,
               FieldCodes = profile.FieldCodes,
               HeadersFooters = profile.HeadersFooters,
@@ -453,7 +454,7 @@ namespace Galtarix.Vrs.Ocr
             {
               ClassVersion = profile.ClassVersion,
               Name = profile.Name,
-              ProfileType = Vrs.ProfileType.Pdf,
+              ProfileType = ProfileType.Pdf,
               Languages = languages.ToArray(),
               OcrEnabled = profile.OcrEnabled,
               EnginePerformance = profile.EnginePerformance,
@@ -480,6 +481,7 @@ namespace Galtarix.Vrs.Ocr
               OpenPassword = profile.OpenPassword,
               PermissionPassword = profile.PermissionPassword,
               Compatibility = profile.Compatibility,
+              PictureColor = profile.PictureColor,
               ColorImageQuality = profile.ColorImageQuality,
               BlackAndWhiteCompression = profile.BlackAndWhiteCompression,
               ColorAndGrayscaleCompression = profile.ColorAndGrayscaleCompression,
@@ -516,7 +518,7 @@ namespace Galtarix.Vrs.Ocr
             {
               ClassVersion = profile.ClassVersion,
               Name = profile.Name,
-              ProfileType = Vrs.ProfileType.Pptx,
+              ProfileType = ProfileType.Pptx,
               Languages = languages.ToArray(),
               OcrEnabled = profile.OcrEnabled,
               EnginePerformance = profile.EnginePerformance,
@@ -580,7 +582,7 @@ namespace Galtarix.Vrs.Ocr
             {
               ClassVersion = profile.ClassVersion,
               Name = profile.Name,
-              ProfileType = Vrs.ProfileType.Xlsx,
+              ProfileType = ProfileType.Xlsx,
               Languages = languages.ToArray(),
               OcrEnabled = profile.OcrEnabled,
               EnginePerformance = profile.EnginePerformance,
