@@ -9,7 +9,6 @@ using Galtarix.OmniPageCSDK.ArgTypes;
 using Galtarix.Vrs.Ocr;
 using Galtarix.Vrs.OmniPageOcr;
 using Galtarix.Vrs.OmniPageOcr.Properties;
-using Galtarix.Vrs.UI;
 using CSDK = Galtarix.OmniPageCSDK;
 
 namespace Galtarix.VrsOmniPageOcr
@@ -1384,7 +1383,7 @@ namespace Galtarix.VrsOmniPageOcr
                                 for (int pageNo = 0; pageNo < totalCount; ++pageNo)
                                 {
                                     IntPtr hPage = new IntPtr(0);
-                                    ReportProgressChanged(worker, currentPage, totalPage, Resources.ZLOADING_IMAGE);
+                                    ReportProgressChanged(worker, currentPage, totalPage, string.Format(Resources.ZLOADING_IMAGE, Path.GetFileName(eachFile.FileName)));
                                     // IMGF_NEXTPAGE loads pages in order from the open file.
                                     // pageNo only counts the loop, so the loop must not skip or
                                     // reorder pages.
@@ -1403,7 +1402,7 @@ namespace Galtarix.VrsOmniPageOcr
                                         // Index -1 appends the page at the end of the document.
                                         // This keeps the output in queue order and page order.
                                         err = CSDK.CAPI.RecAPIPlus.RecInsertPage(m_nSid, hDocument, hPage, -1);
-                                        ReportProgressChanged(worker, currentPage, totalPage, Resources.ZRECONSTRUCT_DOCUMENT);
+                                        ReportProgressChanged(worker, currentPage, totalPage, string.Format(Resources.ZRECONSTRUCT_DOCUMENT, Path.GetFileName(strOutputFilePath)));
                                     }
                                     else
                                     {
@@ -1473,6 +1472,12 @@ namespace Galtarix.VrsOmniPageOcr
             catch (Exception)
             {
 
+            }
+            finally
+            {
+                // The queue belongs to this run, so the next run starts with only the files queued
+                // after it.
+                m_oListFiles.Clear();
             }
             return 1;
         }
@@ -1892,9 +1897,9 @@ namespace Galtarix.VrsOmniPageOcr
             // flags change.
             RMTRADEOFF speedOrAccuracy = RMTRADEOFF.TO_ACCURATE;
 
-            if (enginePerformance == EnginePerformance.Speed)
+            if (enginePerformance == EnginePerformance.FAST)
                 fastEngine = true;
-            else if (enginePerformance == EnginePerformance.Accurate)
+            else if (enginePerformance == EnginePerformance.ACCURATE)
                 accurateEngine = true;
 
             CSDK.CAPI.RecAPI.kRecSetIntSetting(m_nSid, "Kernel.OcrMgr.PreferFastEngine", fastEngine ? 1 : 0);
@@ -2203,13 +2208,13 @@ namespace Galtarix.VrsOmniPageOcr
                             // Here the counter is advanced before the report, so the first of 8
                             // pages shows 12% rather than 0%, unlike the recognition path.
                             ++currentPage;
-                            ReportProgressChanged(worker, currentPage, totalPage, Resources.ZLOADING_IMAGE);
+                            ReportProgressChanged(worker, currentPage, totalPage, string.Format(Resources.ZLOADING_IMAGE, Path.GetFileName(eachFile.FileName)));
                             IntPtr hImage = new IntPtr(0);
                             err = CSDK.CAPI.RecAPI.kRecLoadImg(m_nSid, hImageFile, out hImage, RecAPIConstants.IMGF_NEXTPAGE);
                             AppendToLogFile(string.Format("kRecLoadImg: Page {0} => {1}", pageNumber, err));
                             if (err == RECERR.REC_OK)
                             {
-                                ReportProgressChanged(worker, currentPage, totalPage, Resources.ZWRITING_DOCUMENT);
+                                ReportProgressChanged(worker, currentPage, totalPage, string.Format(Resources.ZWRITING_DOCUMENT, Path.GetFileName(strOutputFilePath)));
                                 // Each page is written into the output file opened above. The
                                 // loaded image is freed right after the save, whether or not the
                                 // save succeeded.
