@@ -177,7 +177,8 @@ namespace Galtarix.OmniPageCSDK.CAPI
             file.NextPage = nIndex + 1;
 
             Bitmap bitmap = new Bitmap(file.Image.Width, file.Image.Height, PixelFormat.Format24bppRgb);
-            bitmap.SetResolution(file.Image.HorizontalResolution, file.Image.VerticalResolution);
+            // An image that gives no resolution is taken as 96 dpi, as System.Drawing makes new ones.
+            bitmap.SetResolution(file.Image.HorizontalResolution > 0 ? file.Image.HorizontalResolution : 96, file.Image.VerticalResolution > 0 ? file.Image.VerticalResolution : 96);
             using (Graphics graphics = Graphics.FromImage(bitmap))
             using (ImageAttributes attributes = new ImageAttributes())
             {
