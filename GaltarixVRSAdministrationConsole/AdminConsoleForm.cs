@@ -2,13 +2,17 @@ using System;
 using System.Collections.Generic;
 using System.Drawing;
 using System.IO;
+using System.Resources;
 using System.Text.RegularExpressions;
 using System.Threading;
 using System.Windows.Forms;
 using Galtarix.VRS.Administration.Console.AboutBox;
+using Galtarix.VRS.Administration.Console.ProfileManager;
 using Galtarix.VRS.Administration.Console.Productivity;
+using Galtarix.VRS.Administration.Console.ScannerConfiguration;
 using Galtarix.VRS.Administration.Console.Tools;
 using Galtarix.VRS.UI.Common.Utilities;
+using GaltarixVRS.Common;
 
 namespace Galtarix.VRS.Administration.Console
 {
@@ -48,6 +52,8 @@ namespace Galtarix.VRS.Administration.Console
 		private PanelEntry m_oCurrent;
 
 		private UserControlAboutBox m_oAboutBox;
+		private UserControlProfileManager m_oProfileManager;
+		private UserControlScannerConfiguration m_oScannerConfiguration;
 
 		public AdminConsoleForm()
 		{
@@ -56,7 +62,7 @@ namespace Galtarix.VRS.Administration.Console
 			LogManager.GetInstance().LogFile = Path.Combine(oSettings.LogFilePath, "VAC.log");
 
 			Text = "VRS Administration Console";
-			ClientSize = new Size(800, 440);
+			ClientSize = new Size(800, 470);
 			KeyPreview = true;
 			m_oPanelList.Dock = DockStyle.Left;
 			m_oPanelList.Width = 180;
@@ -88,6 +94,16 @@ namespace Galtarix.VRS.Administration.Console
 		{
 			AddPanel(AdminConsolePanel.ProductivityPanel, HelpID.ProductivityTab, new AdminConsoleProductivity());
 
+			m_oProfileManager = new UserControlProfileManager();
+			FormClosed += (sender, e) => m_oProfileManager.Terminate();
+			AddPanel(AdminConsolePanel.ProfilesPanel, HelpID.ProfilesTab, m_oProfileManager, InitializeProfileManager, m_oProfileManager.SaveSettings);
+			AddDownloadMenu();
+
+			m_oScannerConfiguration = new UserControlScannerConfiguration();
+			m_oScannerConfiguration.closeDialog = Close;
+			m_oScannerConfiguration.showHelp = strTopic => VACHelpManager.GetInstance().ShowHelp(Enum.Parse(typeof(HelpID), strTopic), this);
+			AddPanel(AdminConsolePanel.ScannerConfigurationPanel, HelpID.ScannerConfigTab, m_oScannerConfiguration, m_oScannerConfiguration.LoadScannerInformation, m_oScannerConfiguration.SaveSettings);
+
 			m_oAboutBox = new UserControlAboutBox();
 			m_oAboutBox.LoadSettings();
 			AddPanel(AdminConsolePanel.AboutPanel, HelpID.AboutTab, m_oAboutBox, () =>
@@ -95,6 +111,38 @@ namespace Galtarix.VRS.Administration.Console
 				m_oAboutBox.OEMResourceManager = VACResourceManager.GetInstance();
 				m_oAboutBox.LicenseData = GetAboutBoxData();
 			}, m_oAboutBox.SaveSettings);
+		}
+
+		/// <summary>
+		/// The Profile Manager works on the capture settings object it creates, for the default
+		/// scanner; publishing is open on this workstation console.
+		/// </summary>
+		private void InitializeProfileManager()
+		{
+			m_oProfileManager.Initialize(null, null, VRSRepository.InstallationType.Workstation, false, false);
+		}
+
+		/// <summary>
+		/// The Download menu: after a confirmation, the shared profiles of the default scanner
+		/// replace the local ones and are listed.
+		/// </summary>
+		private void AddDownloadMenu()
+		{
+			ResourceManager oToolsResources = new ResourceManager("Galtarix.VRS.Administration.Console.Tools.Properties.Resources", typeof(VACHelpManager).Assembly);
+			string strCaption = oToolsResources.GetString("Caption_DownloadSharedProfiles");
+			ToolStripMenuItem oDownload = new ToolStripMenuItem(oToolsResources.GetString("Caption_Download"));
+			oDownload.DropDownItems.Add(strCaption, null, (sender, e) =>
+			{
+				if (MsgBox.AskQuestion(this, oToolsResources.GetString("Warning_DownloadSharedProfiles"), strCaption, MessageBoxDefaultButton.Button2) == DialogResult.Yes)
+				{
+					InitializeProfileManager();
+					m_oProfileManager.DownloadProfiles();
+					InitializeProfileManager();
+				}
+			});
+			MainMenuStrip = new MenuStrip();
+			MainMenuStrip.Items.Add(oDownload);
+			Controls.Add(MainMenuStrip);
 		}
 
 		private void AddPanel(AdminConsolePanel ePanel, HelpID eHelpID, Control oControl, Action oBeforeShow = null, Action oLeave = null)

@@ -10,6 +10,11 @@ namespace Galtarix.VRS.Administration.Console.ScannerConfiguration
 {
     public class ScannerData
     {
+        /// <summary>
+        /// The TIFF-JPEG styles of a source.
+        /// </summary>
+        public enum ScannerConstants { JPEG_TIFFW, JPEG_JFIF, TIFF }
+
         #region Member data
 
         private ArrayList m_MfgList;

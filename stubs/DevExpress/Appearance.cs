@@ -109,5 +109,10 @@ namespace DevExpress.Utils
             get { return m_eVAlignment; }
             set { m_eVAlignment = value; m_oAppearance.Apply(); }
         }
+
+        /// <summary>
+        /// Kept only: the plain controls wrap their texts as they do.
+        /// </summary>
+        public WordWrap WordWrap { get; set; }
     }
 }

@@ -1,8 +1,12 @@
 // Stand-in for the DevExpress editor "Properties" objects (the real DevExpress library cannot be had here).
 // Each passes its settings on to the control that owns it.
+using System.Collections;
+using System.Collections.Generic;
 using System.ComponentModel;
 using System.Drawing;
 using System.Windows.Forms;
+using DevExpress.Utils;
+using DevExpress.XtraEditors.Controls;
 
 namespace DevExpress.XtraEditors.Repository
 {
@@ -24,7 +28,10 @@ namespace DevExpress.XtraEditors.Repository
         internal RepositoryItemCheckEdit(CheckBox oOwner)
         {
             m_oOwner = oOwner;
+            Appearance = new AppearanceObject(oOwner);
         }
+
+        public AppearanceObject Appearance { get; private set; }
 
         public string Caption
         {
@@ -49,6 +56,12 @@ namespace DevExpress.XtraEditors.Repository
             set { m_oOwner.ReadOnly = value; ApplyReadOnlyAppearance(); }
         }
 
+        public int MaxLength
+        {
+            get { return m_oOwner.MaxLength; }
+            set { m_oOwner.MaxLength = value; }
+        }
+
         /// <summary>
         /// False keeps a read-only editor in the normal window colour.
         /// </summary>
@@ -64,6 +77,155 @@ namespace DevExpress.XtraEditors.Repository
                 m_oOwner.BackColor = SystemColors.Window;
             else
                 m_oOwner.ResetBackColor();
+        }
+    }
+
+    /// <summary>
+    /// Its items are the combo box's; a read-only combo box is disabled.
+    /// </summary>
+    public class RepositoryItemComboBox : RepositoryItem
+    {
+        private readonly ComboBox m_oOwner;
+
+        internal RepositoryItemComboBox(ComboBox oOwner)
+        {
+            m_oOwner = oOwner;
+            Items = new ComboBoxItemCollection(oOwner.Items);
+            Buttons = new List<EditorButton>();
+        }
+
+        public ComboBoxItemCollection Items { get; private set; }
+
+        public List<EditorButton> Buttons { get; private set; }
+
+        public TextEditStyles TextEditStyle
+        {
+            get { return m_oOwner.DropDownStyle == ComboBoxStyle.DropDownList ? TextEditStyles.DisableTextEditor : TextEditStyles.Standard; }
+            set { m_oOwner.DropDownStyle = value == TextEditStyles.DisableTextEditor ? ComboBoxStyle.DropDownList : ComboBoxStyle.DropDown; }
+        }
+
+        public bool ReadOnly
+        {
+            get { return !m_oOwner.Enabled; }
+            set { m_oOwner.Enabled = !value; }
+        }
+    }
+
+    public class RepositoryItemSpinEdit : RepositoryItem
+    {
+        private readonly NumericUpDown m_oOwner;
+
+        internal RepositoryItemSpinEdit(NumericUpDown oOwner)
+        {
+            m_oOwner = oOwner;
+            Buttons = new List<EditorButton>();
+            Mask = new MaskProperties();
+        }
+
+        public List<EditorButton> Buttons { get; private set; }
+
+        public MaskProperties Mask { get; private set; }
+
+        /// <summary>
+        /// False shows whole numbers only.
+        /// </summary>
+        public bool IsFloatValue
+        {
+            get { return m_oOwner.DecimalPlaces > 0; }
+            set { m_oOwner.DecimalPlaces = value ? 2 : 0; }
+        }
+
+        /// <summary>
+        /// The digits the editor takes, kept by the largest value.
+        /// </summary>
+        public int MaxLength { get; set; }
+
+        public decimal MaxValue
+        {
+            get { return m_oOwner.Maximum; }
+            set { m_oOwner.Maximum = value; }
+        }
+    }
+
+    public class MaskProperties
+    {
+        public string EditMask { get; set; }
+    }
+
+    public class RepositoryItemRadioGroup : RepositoryItem
+    {
+        internal RepositoryItemRadioGroup(RadioGroup oOwner)
+        {
+            Appearance = new AppearanceObject(oOwner);
+            Items = new RadioGroupItemCollection(oOwner);
+        }
+
+        public AppearanceObject Appearance { get; private set; }
+
+        public BorderStyles BorderStyle { get; set; }
+
+        public RadioGroupItemCollection Items { get; private set; }
+    }
+}
+
+namespace DevExpress.XtraEditors.Controls
+{
+    /// <summary>
+    /// The items of a combo box editor.
+    /// </summary>
+    public class ComboBoxItemCollection : IEnumerable
+    {
+        private readonly ComboBox.ObjectCollection m_oItems;
+
+        internal ComboBoxItemCollection(ComboBox.ObjectCollection oItems)
+        {
+            m_oItems = oItems;
+        }
+
+        public int Count
+        {
+            get { return m_oItems.Count; }
+        }
+
+        public void Add(object oItem)
+        {
+            m_oItems.Add(oItem);
+        }
+
+        public void AddRange(object[] aoItems)
+        {
+            m_oItems.AddRange(aoItems);
+        }
+
+        public void Clear()
+        {
+            m_oItems.Clear();
+        }
+
+        public IEnumerator GetEnumerator()
+        {
+            return m_oItems.GetEnumerator();
+        }
+    }
+
+    /// <summary>
+    /// The items of a radio group, each shown as a radio button of its description.
+    /// </summary>
+    public class RadioGroupItemCollection
+    {
+        private readonly RadioGroup m_oOwner;
+
+        internal RadioGroupItemCollection(RadioGroup oOwner)
+        {
+            m_oOwner = oOwner;
+        }
+
+        public void AddRange(RadioGroupItem[] aoItems)
+        {
+            foreach (RadioGroupItem oItem in aoItems)
+            {
+                m_oOwner.Controls.Add(new RadioButton { Text = oItem.Description, Tag = oItem.Value, AutoSize = true, Checked = Equals(oItem.Value, m_oOwner.EditValue) });
+            }
         }
     }
 }
