@@ -91,7 +91,8 @@ namespace Galtarix.CondorCentral
             switch (id)
             {
                 case eCondor_SettingID.SETTING_VRSMainSettings_Profile_Name:
-                    m_strCurrent = strProfile;
+                    // Profile names, as the file names they are, do not tell case apart.
+                    m_strCurrent = m_oProfiles.FirstOrDefault(strName => string.Equals(strName, strProfile, StringComparison.OrdinalIgnoreCase)) ?? strProfile;
                     break;
                 case eCondor_SettingID.SETTING_VRSMainSettings_Profile_Global_Settings_Profile_Name:
                     ChangeProfileList(index1, strProfile);
