@@ -4,6 +4,7 @@ using System.Configuration;
 using System.IO;
 using System.Linq;
 using System.ServiceModel;
+using System.Threading;
 using Galtarix.VRS.UI.Common.Utilities;
 using VRSRepositoryServer.Services;
 
@@ -175,12 +176,17 @@ namespace Galtarix.VRS.Administration.Console.VRSRepository
 
         /// <summary>
         /// Runs the action on a channel to the service, on the streamed binding the service uses.
+        /// On Mono a streamed reply can finish through the calling thread's synchronization
+        /// context, which a window thread waiting in the call never runs, so the call goes
+        /// without it.
         /// </summary>
         private RepositoryActionResult Call(out string exMsg, Func<IVRSRepositoryService, RepositoryActionResult> oAction)
         {
             exMsg = string.Empty;
             BasicHttpBinding oBinding = new BasicHttpBinding { TransferMode = TransferMode.Streamed, MaxReceivedMessageSize = int.MaxValue };
             ChannelFactory<IVRSRepositoryService> oFactory = new ChannelFactory<IVRSRepositoryService>(oBinding, m_strUrl);
+            SynchronizationContext oContext = SynchronizationContext.Current;
+            SynchronizationContext.SetSynchronizationContext(null);
             try
             {
                 RepositoryActionResult eResult = oAction(oFactory.CreateChannel());
@@ -192,6 +198,10 @@ namespace Galtarix.VRS.Administration.Console.VRSRepository
                 oFactory.Abort();
                 exMsg = oEx.Message;
                 return RepositoryActionResult.ExceptionError;
+            }
+            finally
+            {
+                SynchronizationContext.SetSynchronizationContext(oContext);
             }
         }
     }

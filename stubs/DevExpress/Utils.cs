@@ -119,9 +119,10 @@ namespace DevExpress.Utils
     public delegate void ToolTipControllerGetActiveObjectInfoEventHandler(object sender, ToolTipControllerGetActiveObjectInfoEventArgs e);
 
     /// <summary>
-    /// Shows tips on the controls that name it: while the mouse moves over one, GetActiveObjectInfo
-    /// is asked for the object under it, whose tip shows until another object or none is there.
-    /// ShowHint shows a tip on the active window.
+    /// Shows tips on the controls attached to it (the tree lists that name it; other controls show
+    /// their SuperTips themselves): while the mouse moves over one, GetActiveObjectInfo is asked for
+    /// the object under it, whose tip shows until another object or none is there. ShowHint shows
+    /// a tip on the active window.
     /// </summary>
     public class ToolTipController : Component
     {

@@ -5,7 +5,6 @@ using System.IO;
 using System.Linq;
 using System.Reflection;
 using System.ServiceModel;
-using System.Threading.Tasks;
 using System.Windows.Forms;
 using DevExpress.XtraEditors;
 using Galtarix.CondorCentral;
@@ -49,18 +48,10 @@ namespace GaltarixVRSAdministrationConsole.Tests
 			m_oSaved.Dispose();
 		}
 
-		/// <summary>
-		/// Hosts the repository service, made off the window thread so that it does not answer on
-		/// it while the window waits for the answer.
-		/// </summary>
 		private void StartRepository()
 		{
-			m_oHost = Task.Run(() =>
-			{
-				ServiceHost oHost = VRSRepositoryServer.Program.CreateHost(new VRSRepositoryService { RepositoryDirectory = m_strRepository }, ConfigurationManager.AppSettings["RepositoryUrl"]);
-				oHost.Open();
-				return oHost;
-			}).Result;
+			m_oHost = VRSRepositoryServer.Program.CreateHost(new VRSRepositoryService { RepositoryDirectory = m_strRepository }, ConfigurationManager.AppSettings["RepositoryUrl"]);
+			m_oHost.Open();
 		}
 
 		private string Published(params string[] astrPath)
