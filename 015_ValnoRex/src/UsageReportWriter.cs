@@ -1,4 +1,5 @@
 using System.Collections.Generic;
+using System.Data.Common;
 using System.Data.SqlClient;
 using System.Diagnostics.CodeAnalysis;
 #pragma warning restore 1591
@@ -14,13 +15,18 @@ namespace ValnoRex
 	internal class UsageReportWriter
     {
         /// <summary>
-        /// Connection string passed to SqlConnection on every retry attempt.
+        /// Connection string passed to the provider's connection on every retry attempt.
         /// </summary>
         private readonly string _connectionString;
+        private readonly DbProviderFactory _providerFactory;
 
-        internal UsageReportWriter(string connectionString)
+        /// <summary>
+        /// An empty provider name keeps SqlClient; any other names a registered ADO.NET provider.
+        /// </summary>
+        internal UsageReportWriter(string connectionString, string providerName)
         {
             _connectionString = connectionString;
+            _providerFactory = string.IsNullOrEmpty(providerName) ? SqlClientFactory.Instance : DbProviderFactories.GetFactory(providerName);
         }
 
         #region Interface methods.
@@ -42,10 +48,11 @@ namespace ValnoRex
                 // connection discards the uncommitted transaction.
                 retryPolicy.ExecuteAction(() =>
                 {
-                    using (SqlConnection objConnection = new SqlConnection(_connectionString))
+                    using (DbConnection objConnection = _providerFactory.CreateConnection())
                     {
+                        objConnection.ConnectionString = _connectionString;
                         objConnection.Open();
-                        SqlTransaction transaction = objConnection.BeginTransaction();
+                        DbTransaction transaction = objConnection.BeginTransaction();
                         foreach (VolumeUsage volumeUsage in volumeUsages)
                         {
                             // Invariant culture keeps the datetime text independent of the service
@@ -54,7 +61,7 @@ namespace ValnoRex
                             // Must be set before CalculateChecksum below, because Event is part of
                             // the checksum input.
                             volumeUsage.Event = startStopEvent;
-                            using (SqlCommand objCommand = objConnection.CreateCommand())
+                            using (DbCommand objCommand = objConnection.CreateCommand())
                             {
                                 // A command on a connection with an open transaction must be
                                 // enlisted in it, or ExecuteNonQuery throws.

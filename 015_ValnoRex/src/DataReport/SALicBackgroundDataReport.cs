@@ -56,10 +56,10 @@ namespace ValnoRex.DataReport
 		{
             if (_instance == null)
 			{
-                ReadConfiguration(out string sqlConnectionString, out TimeSpan interval);
+                ReadConfiguration(out string sqlConnectionString, out string providerName, out TimeSpan interval);
                 if (!string.IsNullOrEmpty(sqlConnectionString))
 				{
-                    _instance = new SALicBackgroundDataReport(interfaceImp, interval, sqlConnectionString);
+                    _instance = new SALicBackgroundDataReport(interfaceImp, interval, sqlConnectionString, providerName);
                 }
             }
         }
@@ -72,18 +72,25 @@ namespace ValnoRex.DataReport
 		{
             if (_instance != null)
 			{
-                _instance.LogUsages(StringDecoder.Decode("ᒼᓝᓘᓙ"));
-                _instance.Dispose();
-                _instance = null;
+                // The worker is disposed even when the final write fails.
+                try
+                {
+                    _instance.LogUsages(StringDecoder.Decode("ᒼᓝᓘᓙ"));
+                }
+                finally
+                {
+                    _instance.Dispose();
+                    _instance = null;
+                }
             }
         }
 
-        private SALicBackgroundDataReport(ILicInterfaceImp interfaceImp, TimeSpan delayTime, string connectionString) : base(delayTime, ThreadPriority.Normal)
+        private SALicBackgroundDataReport(ILicInterfaceImp interfaceImp, TimeSpan delayTime, string connectionString, string providerName) : base(delayTime, ThreadPriority.Normal)
 		{
             Debug.Assert(interfaceImp != null, StringDecoder.Decode("ᒷᓞᓕᓕᒉᒬᓘᓗᓗᓎᓌᓝᓒᓘᓗᒉᓒᓗᒉᒼᒪᒵᓒᓌᒫᓊᓌᓔᓐᓛᓘᓞᓗᓍᒭᓊᓝᓊᒻᓎᓙᓘᓛᓝᒉᓌᓘᓗᓜᓝᓛᓞᓌᓝᓘᓛ"));
             // Fields are assigned before OnStart so they are in place for any work it triggers.
             _interfaceImp = interfaceImp;
-            _report = new UsageReportWriter(connectionString);
+            _report = new UsageReportWriter(connectionString, providerName);
             OnStart();
         }
 
@@ -211,9 +218,10 @@ namespace ValnoRex.DataReport
         /// If the file or entries are missing, the connection string stays null and the interval
         /// stays at its default. A null connection string stops Start from creating the worker.
         /// </summary>
-        private static void ReadConfiguration(out string connectionString, out TimeSpan interval)
+        private static void ReadConfiguration(out string connectionString, out string providerName, out TimeSpan interval)
         {
             connectionString = null;
+            providerName = null;
             interval = LogSettingsSection.DefaultInterval;
 
             string configPath = GetConfigurationPath();
@@ -233,6 +241,7 @@ namespace ValnoRex.DataReport
                         if (connectionStringSettings != null)
                         {
                             connectionString = connectionStringSettings.ConnectionString;
+                            providerName = connectionStringSettings.ProviderName;
                         }
                     }
 

@@ -151,7 +151,7 @@ namespace ValnoRex
         private void HostOnReleasing(object sender, SessionReferenceTracker.SessionReleasedEventArgs e)
         {
             SessionReferenceTracker host = (SessionReferenceTracker)sender;
-            SALicSession hostSession = e.Session;
+            SALicSession hostSession = e.GetSession();
             bool notReleaseMap = false;
 
             lock (sessions)
@@ -226,7 +226,7 @@ namespace ValnoRex
                             connectedLicenses.Add($"licenseId = '{conl.LicenseId}', name = '{conl.LicenseName}', units = {conl.Units}, type = '{conl.Type}'");
 
                         }
-                        var sessionKey = hostInfo.GetHostSession();
+                        var sessionKey = hostInfo.GetSession();
                         hostsDebugInfo.Add(new HostDebugInfo(SALicInterface.MaskText(sessionKey.ToString()), SALicInterface.MaskText(hostInfo.ToString()), sessionKey.IsCluster, connectedLicenses));
                     }
                 }

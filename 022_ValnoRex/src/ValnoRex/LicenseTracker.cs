@@ -32,6 +32,12 @@ namespace ValnoRex
          return this.session;
       }
 
+      internal string HostKey => this.session.HostKey;
+
+      internal string MachineName => this.session.MachineName;
+
+      internal string ClusterID => this.session.ClusterID;
+
       public override string ToString()
       {
          return this.GetSession().ToString();

@@ -60,9 +60,10 @@ namespace Galtarix.SAL.Server
             try {
                 m_oActivator = new ManifestActivateLicInterfaceImp();
 
-                // The implementation is a COM class created from its CLSID. Any failure is
-                // rethrown by WrapLicSrvException as a LIC_SERVER_ERROR_INIT exception.
-                m_oImp = (ILicInterfaceImp)Activator.CreateInstance(Marshal.GetTypeFromCLSID(new Guid("{D3F96FCF-2D4A-42C0-9D96-2A0A8ABD1BF9}")));
+                // The implementation is the COM class {D3F96FCF-2D4A-42C0-9D96-2A0A8ABD1BF9}; there is
+                // no COM here, so its managed stand-in is created. Any failure is rethrown by
+                // WrapLicSrvException as a LIC_SERVER_ERROR_INIT exception.
+                m_oImp = new LicInterfaceImp();
             } catch (Exception libEx) {
                 WrapLicSrvException(this, libEx, m_oImp, (int)SALogErrorEnum.LIC_SERVER_ERROR_INIT);
             }
@@ -158,7 +159,13 @@ namespace Galtarix.SAL.Server
             }
 
             //kill license server data reporting
-            SALicBackgroundDataReport.Stop();
+            try {
+                // Like its start, a failure to stop data reporting is only logged, so the server
+                // still shuts down.
+                SALicBackgroundDataReport.Stop();
+            } catch (Exception ex) {
+                SAEventLogger.WriteErrorToEventLog(ex.Message);
+            }
 
             // DebugInfo
             DebugConnections();
@@ -167,7 +174,7 @@ namespace Galtarix.SAL.Server
                 m_oImp.Dispose();
                 // The COM reference is released after Dispose and the field is cleared, so a
                 // second Shutdown call skips this block.
-                Marshal.ReleaseComObject(m_oImp);
+                if (Marshal.IsComObject(m_oImp)) Marshal.ReleaseComObject(m_oImp);
                 m_oImp = null;
 
                 m_oActivator.Dispose();
@@ -204,7 +211,7 @@ namespace Galtarix.SAL.Server
         {
             ((LicenseSessionManager)sender).RemoveSessionsClosedHandler(HostOnEvtHostShuttingDown);
             LicenseSessionManager licHost;
-            m_oHostMap.TryRemove(args.MachineKey(), out licHost);
+            m_oHostMap.TryRemove(args.MachineKey, out licHost);
         }
 
         /// <summary>
@@ -846,7 +853,7 @@ namespace Galtarix.SAL.Server
         */
 
         //Map a COM or normal exception to a SALicServerException
-        private static SALicSrvException TranslateToLicSrvException(object oSource, Exception oException, ILicInterfaceImp oImp, string extraInfo = "")
+        internal static SALicSrvException TranslateToLicSrvException(object oSource, Exception oException, ILicInterfaceImp oImp, string extraInfo = "")
         {
             // A SAL exception is passed through unchanged so that its error code and client
             // response are kept.

@@ -8,6 +8,10 @@ namespace Galtarix.SAL.Server
 	{
 		LEGACYONLY,
 		BOTH,
-		WCFONLY
+		WCFONLY,
+		// The names the service (021) uses.
+		LEGACY = LEGACYONLY,
+		WITHOUTHTTPS = BOTH,
+		WITHHTTPS = WCFONLY
 	}
 }

@@ -7,6 +7,9 @@ namespace Galtarix.SAL.Server
 	public enum eSALicSvrType
 	{
 		STANDALONE,
-		ALLOWREMOTE
+		ALLOWREMOTE,
+		// The names the service (021) uses.
+		NET = ALLOWREMOTE,
+		WP = STANDALONE
 	}
 }
