@@ -130,6 +130,9 @@ namespace ValnoRex
                         break;
 
                     case LicOperationEnum.LIC_OPERATION_REQUEST_CLUSTER_LICENSE:
+                        oReturn = LicHost.RequestClusterLicense((int)oArgArray[0], (int)oArgArray[1], ref nGraceDays, out int nReserveId, out int nExpireTime, out int nUsedLicenses);
+                        oRefArgArray = new object[] { nGraceDays, nReserveId, nExpireTime, nUsedLicenses };
+                        // The host releases its cluster licences when its last client is gone.
                         lock (m_lstFeatures)
                         {
                             if (!m_bClusterClient)
@@ -138,8 +141,6 @@ namespace ValnoRex
                                 m_bClusterClient = true;
                             }
                         }
-                        oReturn = LicHost.RequestClusterLicense((int)oArgArray[0], (int)oArgArray[1], ref nGraceDays, out int nReserveId, out int nExpireTime, out int nUsedLicenses);
-                        oRefArgArray = new object[] { nGraceDays, nReserveId, nExpireTime, nUsedLicenses };
                         break;
 
                     case LicOperationEnum.LIC_OPERATION_REQUEST_NAMED_USER_LICENSE:

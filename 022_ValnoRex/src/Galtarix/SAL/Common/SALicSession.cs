@@ -6,7 +6,7 @@ namespace Galtarix.SAL.Common
 {
     /// <summary>
     /// A client session as its host key describes it: "KEY=value" pairs separated by ';', for
-    /// example "MACHINENAME=pc1;SESSIONID=2;INSTANCEID=1;MERGE=1;CLUSTERID=;USER=ann;USERUNIQUENAME=ann@corp;WSID=S-1-5-21".
+    /// example "SESSIONID=2;INSTANCEID=1;MERGE=1;CLUSTERID=;MACHINENAME=pc1;USER=ann;USERUNIQUENAME=ann@corp;WSID=S-1-5-21".
     /// Missing keys keep their defaults. Two sessions are equal when their host keys are, ignoring case.
     /// </summary>
     [Serializable]
@@ -76,9 +76,13 @@ namespace Galtarix.SAL.Common
         /// </summary>
         public bool IsMergable => IsMerge && !IsCluster;
 
+        /// <summary>
+        /// Starts with the session ID, so that the machine name stays a key of its own where the key
+        /// is written after a prefix, and MaskText masks it.
+        /// </summary>
         public string HostKey =>
-            $"{KEY_MACHINENAME}={MachineName};{KEY_SESSIONID}={SessionID};{KEY_INSTANCEID}={InstanceID};{KEY_MERGE}={(IsMerge ? 1 : 0)};" +
-            $"{KEY_CLUSTERID}={ClusterID};{KEY_USER}={User};{KEY_USERUNIQUENAME}={UniqueUserName};{KEY_WSID}={WSID}";
+            $"{KEY_SESSIONID}={SessionID};{KEY_INSTANCEID}={InstanceID};{KEY_MERGE}={(IsMerge ? 1 : 0)};{KEY_CLUSTERID}={ClusterID};" +
+            $"{KEY_MACHINENAME}={MachineName};{KEY_USER}={User};{KEY_USERUNIQUENAME}={UniqueUserName};{KEY_WSID}={WSID}";
 
         public override string ToString() => HostKey;
 
