@@ -104,10 +104,10 @@ namespace Galtarix.AscentCapture.AdminDataSubstitution
                 // the description button.
                 object[] oRow = { oItem.m_strCurrentItem, oItem.m_strNewItem, "..." };
                 int nIndex = dataGridViewListPaths.Rows.Add(oRow);
-                // Keyed by the trimmed value because the cell-click lookup uses the trimmed cell
-                // text.
+                // Both are keyed by the trimmed value because the cell-click and Save lookups use
+                // the trimmed cell text.
                 m_oDicDescription[oItem.m_strCurrentItem.Trim()] = oItem.m_oDescriptionColl;
-                m_oInitData.Add(oItem.m_strCurrentItem, oItem.m_strNewItem);
+                m_oInitData.Add(oItem.m_strCurrentItem.Trim(), oItem.m_strNewItem);
             }
         }
         
@@ -303,7 +303,7 @@ namespace Galtarix.AscentCapture.AdminDataSubstitution
             finally
             {
                 // Releases the COM object even when the help call throws.
-                Marshal.ReleaseComObject(helper);
+                if (Marshal.IsComObject(helper)) Marshal.ReleaseComObject(helper);
             }
         }
 

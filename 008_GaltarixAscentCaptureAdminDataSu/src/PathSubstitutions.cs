@@ -426,6 +426,8 @@ SELECT DISTINCT FieldDefID FROM IndexField WHERE FieldDefID IN (Select FieldDefI
 
             if (Activator.CreateInstance(oExternalFieldFactoryType) is IFieldFactory oExternalFieldFactory)
             {
+                // Only this batch class's fields are reported and substituted.
+                m_oExternalFieldCol.Clear();
                 foreach (int nFieldDefId in oExternalFieldIDCol)
                 {
                     IExternalField oExternalField = oExternalFieldFactory.FromXml(m_oExternalFieldDataCol[nFieldDefId]);
@@ -1463,7 +1465,7 @@ ORDER BY RelSetupID";
                                     oDescription.m_strType = "Release Setup";
                                     LoadSubstitution(value, oDescription);
                                 }
-                                else if ((recordset.get_FieldValueString("Name").Equals("Custom Index File Name", StringComparison.CurrentCultureIgnoreCase) || recordset.get_FieldValueString("Name").Equals("ASCII File Name", StringComparison.CurrentCultureIgnoreCase))
+                                if ((recordset.get_FieldValueString("Name").Equals("Custom Index File Name", StringComparison.CurrentCultureIgnoreCase) || recordset.get_FieldValueString("Name").Equals("ASCII File Name", StringComparison.CurrentCultureIgnoreCase))
                                     && m_oReleaseSetupList.ContainsKey(relSetupID))
                                 {
                                     // Example: index path "C:\Out" and value "idx.txt" are

@@ -81,7 +81,7 @@ namespace Galtarix.AdminDialogs {
                                 // Releases this wrapper's reference right away instead of waiting
                                 // for finalization. The session is released separately in the
                                 // finally block.
-                                System.Runtime.InteropServices.Marshal.ReleaseComObject(oKdoDatabase);
+                                if (System.Runtime.InteropServices.Marshal.IsComObject(oKdoDatabase)) System.Runtime.InteropServices.Marshal.ReleaseComObject(oKdoDatabase);
                                 oKdoDatabase = null;
                             }
 
@@ -103,7 +103,7 @@ namespace Galtarix.AdminDialogs {
                     // This method takes ownership of the caller's session reference and releases
                     // it even when the dialog throws. Callers must not use oAdSession after this
                     // call.
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(oAdSession);
+                    if (System.Runtime.InteropServices.Marshal.IsComObject(oAdSession)) System.Runtime.InteropServices.Marshal.ReleaseComObject(oAdSession);
                     oAdSession = null;
                 }
             }
@@ -134,7 +134,7 @@ namespace Galtarix.AdminDialogs {
                 // Same ownership rule as the import path: the session is always released, whether
                 // or not the dialog succeeds.
                 if (oAdSession != null) {
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(oAdSession);
+                    if (System.Runtime.InteropServices.Marshal.IsComObject(oAdSession)) System.Runtime.InteropServices.Marshal.ReleaseComObject(oAdSession);
                     oAdSession = null;
                 }
             }
@@ -233,7 +233,7 @@ namespace Galtarix.AdminDialogs {
             finally
             {
                 // The session reference is always released, even on the early null returns above.
-                Marshal.ReleaseComObject(session);
+                if (Marshal.IsComObject(session)) Marshal.ReleaseComObject(session);
                 session = null;
             }
         }
@@ -276,11 +276,11 @@ namespace Galtarix.AdminDialogs {
             }
             finally
             {
-                Marshal.ReleaseComObject(session);
+                if (Marshal.IsComObject(session)) Marshal.ReleaseComObject(session);
                 session = null;
                 // Both the session and the field definition passed in by the caller are released
                 // here, so the caller must not use them afterward.
-                Marshal.ReleaseComObject(fieldDef);
+                if (Marshal.IsComObject(fieldDef)) Marshal.ReleaseComObject(fieldDef);
                 fieldDef = null;
             }
         }

@@ -27,7 +27,7 @@ namespace Galtarix.AdminDialogs
       private Work    m_work;
       private string  m_strCABFile;
       private KdoDatabase m_oKdbObj;
-      private bool    m_bSuccessfulImport = true;
+      private bool    m_bSuccessfulImport = false;
 			private bool m_bBatchCatUpdated;
 			private bool m_bNewBatchImport;
 			private AbsAdminSession m_oAbsAdminSession;
@@ -361,11 +361,8 @@ namespace Galtarix.AdminDialogs
             string strCollection = string.Empty;
             frmRel.Transfer(strCollection);
 
-            // Check if there were errors
-            if (!frmRel.SuccessfulImport)
-            {
-              m_bSuccessfulImport = false;
-            }
+            // Check if there were errors; only a transfer that ran counts as an import
+            m_bSuccessfulImport = frmRel.SuccessfulImport;
 
             // Refresh profile manager data
             if (bImportKNCSProfiles || nSelectedBCLstCount > 0)
@@ -562,13 +559,13 @@ namespace Galtarix.AdminDialogs
         // managed objects that a finalizer would otherwise clean up.
         if (m_oKdbObj != null)
         {
-          Marshal.ReleaseComObject(m_oKdbObj);
+          if (Marshal.IsComObject(m_oKdbObj)) Marshal.ReleaseComObject(m_oKdbObj);
           m_oKdbObj = null;
         }
 
         if (m_oAbsAdminSession != null)
         {
-          Marshal.ReleaseComObject(m_oAbsAdminSession);
+          if (Marshal.IsComObject(m_oAbsAdminSession)) Marshal.ReleaseComObject(m_oAbsAdminSession);
           m_oAbsAdminSession = null;
         }
 

@@ -929,7 +929,7 @@ namespace Galtarix.AdminDialogs
 			// released here because nothing else frees it.
 			if (m_oDatabase != null)
 			{
-				Marshal.ReleaseComObject(m_oDatabase);
+				if (Marshal.IsComObject(m_oDatabase)) Marshal.ReleaseComObject(m_oDatabase);
 				m_oDatabase = null;
 			}
 

@@ -1,0 +1,124 @@
+// Stand-in for the capture product's Kdo data-access COM library (IKdoLib), which can't be had here.
+// The admin database is a SQLite file reached through Mono's ADO.NET provider; AdminDB.sql holds its tables
+// and the named queries. Values that callers format into SQL become parameters of their command.
+using System;
+using System.IO;
+using System.Runtime.InteropServices;
+using Mono.Data.Sqlite;
+
+namespace Galtarix.IKdoLib
+{
+    public enum CommandType
+    {
+        kdoCmdSQLStatement,
+        kdoCmdQueryDef,
+        kdoCmdStoredProc,
+        SQL = kdoCmdSQLStatement
+    }
+
+    public enum ParameterType
+    {
+        kdoParamInput
+    }
+
+    public interface IKdoDatabase
+    {
+        KdoCommand GetNewCommand(string strNameOrSql, CommandType eType);
+        string FormatCommandValue(string strTable, string strColumn, object oValue, KdoCommand oCommand);
+        KdoRecordset OpenTableForInsert(string strTable);
+        void BeginTransaction();
+        void CommitTransaction();
+        void RollbackTransaction();
+    }
+
+    public class KdoDatabase : IKdoDatabase
+    {
+        private SqliteConnection m_oConnection;
+        private SqliteTransaction m_oTransaction;
+        private int m_nTransactionDepth;
+
+        public bool DisabledResourceLookup { get; set; }
+
+        /// <summary>
+        /// Opens the database file, creating its tables and query definitions where they are missing.
+        /// </summary>
+        public void Open(string strFile)
+        {
+            m_oConnection = new SqliteConnection("Data Source=" + strFile);
+            m_oConnection.Open();
+            using (StreamReader oReader = new StreamReader(typeof(KdoDatabase).Assembly.GetManifestResourceStream("AdminDB.sql")))
+            {
+                new KdoCommand(this, oReader.ReadToEnd(), "").Execute(false);
+            }
+        }
+
+        /// <summary>
+        /// "#" gives an empty SQL command whose text is set later; a query or procedure name is looked up in
+        /// KdoQueryDef.
+        /// </summary>
+        public KdoCommand GetNewCommand(string strNameOrSql, CommandType eType)
+        {
+            if (eType == CommandType.kdoCmdSQLStatement)
+            {
+                return new KdoCommand(this, strNameOrSql == "#" ? "" : strNameOrSql, "");
+            }
+            KdoCommand oLookup = new KdoCommand(this, "SELECT BaseTable, SqlText FROM KdoQueryDef WHERE Name = @Name", "");
+            oLookup.AddParameter("Name", strNameOrSql, 0, ParameterType.kdoParamInput);
+            KdoRecordset oQueryDef = oLookup.OpenRecordset();
+            if (oQueryDef.EOF)
+            {
+                throw new COMException("Unknown query definition: " + strNameOrSql);
+            }
+            return new KdoCommand(this, oQueryDef.get_FieldValueString("SqlText"), oQueryDef.get_FieldValueString("BaseTable"));
+        }
+
+        public string FormatCommandValue(string strTable, string strColumn, object oValue, KdoCommand oCommand)
+        {
+            return oCommand.AddParameter("p" + oCommand.ParameterCount, oValue, 0, ParameterType.kdoParamInput).Name;
+        }
+
+        public KdoRecordset OpenTableForInsert(string strTable)
+        {
+            return new KdoCommand(this, "SELECT * FROM " + strTable + " WHERE 0", strTable).OpenRecordset();
+        }
+
+        /// <summary>
+        /// Transactions nest: only the outermost Begin and Commit reach the database; a rollback undoes them
+        /// all. Commit or rollback outside a transaction does nothing.
+        /// </summary>
+        public void BeginTransaction()
+        {
+            if (m_nTransactionDepth++ == 0)
+            {
+                m_oTransaction = m_oConnection.BeginTransaction();
+            }
+        }
+
+        public void CommitTransaction()
+        {
+            if (m_nTransactionDepth > 0 && --m_nTransactionDepth == 0)
+            {
+                m_oTransaction.Commit();
+                m_oTransaction = null;
+            }
+        }
+
+        public void RollbackTransaction()
+        {
+            if (m_oTransaction != null)
+            {
+                m_oTransaction.Rollback();
+                m_oTransaction = null;
+            }
+            m_nTransactionDepth = 0;
+        }
+
+        internal SqliteCommand CreateCommand(string strSql)
+        {
+            SqliteCommand oCommand = m_oConnection.CreateCommand();
+            oCommand.CommandText = strSql;
+            oCommand.Transaction = m_oTransaction;
+            return oCommand;
+        }
+    }
+}
