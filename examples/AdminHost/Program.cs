@@ -34,7 +34,7 @@ namespace AdminHost
                     int nResult = oDialogs.ShowBatchExportDialog(OpenSession(true), out arrIDs, out arrNames, out nCount, ref bExportKTMProject);
                     string strCab;
                     oDialogs.CloseExportDialog(nResult != (int) System.Windows.Forms.DialogResult.OK, out arrUsers, out arrGroups, out strCab);
-                    Console.WriteLine("Exported {0} batch classes ({1}) to {2}", nCount, string.Join(", ", arrNames), strCab);
+                    Console.WriteLine(strCab == "" ? "Nothing exported" : string.Format("Exported {0} batch classes ({1}) to {2}", nCount, string.Join(", ", arrNames), strCab));
                     return 0;
                 case "import":
                     if (args.Length < 2)

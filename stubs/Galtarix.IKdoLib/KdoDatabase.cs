@@ -2,6 +2,7 @@
 // The admin database is a SQLite file reached through Mono's ADO.NET provider; AdminDB.sql holds its tables
 // and the named queries. Values that callers format into SQL become parameters of their command.
 using System;
+using System.Collections.Generic;
 using System.IO;
 using System.Runtime.InteropServices;
 using Mono.Data.Sqlite;
@@ -33,9 +34,19 @@ namespace Galtarix.IKdoLib
 
     public class KdoDatabase : IKdoDatabase
     {
-        private SqliteConnection m_oConnection;
-        private SqliteTransaction m_oTransaction;
-        private int m_nTransactionDepth;
+        /// <summary>
+        /// One connection and transaction for each database file, shared by all its KdoDatabase objects in
+        /// the process, so that their writes never lock each other out.
+        /// </summary>
+        private sealed class Connection
+        {
+            public SqliteConnection m_oSqlite;
+            public SqliteTransaction m_oTransaction;
+            public int m_nTransactionDepth;
+        }
+
+        private static readonly Dictionary<string, Connection> sm_oConnections = new Dictionary<string, Connection>();
+        private Connection m_oConnection;
 
         public bool DisabledResourceLookup { get; set; }
 
@@ -44,8 +55,13 @@ namespace Galtarix.IKdoLib
         /// </summary>
         public void Open(string strFile)
         {
-            m_oConnection = new SqliteConnection("Data Source=" + strFile);
-            m_oConnection.Open();
+            strFile = Path.GetFullPath(strFile);
+            if (sm_oConnections.TryGetValue(strFile, out m_oConnection))
+            {
+                return;
+            }
+            m_oConnection = sm_oConnections[strFile] = new Connection { m_oSqlite = new SqliteConnection("Data Source=" + strFile) };
+            m_oConnection.m_oSqlite.Open();
             using (StreamReader oReader = new StreamReader(typeof(KdoDatabase).Assembly.GetManifestResourceStream("AdminDB.sql")))
             {
                 new KdoCommand(this, oReader.ReadToEnd(), "").Execute(false);
@@ -88,36 +104,36 @@ namespace Galtarix.IKdoLib
         /// </summary>
         public void BeginTransaction()
         {
-            if (m_nTransactionDepth++ == 0)
+            if (m_oConnection.m_nTransactionDepth++ == 0)
             {
-                m_oTransaction = m_oConnection.BeginTransaction();
+                m_oConnection.m_oTransaction = m_oConnection.m_oSqlite.BeginTransaction();
             }
         }
 
         public void CommitTransaction()
         {
-            if (m_nTransactionDepth > 0 && --m_nTransactionDepth == 0)
+            if (m_oConnection.m_nTransactionDepth > 0 && --m_oConnection.m_nTransactionDepth == 0)
             {
-                m_oTransaction.Commit();
-                m_oTransaction = null;
+                m_oConnection.m_oTransaction.Commit();
+                m_oConnection.m_oTransaction = null;
             }
         }
 
         public void RollbackTransaction()
         {
-            if (m_oTransaction != null)
+            if (m_oConnection.m_oTransaction != null)
             {
-                m_oTransaction.Rollback();
-                m_oTransaction = null;
+                m_oConnection.m_oTransaction.Rollback();
+                m_oConnection.m_oTransaction = null;
             }
-            m_nTransactionDepth = 0;
+            m_oConnection.m_nTransactionDepth = 0;
         }
 
         internal SqliteCommand CreateCommand(string strSql)
         {
-            SqliteCommand oCommand = m_oConnection.CreateCommand();
+            SqliteCommand oCommand = m_oConnection.m_oSqlite.CreateCommand();
             oCommand.CommandText = strSql;
-            oCommand.Transaction = m_oTransaction;
+            oCommand.Transaction = m_oConnection.m_oTransaction;
             return oCommand;
         }
     }
