@@ -1,5 +1,6 @@
 // Stand-in for the capture product's data-objects library: locks on design objects. A lock is a lock file
 // under <server folder>/Locks held open without sharing; seizing an object that another holder has throws.
+// Mono checks file sharing within one process only, so the locks hold between sessions of one process.
 using System;
 using System.IO;
 using Galtarix.ASBU.Configuration;
