@@ -594,7 +594,7 @@ namespace Galtarix.AscentCapture.ScanSource
                                 DeserializeSharedProfileXML(m_strSharedProfileXML, ref oSharedFolders);
 
                                 // For each shared profile folder
-                                foreach (var oUploadedFolderElement in oUploadedSharedFolders.FolderElements)
+                                foreach (SharedFolderElement oUploadedFolderElement in oUploadedSharedFolders.FolderElements)
                                 {
                                     bool isUpdateFolder = false;
                                     DateTime dtUploadedFolder = oUploadedSharedFolders.GetDateTime(oUploadedFolderElement.Name);
@@ -659,6 +659,7 @@ namespace Galtarix.AscentCapture.ScanSource
                                         oFileSystem.DeleteFile(m_strSharedProfileXML + cm_strSaveExt, true);
                                     }
                                 }
+                                bIsOK = true;
                             }
                         }
                     }
@@ -792,7 +793,7 @@ namespace Galtarix.AscentCapture.ScanSource
             }
             finally
             {
-                if (oVRSInfo != null)
+                if (oVRSInfo != null && Marshal.IsComObject(oVRSInfo))
                 {
                     Marshal.ReleaseComObject(oVRSInfo);
                     oVRSInfo = null;
@@ -851,7 +852,7 @@ namespace Galtarix.AscentCapture.ScanSource
             }
             finally
             {
-                if (oVRSInfo != null)
+                if (oVRSInfo != null && Marshal.IsComObject(oVRSInfo))
                 {
                     Marshal.ReleaseComObject(oVRSInfo);
                     oVRSInfo = null;
@@ -1229,7 +1230,7 @@ namespace Galtarix.AscentCapture.ScanSource
                             bool bCopied = false;
                             // Entries hold full paths; a listed folder that no longer exists on
                             // disk is skipped.
-                            foreach (var element in oSharedFolders.FolderElements)
+                            foreach (SharedFolderElement element in oSharedFolders.FolderElements)
                             {
                                 // Just in case the physical file was removed but the registry still has it.
                                 if (oFileSystem.DirectoryExists(element.Name))

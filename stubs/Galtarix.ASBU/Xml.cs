@@ -57,5 +57,10 @@ namespace Galtarix.ASBU.Xml
         {
             m_oElement.ParentNode.RemoveChild(m_oElement);
         }
+
+        public int GetIntAttribute(string strName, int nDefault)
+        {
+            return m_oElement.HasAttribute(strName) ? int.Parse(m_oElement.GetAttribute(strName)) : nDefault;
+        }
     }
 }
