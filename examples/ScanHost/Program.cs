@@ -23,14 +23,9 @@ namespace ScanHost
                 return 1;
             }
             SeedVRSRegistry();
-            IScanSource oSource = new ScanSource();
+            IScanSource oSource = Open(args[0]);
             try
             {
-                oSource.SetVRSLocation(AppDomain.CurrentDomain.BaseDirectory);
-                oSource.SourceName = args[0];
-                oSource.ProfileName = oSource.GetDefaultProfile();
-                LoadVRSProfile(oSource);
-                oSource.ConnectVRSProfileNotify();
                 string strCommand = args.Length > 1 ? args[1] : "";
                 string strFolderName = FileNameConverter.ValidName(oSource.SourceName);
                 switch (strCommand)
@@ -86,9 +81,23 @@ namespace ScanHost
         }
 
         /// <summary>
+        /// A scan source as the scan module selects it.
+        /// </summary>
+        public static IScanSource Open(string strSource)
+        {
+            IScanSource oSource = new ScanSource();
+            oSource.SetVRSLocation(AppDomain.CurrentDomain.BaseDirectory);
+            oSource.SourceName = strSource;
+            oSource.ProfileName = oSource.GetDefaultProfile();
+            LoadVRSProfile(oSource);
+            oSource.ConnectVRSProfileNotify();
+            return oSource;
+        }
+
+        /// <summary>
         /// Makes the selected profile VRS's active one, when it has one and VRS has another.
         /// </summary>
-        private static void LoadVRSProfile(IScanSource oSource)
+        public static void LoadVRSProfile(IScanSource oSource)
         {
             if (oSource.ValidProfileFileExists() && oSource.VRSProfileNeedsToBeLoaded())
             {
