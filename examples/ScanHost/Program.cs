@@ -38,7 +38,7 @@ namespace ScanHost
                         if (oSource.ShowSaveProfileDialog())
                         {
                             // The scan module writes its scan settings to the profile.
-                            File.WriteAllText(oSource.ScanProfilePath, "[Scan]\r\nSource=" + oSource.SourceName + "\r\nSaved=" + DateTime.Now.ToString("u") + "\r\n");
+                            File.WriteAllText(oSource.ScanProfilePath, "[Scan]\r\nSource=" + oSource.SourceName + "\r\nSaved=" + DateTime.UtcNow.ToString("u") + "\r\n");
                             Console.WriteLine("Saved {0}", oSource.ScanProfilePath);
                         }
                         break;
