@@ -109,5 +109,7 @@ namespace DevExpress.Utils
             get { return m_eVAlignment; }
             set { m_eVAlignment = value; m_oAppearance.Apply(); }
         }
+
+        public WordWrap WordWrap { get; set; }
     }
 }

@@ -42,7 +42,22 @@ namespace Galtarix.VRS.Administration.Console.Tools
 		Error,
 		HVRS,
 		Capture,
-		OEM
+		OEM,
+
+		// The states the Licensing panel decides (LicenseState.UpdateLicenseState).
+		Unknown,
+		LicenseValid,
+		LicenseInGrace,
+		LicenseInGracePeriodExpired,
+		LicenseValidOEM,
+		RunningOverKCm,
+		NoLicense,
+		LicenseRequired,
+
+		// The states of an OEM evaluation licence the Preferences panel is given.
+		ccLicensed,
+		ccUnlimitedFunctionalTimeEvaluation,
+		ccEvaluationCompleted
 	}
 
 	/// <summary>
