@@ -5,7 +5,10 @@ using System.IO;
 using System.Text.RegularExpressions;
 using System.Threading;
 using System.Windows.Forms;
+using Galtarix.Eclipse.Toolkit;
 using Galtarix.VRS.Administration.Console.AboutBox;
+using Galtarix.VRS.Administration.Console.Licensing;
+using Galtarix.VRS.Administration.Console.Preferences;
 using Galtarix.VRS.Administration.Console.Productivity;
 using Galtarix.VRS.Administration.Console.Tools;
 using Galtarix.VRS.UI.Common.Utilities;
@@ -48,6 +51,8 @@ namespace Galtarix.VRS.Administration.Console
 		private PanelEntry m_oCurrent;
 
 		private UserControlAboutBox m_oAboutBox;
+		private UserControlLicensing m_oLicensing;
+		private UserControlVrsPreferences m_oPreferences;
 
 		public AdminConsoleForm()
 		{
@@ -88,6 +93,22 @@ namespace Galtarix.VRS.Administration.Console
 		{
 			AddPanel(AdminConsolePanel.ProductivityPanel, HelpID.ProductivityTab, new AdminConsoleProductivity());
 
+			m_oLicensing = new UserControlLicensing();
+			m_oLicensing.LoadSettings();
+			AddPanel(AdminConsolePanel.LicensingPanel, HelpID.LicenseTab, m_oLicensing, () => m_oLicensing.InstallType = Commons.GetInstallationType(), m_oLicensing.SaveSettings);
+
+			m_oPreferences = new UserControlVrsPreferences();
+			m_oPreferences.LoadSettings();
+			AddPanel(AdminConsolePanel.PreferencesPanel, HelpID.PreferencesTab, m_oPreferences, () =>
+			{
+				LicenseState oState = m_oLicensing.CurrentLicenseState;
+				m_oPreferences.InstallType = Commons.GetInstallationType();
+				m_oPreferences.KCInstalled = Commons.IsKCInstalled();
+				m_oPreferences.OEMInstallation = oState.OEMInstalled;
+				m_oPreferences.LicenseState = GetEvaluationState(oState.TheLicenseState);
+				m_oPreferences.ProductLevel = oState.ProductLevel;
+			}, m_oPreferences.SaveSettings);
+
 			m_oAboutBox = new UserControlAboutBox();
 			m_oAboutBox.LoadSettings();
 			AddPanel(AdminConsolePanel.AboutPanel, HelpID.AboutTab, m_oAboutBox, () =>
@@ -107,12 +128,30 @@ namespace Galtarix.VRS.Administration.Console
 
 		/// <summary>
 		/// The About panel's eight slots (level, state, version, scanner, superb, registration
-		/// name, number and level). Until the Licensing panel joins, only the version of this
-		/// console is known.
+		/// name, number and level), as the Licensing panel's licence state gives them.
 		/// </summary>
-		private static string[] GetAboutBoxData()
+		private string[] GetAboutBoxData()
 		{
-			return new string[] { string.Empty, string.Empty, typeof(AdminConsoleForm).Assembly.GetName().Version.ToString(), string.Empty, string.Empty, string.Empty, string.Empty, string.Empty };
+			return m_oLicensing.CurrentLicenseState.GetAboutBoxData(Commons.GetInstallationType(), ToolkitManager.CondorSettings);
+		}
+
+		/// <summary>
+		/// The OEM evaluation state the Preferences panel is given for a licence state: licensed,
+		/// evaluating in the grace period, or evaluation over.
+		/// </summary>
+		private static TheLicenseState GetEvaluationState(TheLicenseState eState)
+		{
+			switch (eState)
+			{
+				case TheLicenseState.LicenseInGrace:
+					return TheLicenseState.ccUnlimitedFunctionalTimeEvaluation;
+				case TheLicenseState.LicenseInGracePeriodExpired:
+				case TheLicenseState.LicenseRequired:
+				case TheLicenseState.NoLicense:
+					return TheLicenseState.ccEvaluationCompleted;
+				default:
+					return TheLicenseState.ccLicensed;
+			}
 		}
 
 		private void ShowPanel(PanelEntry oEntry)
@@ -137,6 +176,15 @@ namespace Galtarix.VRS.Administration.Console
 			}
 
 			return base.ProcessCmdKey(ref msg, keyData);
+		}
+
+		/// <summary>
+		/// Licence data entered but not activated: the Licensing panel asks before the console closes.
+		/// </summary>
+		protected override void OnFormClosing(FormClosingEventArgs e)
+		{
+			e.Cancel = !m_oLicensing.AllowLicenseDialogClose();
+			base.OnFormClosing(e);
 		}
 
 		protected override void OnFormClosed(FormClosedEventArgs e)

@@ -1637,7 +1637,6 @@ namespace Galtarix.VRS.Administration.Console.Licensing
                 // license part number, serail number problem
                 if (!ValidProductCode(newLicense))
                 {
-                    MsgBox.ShowError(this, Properties.Resources.Error_ProductCodeInvalid, String.Format(Properties.Resources.Caption_Activate, m_LicenseState.OEMName));
                     return;
                 }
 

@@ -72,8 +72,8 @@ namespace Galtarix.ValnoRex.KLC
         public void PingSalLicenseServer()
         {
             if (string.IsNullOrEmpty(SALicServerName))
-                throw new InvalidOperationException("No licence server is configured.");
-            throw new TimeoutException(string.Format("The licence server {0} did not answer.", SALicServerName));
+                throw new InvalidOperationException("No license server is configured.");
+            throw new TimeoutException(string.Format("The license server {0} did not answer.", SALicServerName));
         }
     }
 }
