@@ -66,7 +66,7 @@ namespace GaltarixVRSAdministrationConsole.Tests
 					oKey.SetValue("LoadBehavior", oValue, RegistryValueKind.DWord);
 		}
 
-		private static AdminConsoleForm StartConsole()
+		internal static AdminConsoleForm StartConsole()
 		{
 			AdminConsoleForm oForm = new AdminConsoleForm();
 			oForm.Show();
@@ -74,19 +74,19 @@ namespace GaltarixVRSAdministrationConsole.Tests
 			return oForm;
 		}
 
-		private static void Select(AdminConsoleForm oForm, string strEntry)
+		internal static void Select(AdminConsoleForm oForm, string strEntry)
 		{
 			ListBox oList = oForm.Controls.OfType<ListBox>().Single();
 			oList.SelectedIndex = oList.FindStringExact(strEntry);
 			Application.DoEvents();
 		}
 
-		private static Control Shown(AdminConsoleForm oForm)
+		internal static Control Shown(AdminConsoleForm oForm)
 		{
 			return oForm.Controls.OfType<Panel>().Single().Controls.Cast<Control>().Single(oControl => oControl.Visible);
 		}
 
-		private static T Find<T>(Control oParent, string strName) where T : Control
+		internal static T Find<T>(Control oParent, string strName) where T : Control
 		{
 			return (T)oParent.Controls.Find(strName, true).Single();
 		}
