@@ -5,7 +5,6 @@ using System.IO;
 using System.Text.RegularExpressions;
 using System.Threading;
 using System.Windows.Forms;
-using Galtarix.Eclipse.Toolkit;
 using Galtarix.VRS.Administration.Console.AboutBox;
 using Galtarix.VRS.Administration.Console.Licensing;
 using Galtarix.VRS.Administration.Console.Preferences;
@@ -132,7 +131,7 @@ namespace Galtarix.VRS.Administration.Console
 		/// </summary>
 		private string[] GetAboutBoxData()
 		{
-			return m_oLicensing.CurrentLicenseState.GetAboutBoxData(Commons.GetInstallationType(), ToolkitManager.CondorSettings);
+			return m_oLicensing.CurrentLicenseState.GetAboutBoxData(Commons.GetInstallationType(), null);
 		}
 
 		/// <summary>
