@@ -111,7 +111,7 @@ namespace DevExpress.Utils
         }
 
         /// <summary>
-        /// Kept only: the plain controls wrap their texts as they do.
+        /// NoWrap keeps a SimpleButton's text on one line; the plain controls wrap their texts as they do.
         /// </summary>
         public WordWrap WordWrap { get; set; }
     }

@@ -1,7 +1,9 @@
 // Stand-in for the DevExpress editor "Properties" objects (the real DevExpress library cannot be had here).
 // Each passes its settings on to the control that owns it.
+using System;
 using System.Collections;
 using System.Collections.Generic;
+using System.Collections.ObjectModel;
 using System.ComponentModel;
 using System.Drawing;
 using System.Windows.Forms;
@@ -62,6 +64,12 @@ namespace DevExpress.XtraEditors.Repository
             set { m_oOwner.MaxLength = value; }
         }
 
+        public CharacterCasing CharacterCasing
+        {
+            get { return m_oOwner.CharacterCasing; }
+            set { m_oOwner.CharacterCasing = value; }
+        }
+
         /// <summary>
         /// False keeps a read-only editor in the normal window colour.
         /// </summary>
@@ -81,11 +89,47 @@ namespace DevExpress.XtraEditors.Repository
     }
 
     /// <summary>
+    /// A list that tells its owner of each item added to it.
+    /// </summary>
+    public class ItemCollection<T> : Collection<T>
+    {
+        private readonly Action<T> m_oAdded;
+
+        internal ItemCollection(Action<T> oAdded)
+        {
+            m_oAdded = oAdded;
+        }
+
+        public void AddRange(T[] aItems)
+        {
+            foreach (T oItem in aItems)
+                Add(oItem);
+        }
+
+        protected override void InsertItem(int index, T item)
+        {
+            base.InsertItem(index, item);
+            m_oAdded(item);
+        }
+    }
+
+    public class RepositoryItemButtonEdit : RepositoryItemTextEdit
+    {
+        internal RepositoryItemButtonEdit(ButtonEdit oOwner) : base(oOwner)
+        {
+            Buttons = new ItemCollection<EditorButton>(oOwner.AddButton);
+        }
+
+        public ItemCollection<EditorButton> Buttons { get; private set; }
+    }
+
+    /// <summary>
     /// Its items are the combo box's; a read-only combo box is disabled.
     /// </summary>
     public class RepositoryItemComboBox : RepositoryItem
     {
         private readonly ComboBox m_oOwner;
+        private TextEditStyles m_eTextEditStyle;
 
         internal RepositoryItemComboBox(ComboBox oOwner)
         {
@@ -100,8 +144,12 @@ namespace DevExpress.XtraEditors.Repository
 
         public TextEditStyles TextEditStyle
         {
-            get { return m_oOwner.DropDownStyle == ComboBoxStyle.DropDownList ? TextEditStyles.DisableTextEditor : TextEditStyles.Standard; }
-            set { m_oOwner.DropDownStyle = value == TextEditStyles.DisableTextEditor ? ComboBoxStyle.DropDownList : ComboBoxStyle.DropDown; }
+            get { return m_eTextEditStyle; }
+            set
+            {
+                m_eTextEditStyle = value;
+                m_oOwner.DropDownStyle = value == TextEditStyles.Standard ? ComboBoxStyle.DropDown : ComboBoxStyle.DropDownList;
+            }
         }
 
         public bool ReadOnly
@@ -223,9 +271,7 @@ namespace DevExpress.XtraEditors.Controls
         public void AddRange(RadioGroupItem[] aoItems)
         {
             foreach (RadioGroupItem oItem in aoItems)
-            {
-                m_oOwner.Controls.Add(new RadioButton { Text = oItem.Description, Tag = oItem.Value, AutoSize = true, Checked = Equals(oItem.Value, m_oOwner.EditValue) });
-            }
+                m_oOwner.AddItem(oItem);
         }
     }
 }

@@ -3,6 +3,7 @@ using System;
 using System.Collections.Generic;
 using System.ComponentModel;
 using System.Drawing;
+using System.Runtime.CompilerServices;
 using System.Windows.Forms;
 
 namespace DevExpress.Utils
@@ -45,10 +46,24 @@ namespace DevExpress.Utils
         /// </summary>
         internal static void Attach(Control oControl, SuperToolTip oSuperTip)
         {
+            sm_oSuperTips.Remove(oControl);
+            if (oSuperTip != null)
+                sm_oSuperTips.Add(oControl, oSuperTip);
             sm_oToolTip.SetToolTip(oControl, oSuperTip == null ? null : oSuperTip.ToString());
         }
 
+        /// <summary>
+        /// The SuperTip attached to a control, or null.
+        /// </summary>
+        internal static SuperToolTip Of(Control oControl)
+        {
+            SuperToolTip oSuperTip;
+            sm_oSuperTips.TryGetValue(oControl, out oSuperTip);
+            return oSuperTip;
+        }
+
         private static readonly ToolTip sm_oToolTip = new ToolTip { ShowAlways = true };
+        private static readonly ConditionalWeakTable<Control, SuperToolTip> sm_oSuperTips = new ConditionalWeakTable<Control, SuperToolTip>();
     }
 
     public enum WordWrap
@@ -221,5 +236,15 @@ namespace DevExpress.Utils
         void ISupportInitialize.EndInit()
         {
         }
+    }
+}
+
+namespace DevExpress.Utils.Controls
+{
+    /// <summary>
+    /// Holds this namespace, which the fragments import without using a type of it.
+    /// </summary>
+    internal static class NamespaceHolder
+    {
     }
 }
