@@ -48,3 +48,14 @@ namespace DevExpress.Utils
         private static readonly ToolTip sm_oToolTip = new ToolTip { ShowAlways = true };
     }
 }
+
+namespace DevExpress.Utils
+{
+    public enum GroupStyle
+    {
+        Default,
+        Light,
+        Card,
+        Title
+    }
+}
