@@ -1,5 +1,6 @@
 // Example host of the OCR layer: does what a capture application does with it. It loads the OCR
-// engine plug-in, OCRs images into one document and prints the progress, or manages saved profiles.
+// engine plug-in, OCRs images into one document and prints the progress (after the engine's settings
+// dialog, on request), or manages saved profiles.
 using System;
 using System.ComponentModel;
 using System.IO;
@@ -16,9 +17,15 @@ namespace OcrEngineHost
             {
                 return Profile(args);
             }
+            bool bConfigure = args.Length >= 1 && args[0] == "configure";
+            if (bConfigure)
+            {
+                args = args.Skip(1).ToArray();
+            }
             if (args.Length < 3)
             {
-                Console.WriteLine("usage: OcrEngineHost <output file> <DOCX|PDF|PPTX|XLSX|-1 (image-only PDF)> <image file>...");
+                Console.WriteLine("usage: OcrEngineHost [configure] <output file> <DOCX|PDF|PPTX|XLSX|-1 (image-only PDF)> <image file>...");
+                Console.WriteLine("       (configure: first opens the engine's settings dialog for that output type)");
                 Console.WriteLine("       OcrEngineHost profile [add|remove <DOCX|PDF|PPTX|XLSX> <name>]");
                 return 2;
             }
@@ -31,6 +38,11 @@ namespace OcrEngineHost
             }
             Console.WriteLine("InitializeEngine: {0}", factory.InitializeEngine());
             IOcrEngine engine = factory.GetEngine();
+            OcrType ocrType = (OcrType)Enum.Parse(typeof(OcrType), args[1], true);
+            if (bConfigure)
+            {
+                Console.WriteLine("ConfigureEngine: {0}", engine.ConfigureEngine(null, ocrType));
+            }
             for (int i = 2; i < args.Length; ++i)
             {
                 Console.WriteLine("Ocr_Enqueue({0}): {1}", args[i], engine.Ocr_Enqueue(Path.GetFullPath(args[i])));
@@ -43,7 +55,6 @@ namespace OcrEngineHost
                 Console.WriteLine("{0,3}% page {1}/{2} {3}{4}{5}", e.ProgressPercentage, ocrArgs.CurrentPage, ocrArgs.TotalPage, ocrArgs.CurrentStatus,
                     ocrArgs.Cancelled ? " Cancelled=True" : "", ocrArgs.Completed ? " Completed=True" : "");
             };
-            OcrType ocrType = (OcrType)Enum.Parse(typeof(OcrType), args[1], true);
             Console.WriteLine("Ocr_Execute: {0}", engine.Ocr_Execute(Path.GetFullPath(args[0]), ocrType, true, worker));
             Console.WriteLine("UnInitializeEngine: {0}", factory.UnInitializeEngine());
             return 0;
