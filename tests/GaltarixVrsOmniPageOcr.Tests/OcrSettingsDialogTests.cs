@@ -1,7 +1,6 @@
 using System;
 using System.Collections.Generic;
 using System.ComponentModel;
-using System.Diagnostics;
 using System.IO;
 using System.IO.Compression;
 using System.Linq;
@@ -32,7 +31,6 @@ namespace GaltarixVrsOmniPageOcr.Tests
     /// </summary>
     public class OcrSettingsDialogTests : IDisposable
     {
-        private static readonly string sm_strPluginFolder = Path.Combine(Path.GetDirectoryName(typeof(OcrEngineLoader).Assembly.Location), "OmniPage");
         private readonly string m_strFolder = Path.Combine(Path.GetTempPath(), "GaltarixVrsOmniPageOcr.Tests-" + Guid.NewGuid().ToString("N"));
         private readonly string m_strDefaultPath = ProfilesStorageMgr.ProfilesFilePath;
         private readonly OCREngineFactory m_factory;
