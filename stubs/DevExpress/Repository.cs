@@ -86,6 +86,45 @@ namespace DevExpress.XtraEditors.Repository
             else
                 m_oOwner.ResetBackColor();
         }
+
+        public char PasswordChar
+        {
+            get { return m_oOwner.PasswordChar; }
+            set { m_oOwner.PasswordChar = value; }
+        }
+
+        /// <summary>
+        /// Raised before the editor's context menu (Cut, Copy, Paste, Select All) opens; the
+        /// handlers may change its items, and a menu left empty is not shown.
+        /// </summary>
+        public event BeforeShowMenuEventHandler BeforeShowMenu
+        {
+            add
+            {
+                if (m_oOwner.ContextMenuStrip == null)
+                {
+                    m_oOwner.ContextMenuStrip = new ContextMenuStrip();
+                    m_oOwner.ContextMenuStrip.Opening += ContextMenu_Opening;
+                }
+                m_oBeforeShowMenu += value;
+            }
+            remove { m_oBeforeShowMenu -= value; }
+        }
+
+        private BeforeShowMenuEventHandler m_oBeforeShowMenu;
+
+        private void ContextMenu_Opening(object sender, CancelEventArgs e)
+        {
+            ContextMenuStrip oMenu = (ContextMenuStrip)sender;
+            oMenu.Items.Clear();
+            oMenu.Items.Add("Cut", null, (s, a) => m_oOwner.Cut());
+            oMenu.Items.Add("Copy", null, (s, a) => m_oOwner.Copy());
+            oMenu.Items.Add("Paste", null, (s, a) => m_oOwner.Paste());
+            oMenu.Items.Add("Select All", null, (s, a) => m_oOwner.SelectAll());
+            if (m_oBeforeShowMenu != null)
+                m_oBeforeShowMenu(m_oOwner, new BeforeShowMenuEventArgs(oMenu));
+            e.Cancel = (oMenu.Items.Count == 0);
+        }
     }
 
     /// <summary>
@@ -200,19 +239,42 @@ namespace DevExpress.XtraEditors.Repository
         public string EditMask { get; set; }
     }
 
+    /// <summary>
+    /// The settings of a RadioGroup: its items and how they are laid out.
+    /// </summary>
     public class RepositoryItemRadioGroup : RepositoryItem
     {
+        private readonly RadioGroup m_oOwner;
+        private int m_iColumns;
+        private RadioGroupItemsLayout m_eItemsLayout;
+
         internal RepositoryItemRadioGroup(RadioGroup oOwner)
         {
-            Appearance = new AppearanceObject(oOwner);
+            m_oOwner = oOwner;
             Items = new RadioGroupItemCollection(oOwner);
+            Appearance = new AppearanceObject(oOwner);
         }
+
+        public RadioGroupItemCollection Items { get; private set; }
 
         public AppearanceObject Appearance { get; private set; }
 
+        /// <summary>
+        /// The frame around the items; the group draws none.
+        /// </summary>
         public BorderStyles BorderStyle { get; set; }
 
-        public RadioGroupItemCollection Items { get; private set; }
+        public int Columns
+        {
+            get { return m_iColumns; }
+            set { m_iColumns = value; m_oOwner.ArrangeItems(); }
+        }
+
+        public RadioGroupItemsLayout ItemsLayout
+        {
+            get { return m_eItemsLayout; }
+            set { m_eItemsLayout = value; m_oOwner.ArrangeItems(); }
+        }
     }
 }
 
@@ -257,21 +319,58 @@ namespace DevExpress.XtraEditors.Controls
     }
 
     /// <summary>
-    /// The items of a radio group, each shown as a radio button of its description.
+    /// The items of a RadioGroup; the group shows each change, or all changes at EndUpdate.
     /// </summary>
     public class RadioGroupItemCollection
     {
-        private readonly RadioGroup m_oOwner;
+        private readonly List<RadioGroupItem> m_oItems = new List<RadioGroupItem>();
+        private readonly RadioGroup m_oGroup;
+        private int m_iUpdates;
 
-        internal RadioGroupItemCollection(RadioGroup oOwner)
+        internal RadioGroupItemCollection(RadioGroup oGroup)
         {
-            m_oOwner = oOwner;
+            m_oGroup = oGroup;
         }
 
-        public void AddRange(RadioGroupItem[] aoItems)
+        public int Count
         {
-            foreach (RadioGroupItem oItem in aoItems)
-                m_oOwner.AddItem(oItem);
+            get { return m_oItems.Count; }
+        }
+
+        public RadioGroupItem this[int index]
+        {
+            get { return m_oItems[index]; }
+        }
+
+        public void AddRange(RadioGroupItem[] items)
+        {
+            foreach (RadioGroupItem oItem in items)
+                oItem.Owner = this;
+            m_oItems.AddRange(items);
+            OnChanged();
+        }
+
+        public void Clear()
+        {
+            m_oItems.Clear();
+            OnChanged();
+        }
+
+        public void BeginUpdate()
+        {
+            m_iUpdates++;
+        }
+
+        public void EndUpdate()
+        {
+            m_iUpdates--;
+            OnChanged();
+        }
+
+        internal void OnChanged()
+        {
+            if (m_iUpdates == 0)
+                m_oGroup.RebuildItems();
         }
     }
 }

@@ -80,6 +80,14 @@ namespace DevExpress.Utils
         SuperTip
     }
 
+    public enum GroupStyle
+    {
+        Default,
+        Light,
+        Card,
+        Title
+    }
+
     /// <summary>
     /// What a tooltip shows: its text, or its SuperTip's, for an object under the mouse.
     /// </summary>
