@@ -18,11 +18,13 @@ namespace Galtarix.Vrs.OcrProfile.Serialization
 		private List<OcrProfileBase> m_oProfiles = new List<OcrProfileBase>();
 
 		/// <summary>
-		/// The profile file, by default in the engine's licence folder under CommonApplicationData.
+		/// The profile file, by default in the VRS folder under CommonApplicationData (the engine's
+		/// licence folder), spelled as the console spells it: on Mono one folder may not stand
+		/// under two casings.
 		/// A host or test may point it elsewhere before loading.
 		/// </summary>
 		public static string ProfilesFilePath { get; set; } = Path.Combine(
-			Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "Galtarix", "Vrs", "OcrProfiles.xml");
+			Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "Galtarix", "VRS", "OcrProfiles.xml");
 
 		public IEnumerable<DocxOcrProfile> DocxOcrProfiles { get { return m_oProfiles.OfType<DocxOcrProfile>(); } }
 		public IEnumerable<PdfOcrProfile> PdfOcrProfiles { get { return m_oProfiles.OfType<PdfOcrProfile>(); } }
