@@ -14,7 +14,7 @@ namespace Galtarix.DBLookup
 
         public void Dispose()
         {
-            if (comObject != null)
+            if (comObject != null && Marshal.IsComObject(comObject))
             {
                 Marshal.ReleaseComObject(comObject);
             }

@@ -18,7 +18,7 @@ namespace Galtarix.DBLookup
         };
 
         #region Static
-        private const string cm_strInit = "<DECRYPTION-KEY>";
+        private const string cm_strInit = "p#obst%er9";
         private const int cm_nDecrypt = 0;
 
         private static readonly IDictionary<string, IDbLookup> sm_oConnectionPool =

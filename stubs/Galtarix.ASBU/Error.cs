@@ -16,6 +16,11 @@ namespace Galtarix.ASBU.Error
         }
 
         public int Error { get; private set; }
+
+        public DorvolinException(string strModule, Exception oInner) : base(oInner.Message, oInner)
+        {
+            Source = strModule;
+        }
     }
 
     /// <summary>
@@ -41,6 +46,11 @@ namespace Galtarix.ASBU.Error
         public static string ReplaceProductTokens(string strText)
         {
             return strText == null ? null : strText.Replace(cm_strProductToken, cm_strProductName);
+        }
+
+        public string GetString(int nId)
+        {
+            return ReplaceProductTokens(m_oResourceManager.GetString(nId.ToString()));
         }
     }
 }

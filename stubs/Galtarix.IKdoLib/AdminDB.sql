@@ -22,3 +22,6 @@ INSERT OR REPLACE INTO KdoQueryDef VALUES('qryBatchDef_FromID', 'BatchDef', 'SEL
 INSERT OR REPLACE INTO KdoQueryDef VALUES('qryReleaseSetup_002', 'ReleaseSetup', 'SELECT * FROM ReleaseSetup WHERE BatchDefID = @BatchDefID ORDER BY RelSetupID');
 INSERT OR REPLACE INTO KdoQueryDef VALUES('procGetReleaseSetupCustomProps', 'CustomProperty',
     'SELECT CustomProperty.* FROM CustomProperty INNER JOIN ReleaseSetup ON ReleaseSetup.RelSetupID = CustomProperty.RelSetupID WHERE ReleaseSetup.BatchDefID = @lBatchDefID ORDER BY CustomProperty.RelSetupID');
+-- The central sites of a distributed installation; the primary one answers remote database validation lookups.
+CREATE TABLE IF NOT EXISTS CentralSite(CentralSiteID INTEGER PRIMARY KEY, SiteURL TEXT, IsPrimary INTEGER DEFAULT 0);
+INSERT OR REPLACE INTO KdoQueryDef VALUES('procGetPrimaryCentralSite', 'CentralSite', 'SELECT SiteURL FROM CentralSite WHERE IsPrimary = 1');

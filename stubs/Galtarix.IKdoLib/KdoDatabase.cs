@@ -13,7 +13,8 @@ namespace Galtarix.IKdoLib
         kdoCmdSQLStatement,
         kdoCmdQueryDef,
         kdoCmdStoredProc,
-        SQL = kdoCmdSQLStatement
+        SQL = kdoCmdSQLStatement,
+        DorvolinCmdStoredProcedure = kdoCmdStoredProc
     }
 
     public enum ParameterType
@@ -119,6 +120,33 @@ namespace Galtarix.IKdoLib
             oCommand.CommandText = strSql;
             oCommand.Transaction = m_oTransaction;
             return oCommand;
+        }
+    }
+
+    /// <summary>
+    /// The Kdo database object that opens the installation's admin database (AdminDB.sqlite in the server
+    /// folder: GALTARIX_SERVER_PATH, else "Galtarix Capture/Server" in the home folder, as ASBU's AscentInfo
+    /// has it). Like the real one, it opens only after an activation password was set.
+    /// </summary>
+    public class KdoDatabaseClass : KdoDatabase
+    {
+        private string m_strActivatePassword;
+
+        public string ActivatePassword
+        {
+            set { m_strActivatePassword = value; }
+        }
+
+        public void Open()
+        {
+            if (m_strActivatePassword == null)
+            {
+                throw new COMException("The database has not been activated.");
+            }
+            string strServerPath = Environment.GetEnvironmentVariable("GALTARIX_SERVER_PATH") ??
+                Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.Personal), "Galtarix Capture", "Server");
+            Directory.CreateDirectory(strServerPath);
+            Open(Path.Combine(strServerPath, "AdminDB.sqlite"));
         }
     }
 }
