@@ -545,16 +545,16 @@ Friend Class DbValConnection
         Catch ex As COMException
             'errors totally ignored here
         Finally
-            If Not tables Is Nothing Then
+            If Not tables Is Nothing AndAlso Marshal.IsComObject(tables) Then
                 Runtime.InteropServices.Marshal.ReleaseComObject(tables)
             End If
-            If Not views Is Nothing Then
+            If Not views Is Nothing AndAlso Marshal.IsComObject(views) Then
                 Runtime.InteropServices.Marshal.ReleaseComObject(views)
             End If
             If bOpened Then
                 cnn.Close()
             End If
-            Runtime.InteropServices.Marshal.ReleaseComObject(cnn)
+            If Marshal.IsComObject(cnn) Then Runtime.InteropServices.Marshal.ReleaseComObject(cnn)
         End Try
     End Sub
 

@@ -265,6 +265,7 @@ Public Class DbValPluginRuntime
                ' Cancel leaves the fields unchanged and returns False, so the user stays on the
                ' field.
                Dim strErrorMsg As String = My.Resources.strUserCancel
+               m_oRuntimeData.ErrorMessage = strErrorMsg
                Return False
             End If
          Case modEnums.DorvolinDbValMultipleMatch.DorvolinDbValMultipleMatchRemainOnField

@@ -1303,7 +1303,7 @@ Friend Class DbvProp
         End If
     End Sub
 
-    Private Sub databaseTabPage_Validating(sender As Object, e As ComponentModel.CancelEventArgs) Handles databaseTabPage.Validating
+    Private Sub databaseTabPage_Validating(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles databaseTabPage.Validating
         If String.IsNullOrEmpty(txtConnection.Text) Then
             errorProvider.SetError(txtConnection, NoConnectionMessage)
             e.Cancel = True
@@ -1344,7 +1344,7 @@ Friend Class DbvProp
         m_oValidation = New DbValidation
     End Sub
 
-    Private Sub tableSettingsTabPage_Validating(sender As Object, e As ComponentModel.CancelEventArgs) Handles tableSettingsTabPage.Validating
+    Private Sub tableSettingsTabPage_Validating(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles tableSettingsTabPage.Validating
         If String.IsNullOrEmpty(cboIndexFields.Text) Then
             errorProvider.SetError(cboIndexFields, My.Resources.strSelectIndexField)
             e.Cancel = True

@@ -18,6 +18,6 @@ Module Help
    Private Sub Show(ByVal moduleName As String, ByVal contextId As Integer)
       Dim helper As Galtarix.KHelpFinder.KChmHlp = New Galtarix.KHelpFinder.KChmHlp()
       helper.ShowHelp(Path.Combine(Path.GetDirectoryName(Assembly.GetExecutingAssembly().Location), moduleName & ".chm"), contextId)
-      Marshal.FinalReleaseComObject(helper)
+      If Marshal.IsComObject(helper) Then Marshal.FinalReleaseComObject(helper)
    End Sub
 End Module
