@@ -1274,7 +1274,9 @@ Friend Class DbvProp
     End Sub
 
     Private Sub databaseColumnDataGridView_CellEnter(sender As Object, e As DataGridViewCellEventArgs) Handles databaseColumnDataGridView.CellEnter
-        If e.ColumnIndex <> 1 Then
+        ' Mono's grid also enters a cell when it is bound before the form has a window; nothing is
+        ' queued then.
+        If e.ColumnIndex <> 1 AndAlso IsHandleCreated Then
             ' The grid does not allow CurrentCell to be changed from inside CellEnter, because
             ' that is a reentrant call. The move is queued with BeginInvoke so it runs after the
             ' event finishes. Column 1 is the only editable column; column 0 holds the read-only
