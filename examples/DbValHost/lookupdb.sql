@@ -7,3 +7,7 @@ INSERT INTO customers VALUES
   (1002, 'Schmidt', 'Hamburg', 0, '2020-11-15'),
   (1003, 'Miller', 'Munich', 87.25, '2021-07-04'),
   (1004, 'Weber', NULL, NULL, NULL);
+-- A table outside the public schema, which a schema restriction (ACConfig DBValRestrictions) hides.
+DROP SCHEMA IF EXISTS archive CASCADE;
+CREATE SCHEMA archive;
+CREATE TABLE archive.customers2018(id integer PRIMARY KEY, name varchar(40));

@@ -1,7 +1,8 @@
 // Stand-in for the central site's ACI service, which can't be had here: answers the remote database validation
 // lookups that workstations send through ACINetworkClient (a form POST of CustomStorage and IndexValue) with the
 // database lookup library running as on a server (DBLookupMgr.Init(true)). A failed lookup is answered with
-// status 500 and its message. Run: ACIService.exe http://localhost:PORT/ACI/ (until Enter).
+// status 500 and its message. At start it enters its URL as the primary central site in the admin database,
+// where workstations look it up. Run: ACIService.exe http://localhost:PORT/ACI/ (until Enter).
 using System;
 using System.Collections.Specialized;
 using System.IO;
@@ -10,6 +11,7 @@ using System.Text;
 using System.Threading;
 using System.Web;
 using Galtarix.DBLookup;
+using Galtarix.IKdoLib;
 
 namespace ACIService
 {
@@ -34,6 +36,12 @@ namespace ACIService
             m_oListener.Prefixes.Add(strURL);
             m_oListener.Start();
             new Thread(Serve) { IsBackground = true }.Start();
+            KdoDatabaseClass oDatabase = new KdoDatabaseClass();
+            oDatabase.ActivatePassword = "";
+            oDatabase.Open();
+            KdoCommand oRegister = oDatabase.GetNewCommand("DELETE FROM CentralSite; INSERT INTO CentralSite(SiteURL, IsPrimary) VALUES(@URL, 1)", CommandType.kdoCmdSQLStatement);
+            oRegister.AddParameter("URL", strURL, 0, ParameterType.kdoParamInput);
+            oRegister.Execute(false);
         }
 
         private void Serve()
