@@ -31,7 +31,7 @@ namespace ACIService
 
         public CentralSite(string strURL)
         {
-            OdbcSchemaFix.OdbcSchema.Apply();
+            MonoFixes.OdbcSchema.Apply();
             m_oLookup.Init(true);
             m_oListener.Prefixes.Add(strURL);
             m_oListener.Start();

@@ -1,6 +1,6 @@
 // Stand-in for Microsoft's ADO COM library (ADODB), which can't be had here: a connection to an ODBC data source
 // ("DSN=...;uid=...;pwd=...") whose OpenSchema lists its tables or views, read through System.Data.Odbc's
-// GetSchema (so it needs stubs/OdbcSchemaFix under Mono), as a forward-only recordset.
+// GetSchema (so it needs stubs/MonoFixes under Mono), as a forward-only recordset.
 using System.Collections;
 using System.Data;
 using System.Data.Odbc;

@@ -11,7 +11,7 @@ using System.IO;
 using System.Reflection;
 using HarmonyLib;
 
-namespace OdbcSchemaFix
+namespace MonoFixes
 {
     public static class OdbcSchema
     {
@@ -28,7 +28,7 @@ namespace OdbcSchemaFix
                 }
                 MethodInfo oTarget = oSystemData.GetType("System.Data.Odbc.OdbcConnectionFactory")
                     .GetMethod("CreateMetaDataFactory", BindingFlags.Instance | BindingFlags.NonPublic);
-                new Harmony("OdbcSchemaFix").Patch(oTarget, new HarmonyMethod(typeof(OdbcSchema).GetMethod("CreateMetaDataFactory", BindingFlags.Static | BindingFlags.NonPublic)));
+                new Harmony("MonoFixes.OdbcSchema").Patch(oTarget, new HarmonyMethod(typeof(OdbcSchema).GetMethod("CreateMetaDataFactory", BindingFlags.Static | BindingFlags.NonPublic)));
                 sm_bApplied = true;
             }
         }
