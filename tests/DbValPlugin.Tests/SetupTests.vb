@@ -7,12 +7,9 @@ Imports Xunit
 ''' The plug-in's setup as the validation host runs it: the properties dialog, driven through its controls, and
 ''' publishing.
 ''' </summary>
+<Collection("Validation host")>
 Public Class SetupTests
    Private m_nApplied As Integer
-
-   Public Sub New()
-      TestHost.Start()
-   End Sub
 
    ''' <summary>
    ''' Shows the properties dialog for the setup data; the answerer drives it and whatever it opens.
@@ -186,5 +183,20 @@ Public Class SetupTests
       Assert.Contains("password authentication failed", oMessages(1))
       Assert.Equal({"A column of this database validation is no longer in the lookup table."}, fnPublish(Storage("CustomerId", "id").Replace("""city""", """town""")))
       Assert.Equal({"An index field of this database validation is not defined for the document class."}, fnPublish(Storage("CustomerId", "id").Replace("""City""", """Town""")))
+   End Sub
+
+   <Fact>
+   Public Sub TableSettingsAreKeptAcrossACredentialChange()
+      Dim oSetup As ValPluginSetupData = ShowProperties(New Answerer().On(AddressOf IsProperties,
+         Sub(f)
+            Find(Of TextBox)(f, "txtPassword").Text = "changed"
+            Find(Of TextBox)(f, "txtPassword").Text = "dbval"
+            Find(Of TabControl)(f, "tabDatabase").SelectedIndex = 1
+            Click(f, "cmdOK")
+         End Sub), Storage("City", "city"))
+
+      Dim oDocument As ValPluginRuntimeData = Nothing
+      RunDocument(oSetup.CustomStorageString, oDocument, "City=Hamburg")
+      Assert.Equal({"1002", "Schmidt"}, {oDocument.IndexFields("CustomerId").Value, oDocument.IndexFields("Name").Value})
    End Sub
 End Class

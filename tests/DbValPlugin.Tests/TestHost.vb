@@ -6,15 +6,15 @@ Imports Galtarix.ValPMgr
 <Assembly: Xunit.CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
-''' The validation host's part for the tests, as examples/DbValHost does it, against the lookup database that
-''' .ci/run creates (ODBC data source lookupdb, user dbval). The installation's folders are a temporary folder
-''' whose ACConfig.xml restricts table lists to the public schema, keeps mappings across credential changes and
-''' names an ACI service.
+''' The installation the test classes share, set up before the first test and removed after the last: its folders
+''' are a temporary folder whose ACConfig.xml restricts table lists to the public schema, keeps mappings across
+''' credential changes and names an ACI service.
 ''' </summary>
-Friend Module TestHost
-   Public ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "DbValPlugin.Tests." & Process.GetCurrentProcess().Id)
+<Xunit.CollectionDefinition("Validation host")>
+Public Class Installation
+   Implements Xunit.ICollectionFixture(Of Installation), IDisposable
 
-   Sub New()
+   Public Sub New()
       Directory.CreateDirectory(Folder)
       Environment.SetEnvironmentVariable("GALTARIX_SERVER_PATH", Folder)
       Environment.SetEnvironmentVariable("GALTARIX_LOCAL_PATH", Folder)
@@ -22,6 +22,18 @@ Friend Module TestHost
                         "<Services><ACIS><Service Key=""ACIS\ACI Service""/></ACIS></Services></ACConfig>")
       MonoFixes.OdbcSchema.Apply()
    End Sub
+
+   Public Sub Dispose() Implements IDisposable.Dispose
+      Directory.Delete(Folder, True)
+   End Sub
+End Class
+
+''' <summary>
+''' The validation host's part for the tests, as examples/DbValHost does it, against the lookup database that
+''' .ci/run creates (ODBC data source lookupdb, user dbval).
+''' </summary>
+Friend Module TestHost
+   Public ReadOnly Folder As String = Path.Combine(Path.GetTempPath(), "DbValPlugin.Tests." & Process.GetCurrentProcess().Id)
 
    ''' <summary>
    ''' A stored ODBC validation of table customers as the plug-in writes it (with a plain login, which it also
@@ -33,12 +45,6 @@ Friend Module TestHost
       Return Stamp(String.Format("<Validation InputIndexField=""{0}"" AutoFill=""1"" Trigger=""3"" {1} DbChecksum=""0""><Database Type=""2"" Connection=""lookupdb"" UserName=""dbval"" Password=""dbval"" {2}>" &
                                  "<Table Name=""customers"" Owner=""public""><Columns>{3}</Columns></Table></Database></Validation>", strInput, strAttributes, strDatabase, strColumns))
    End Function
-
-   ''' <summary>
-   ''' Called by each test class first, so that the installation is set up before the plug-in runs.
-   ''' </summary>
-   Public Sub Start()
-   End Sub
 
    Public Function Stamp(ByVal strXml As String) As String
       Return strXml.Replace("DbChecksum=""0""", "DbChecksum=""" & New DBLookupMgr().GenerateChecksum(strXml, "DbChecksum") & """")
@@ -87,13 +93,14 @@ End Module
 ''' <summary>
 ''' Answers the windows that a call of the plug-in opens, in order: while the call runs, each step waits for the
 ''' newest visible window to be one it handles, then acts on it (a step may open further windows, which later
-''' steps answer). The texts of the message boxes met are kept.
+''' steps answer). The texts of the message boxes met are kept. After a minute, windows are closed unanswered.
 ''' </summary>
 Friend Class Answerer
    Implements IDisposable
 
    Private ReadOnly m_oSteps As New List(Of KeyValuePair(Of Func(Of Form, Boolean), Action(Of Form)))
    Private WithEvents m_oTimer As New Timer With {.Interval = 100}
+   Private ReadOnly m_dtmGiveUp As Date = Date.Now.AddSeconds(60)
    Public ReadOnly Messages As New List(Of String)
 
    Public Function [On](ByVal fnHandles As Func(Of Form, Boolean), ByVal oAction As Action(Of Form)) As Answerer
@@ -117,6 +124,11 @@ Friend Class Answerer
 
    Private Sub m_oTimer_Tick(ByVal sender As Object, ByVal e As EventArgs) Handles m_oTimer.Tick
       Dim oForm As Form = Application.OpenForms.Cast(Of Form)().LastOrDefault(Function(f) f.Visible)
+      If oForm IsNot Nothing AndAlso Date.Now > m_dtmGiveUp Then
+         ' A window that no step answers: close it, so that the test fails instead of waiting.
+         oForm.Close()
+         Return
+      End If
       If oForm Is Nothing OrElse m_oSteps.Count = 0 OrElse Not m_oSteps(0).Key(oForm) Then Return
       Dim oAction As Action(Of Form) = m_oSteps(0).Value
       m_oSteps.RemoveAt(0)
