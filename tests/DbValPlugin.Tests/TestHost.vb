@@ -51,7 +51,8 @@ Friend Module TestHost
    End Function
 
    ''' <summary>
-   ''' One document with the given field values through the validation's runtime events (field post-process).
+   ''' One document with the given field values through the validation's runtime events (field post-process);
+   ''' a window that the test does not answer is closed after a while.
    ''' </summary>
    Public Function RunDocument(ByVal strStorage As String, ByRef oDocument As ValPluginRuntimeData, ParamArray arrFields() As String) As DorvolinValPluginRuntimeResult
       oDocument = New ValPluginRuntimeData(DbValHost.Program.IndexFields) With {.Name = "Customer lookup", .CustomStorageString = strStorage}
@@ -59,7 +60,9 @@ Friend Module TestHost
       For Each strField As String In arrFields
          oDocument.IndexFields(strField.Split("="c)(0)).Value = strField.Split("="c)(1)
       Next
-      Return DbValHost.Program.RunDocument(41, oDocument)
+      Using New Answerer()
+         Return DbValHost.Program.RunDocument(41, oDocument)
+      End Using
    End Function
 
    Public Function Find(Of T As Control)(ByVal oForm As Form, ByVal strName As String) As T
@@ -93,19 +96,23 @@ End Module
 ''' <summary>
 ''' Answers the windows that a call of the plug-in opens, in order: while the call runs, each step waits for the
 ''' newest visible window to be one it handles, then acts on it (a step may open further windows, which later
-''' steps answer). The texts of the message boxes met are kept. After a minute, windows are closed unanswered.
+''' steps answer). The texts of the message boxes met are kept. After half a minute,
+''' windows are closed unanswered.
 ''' </summary>
 Friend Class Answerer
    Implements IDisposable
 
    Private ReadOnly m_oSteps As New List(Of KeyValuePair(Of Func(Of Form, Boolean), Action(Of Form)))
    Private WithEvents m_oTimer As New Timer With {.Interval = 100}
-   Private ReadOnly m_dtmGiveUp As Date = Date.Now.AddSeconds(60)
+   Private ReadOnly m_dtmGiveUp As Date = Date.Now.AddSeconds(30)
    Public ReadOnly Messages As New List(Of String)
+
+   Public Sub New()
+      m_oTimer.Start()
+   End Sub
 
    Public Function [On](ByVal fnHandles As Func(Of Form, Boolean), ByVal oAction As Action(Of Form)) As Answerer
       m_oSteps.Add(New KeyValuePair(Of Func(Of Form, Boolean), Action(Of Form))(fnHandles, oAction))
-      m_oTimer.Start()
       Return Me
    End Function
 
