@@ -316,49 +316,6 @@ namespace GaltarixVRSAdministrationConsole.Tests
 	}
 
 	/// <summary>
-	/// Runs an action that shows modal windows and handles them from a timer: each message box is
-	/// answered and its caption and text kept; any other modal window is handed to a handler,
-	/// again while it stays open. The handler runs after the timer's tick, as Mono does not tick a
-	/// timer again while its tick runs.
-	/// </summary>
-	internal static class Dialogs
-	{
-		private static readonly FieldInfo sm_oMessageText = typeof(MessageBox).GetNestedType("MessageBoxForm", BindingFlags.NonPublic)
-			.GetField("msgbox_text", BindingFlags.NonPublic | BindingFlags.Instance);
-
-		public static List<string> Run(Action oAction, DialogResult eAnswer, Action<Form> oHandler = null)
-		{
-			List<string> oMessages = new List<string>();
-			HashSet<Form> oHandling = new HashSet<Form>();
-			using (Timer oTimer = new Timer { Interval = 50 })
-			{
-				oTimer.Tick += (sender, e) =>
-				{
-					Form oDialog = Application.OpenForms.Cast<Form>().LastOrDefault(oForm => oForm.Modal && oForm.Visible);
-					if (oDialog == null || !oHandling.Add(oDialog))
-						return;
-					if (oDialog.GetType() == sm_oMessageText.DeclaringType)
-					{
-						oMessages.Add(oDialog.Text + ": " + sm_oMessageText.GetValue(oDialog));
-						oDialog.DialogResult = eAnswer;
-					}
-					else
-					{
-						oDialog.BeginInvoke((Action)(() =>
-						{
-							oHandler(oDialog);
-							oHandling.Remove(oDialog);
-						}));
-					}
-				};
-				oTimer.Start();
-				oAction();
-			}
-			return oMessages;
-		}
-	}
-
-	/// <summary>
 	/// Keeps files and folders of the machine for a test and puts them back after it: a file's
 	/// content is kept as it is, a folder is moved aside so the test starts without it.
 	/// </summary>

@@ -9,6 +9,7 @@ using System.Xml.Serialization;
 using Microsoft.Win32;
 using Galtarix.AC_ASBU;
 using Galtarix.AscentCapture.ScanSource;
+using GaltarixVRSAdministrationConsole.Tests;
 using Xunit;
 
 namespace ScanHost.Tests
@@ -373,44 +374,6 @@ namespace ScanHost.Tests
 				else
 					oKey.SetValue(strName, oValue);
 			}
-		}
-	}
-
-	/// <summary>
-	/// Runs an action that opens modal windows: a message box is answered and its caption and text kept;
-	/// any other modal window is handed to a handler once. The handler runs after the timer's tick, as Mono
-	/// does not tick a timer again while its tick runs.
-	/// </summary>
-	internal static class Dialogs
-	{
-		private static readonly FieldInfo sm_oMessageText = typeof(MessageBox).GetNestedType("MessageBoxForm", BindingFlags.NonPublic)
-			.GetField("msgbox_text", BindingFlags.NonPublic | BindingFlags.Instance);
-
-		public static List<string> Run(Action oAction, DialogResult eAnswer, Action<Form> oHandler = null)
-		{
-			List<string> oMessages = new List<string>();
-			HashSet<Form> oHandled = new HashSet<Form>();
-			using (System.Windows.Forms.Timer oTimer = new System.Windows.Forms.Timer { Interval = 50 })
-			{
-				oTimer.Tick += (sender, e) =>
-				{
-					Form oDialog = Application.OpenForms.Cast<Form>().LastOrDefault(oForm => oForm.Modal && oForm.Visible);
-					if (oDialog == null || !oHandled.Add(oDialog))
-						return;
-					if (oDialog.GetType() == sm_oMessageText.DeclaringType)
-					{
-						oMessages.Add(oDialog.Text + ": " + sm_oMessageText.GetValue(oDialog));
-						oDialog.DialogResult = eAnswer;
-					}
-					else
-					{
-						oDialog.BeginInvoke((Action)(() => oHandler(oDialog)));
-					}
-				};
-				oTimer.Start();
-				oAction();
-			}
-			return oMessages;
 		}
 	}
 }
