@@ -7,6 +7,7 @@ using System.Runtime.Remoting.Channels;
 using System.Runtime.Remoting.Channels.Http;
 using System.ServiceModel;
 using Galtarix.SAL.Server;
+using LicenseServerHost;
 
 [assembly: Xunit.CollectionBehavior(DisableTestParallelization = true)]
 
@@ -14,7 +15,8 @@ namespace LicenseServer.Tests
 {
     /// <summary>
     /// The licence server started in-process with the options SAService.OnStart builds from its
-    /// registry key (ports from this test assembly's range). The Remoting channel is registered
+    /// registry key (ports from this test assembly's range), with the usage report's configuration
+    /// file and table laid out as the example host lays them out. The Remoting channel is registered
     /// beforehand, bound to 127.0.0.1 (which its clients then name), and SALicSvr uses it. Endpoint addresses are hidden names in
     /// the code, so they are read from the running server.
     /// </summary>
@@ -26,6 +28,7 @@ namespace LicenseServer.Tests
         static RunningServer()
         {
             ChannelServices.RegisterChannel(new HttpChannel(new Hashtable { ["port"] = LegacyPort, ["bindTo"] = "127.0.0.1" }, null, null), false);
+            UsageReportSetup.Prepare();
         }
 
         internal readonly SALicSvr Server = new SALicSvr();

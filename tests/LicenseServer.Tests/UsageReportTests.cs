@@ -1,8 +1,8 @@
 using System;
-using System.Configuration;
 using System.Data.Common;
-using System.IO;
+using System.Globalization;
 using System.Reflection;
+using LicenseServerHost;
 using ValnoRex;
 using ValnoRex.DataReport;
 using Xunit;
@@ -10,14 +10,11 @@ using Xunit;
 namespace LicenseServer.Tests
 {
     /// <summary>
-    /// The usage report, writing into the PostgreSQL database that its shipped KSALConnection.config names.
+    /// The usage report, writing into the PostgreSQL database that its configuration file names (laid
+    /// out, with the report's table, by the example host's code).
     /// </summary>
     public class UsageReportTests
     {
-        private static readonly ConnectionStringSettings sm_oReportDatabase = ConfigurationManager.OpenMappedExeConfiguration(
-            new ExeConfigurationFileMap { ExeConfigFilename = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "KSALConnection.config") },
-            ConfigurationUserLevel.None).ConnectionStrings.ConnectionStrings["ReportDatabase"];
-
         private static VolumeUsage Usage(string strSerial) => new VolumeUsage
         {
             ReportDatetime = new DateTime(2024, 5, 1, 12, 0, 0),
@@ -47,23 +44,24 @@ namespace LicenseServer.Tests
         {
             string strSerial = "TEST-" + Guid.NewGuid().ToString("N").Substring(0, 12);
             VolumeUsage usage = Usage(strSerial);
+            UsageReportSetup.Prepare();
 
-            new UsageReportWriter(sm_oReportDatabase.ConnectionString, sm_oReportDatabase.ProviderName).WriteReportData("Logging", new[] { usage });
+            new UsageReportWriter(UsageReportSetup.ConnectionString, UsageReportSetup.ProviderName).WriteReportData("Test", new[] { usage });
 
-            using (DbConnection connection = DbProviderFactories.GetFactory(sm_oReportDatabase.ProviderName).CreateConnection())
+            using (DbConnection connection = UsageReportSetup.Open())
             {
-                connection.ConnectionString = sm_oReportDatabase.ConnectionString;
-                connection.Open();
                 DbCommand command = connection.CreateCommand();
-                command.CommandText = "SELECT Event, Usage, CurrentVolume, CheckSum FROM Usages WHERE SerialNumber = @serial";
+                command.CommandText = $"SELECT * FROM {UsageReportSetup.Table} WHERE {UsageReportSetup.Columns[1]} = @serial";
                 command.Parameters.AddWithValue("@serial", strSerial);
                 using (DbDataReader reader = command.ExecuteReader())
                 {
                     Assert.True(reader.Read());
-                    Assert.Equal(("Logging", 30L, 150L, usage.CalculateChecksum()), (reader.GetString(0), reader.GetInt64(1), reader.GetInt64(2), reader.GetInt64(3)));
+                    object[] aoRow = new object[reader.FieldCount];
+                    reader.GetValues(aoRow);
+                    Assert.Equal(new object[] { usage.ReportDatetime.ToString(CultureInfo.InvariantCulture), strSerial, "pc1", "127.0.0.1", 7, "Pages", 30L, 150L, "Test", usage.LogInterval, usage.CalculateChecksum() }, aoRow);
                     Assert.False(reader.Read());
                 }
-                command.CommandText = "DELETE FROM Usages WHERE SerialNumber = @serial";
+                command.CommandText = $"DELETE FROM {UsageReportSetup.Table} WHERE {UsageReportSetup.Columns[1]} = @serial";
                 command.ExecuteNonQuery();
             }
         }
