@@ -76,6 +76,10 @@ namespace LicenseServer.Tests
                 Assert.Null(info);
                 Assert.Equal(LicNotFound, retEx.Error);
 
+                client.ExecuteWithException(lKey, oBootGuid, (int)LicOperationEnum.LIC_OPERATION_GET_USED_LICENSE_MACHINES, null, ref oReturn, ref oRefArgs, ref retEx);
+                Assert.Null(retEx);
+                Assert.Empty(oRefArgs);
+
                 long lNewKey = -1;
                 FaultException<SALicSrvExceptionWcf> fault = Assert.Throws<FaultException<SALicSrvExceptionWcf>>(() =>
                     client.Execute2(Host("station2"), "capture", ref lNewKey, ref oBootGuid, DateTime.Now, LicOperationEnum.LIC_OPERATION_REQUEST_FEATURE_LICENSE, false, new object[] { 5 }, ref oRefArgs));

@@ -592,7 +592,7 @@ namespace Galtarix.SAL.Server
             // cast throws if oReturn holds anything other than a string[].
             if (licOperation == LicOperationEnum.LIC_OPERATION_GET_USED_LICENSE_MACHINES || eOperation == 850)
             {
-                oRefArgArray = (string[])oReturn;
+                oRefArgArray = ((string[])oReturn)?.Cast<object>().ToArray();
                 oReturn = null;
             }
 
