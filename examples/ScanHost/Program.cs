@@ -23,6 +23,8 @@ namespace ScanHost
                 return 1;
             }
             SeedVRSRegistry();
+            // The server folder as an installation lays it out.
+            Directory.CreateDirectory(Path.Combine(AscentInfo.ServerPath, "SharedScannerProfiles"));
             IScanSource oSource = Open(args[0]);
             try
             {

@@ -205,6 +205,25 @@ namespace ScanHost.Tests
 		}
 
 		[Fact]
+		public void ReceiveAtSiteThatSharesNoProfilesEndsWithItsResult()
+		{
+			// The site's configuration turns sharing off; the scan source reads it once a process.
+			Directory.CreateDirectory(Path.Combine(sm_strRoot, "Server"));
+			File.WriteAllText(Path.Combine(sm_strRoot, "Server", "ACConfig.xml"), "<ACConfig><ACIServer DisableSharingProfiles=\"1\"/></ACConfig>");
+			FieldInfo oSetting = typeof(ScanSource).GetField("sm_nDisableSharingProfiles", BindingFlags.NonPublic | BindingFlags.Static);
+			oSetting.SetValue(null, -1);
+			try
+			{
+				Assert.Equal(0, Program.Main(new[] { "Receive", "receive", Upload("Remote", "first", DateTime.UtcNow) }));
+				Assert.False(Directory.Exists(Path.Combine(sm_strShared, "Remote")));
+			}
+			finally
+			{
+				oSetting.SetValue(null, -1);
+			}
+		}
+
+		[Fact]
 		public void VRSActiveProfileIsKeptInStep()
 		{
 			// Through VRSInfo (the example's VRS folder): the profile's folder and name become VRS's.
