@@ -1,6 +1,6 @@
 // Stand-in for the capture product's data-objects library: locks on design objects. A lock is a lock file
-// under <server folder>/Locks held open without sharing; seizing an object that another holder has throws.
-// Mono checks file sharing within one process only, so the locks hold between sessions of one process.
+// under <server folder>/Locks, created exclusively and deleted on release, so it holds between processes and
+// stations; seizing an object that another holder has throws.
 using System;
 using System.IO;
 using Galtarix.ASBU.Configuration;
@@ -31,7 +31,7 @@ namespace Galtarix.CaptureDataObjects
             m_strFile = Path.Combine(strFolder, m_strKind + strName + ".lock");
             try
             {
-                m_oLock = new FileStream(m_strFile, FileMode.OpenOrCreate, FileAccess.ReadWrite, FileShare.None);
+                m_oLock = new FileStream(m_strFile, FileMode.CreateNew, FileAccess.ReadWrite, FileShare.None);
             }
             catch (IOException e)
             {

@@ -265,6 +265,36 @@ namespace CaptureAdministration.Tests
         }
 
         [Fact]
+        public void BatchClassLockedByAnotherStationIsNotExported()
+        {
+            using (Site oSite = new Site())
+            {
+                AdminHost.Program.OpenSession(true);
+                // Another station's process holds batch class 1: its lock file stands in the shared server folder.
+                string strLock = Path.Combine(AscentInfo.ServerPath, "Locks", "BatchClass1.lock");
+                Directory.CreateDirectory(Path.GetDirectoryName(strLock));
+                File.WriteAllText(strLock, "");
+                string strCab = oSite.File("Locked.cab");
+                Ui oUi = new Ui()
+                    .On<BatchExportDialog>(oForm =>
+                    {
+                        oForm.Get<TextBox>("txtSaveAs").Text = strCab;
+                        oForm.Press("buttonAddAll");
+                        oForm.Press("buttonExport");
+                    })
+                    .OnBox();
+                using (oUi)
+                {
+                    AdminHost.Program.Main(new[] { "export" });
+                }
+
+                Assert.Contains("already locked", oUi.Boxes.Single());
+                Assert.False(File.Exists(strCab));
+                Assert.True(File.Exists(strLock));
+            }
+        }
+
+        [Fact]
         public void HelpShowsTheTopicOfTheShownTab()
         {
             using (new Site())
