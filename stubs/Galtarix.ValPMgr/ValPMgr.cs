@@ -1,8 +1,8 @@
 // Stand-in for the validation plug-in manager (ValPMgr), the host that loads validation plug-ins, which can't be
 // had here: the plug-in interfaces, their events and results, and the setup and runtime data objects, held in
 // memory. The host (here examples/DbValHost) fills them, calls the plug-in, and reads them back. Creating host
-// data applies the work-arounds for Mono's ODBC GetSchema and modal dialog buttons (stubs/MonoFixes), which the
-// plug-ins need.
+// data applies the work-arounds for Mono's ODBC GetSchema, modal dialog buttons and focus-change validation
+// (stubs/MonoFixes), which the plug-ins need.
 using System;
 using System.Collections;
 using System.Collections.Generic;
@@ -137,6 +137,7 @@ namespace Galtarix.ValPMgr
         {
             MonoFixes.OdbcSchema.Apply();
             MonoFixes.ModalButtons.Apply();
+            MonoFixes.FocusValidation.Apply();
         }
 
         public string Name { get; set; }

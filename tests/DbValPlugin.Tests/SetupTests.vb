@@ -93,6 +93,35 @@ Public Class SetupTests
       Assert.Equal(0, m_nApplied)
    End Sub
 
+   ''' <summary>
+   ''' A click of the mouse in the middle of the rectangle, by the window messages that Mono's X11 driver sends the
+   ''' control (the control takes the focus before it takes the click).
+   ''' </summary>
+   Private Shared Sub MouseClick(ByVal oControl As Control, ByVal oRectangle As Drawing.Rectangle)
+      Dim oPoint As New IntPtr((oRectangle.Top + oRectangle.Height \ 2) << 16 Or (oRectangle.Left + oRectangle.Width \ 2))
+      Dim oWndProc As Reflection.MethodInfo = GetType(Control).GetMethod("WndProc", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic)
+      oWndProc.Invoke(oControl, {Message.Create(oControl.Handle, &H201, New IntPtr(1), oPoint)})
+      oWndProc.Invoke(oControl, {Message.Create(oControl.Handle, &H202, IntPtr.Zero, oPoint)})
+   End Sub
+
+   <Fact>
+   Public Sub MouseClicksOnTheNextTabAndOnApplyShowAWrongLogin()
+      Dim oAnswerer As New Answerer()
+      ShowProperties(oAnswerer.On(AddressOf IsProperties,
+         Sub(f)
+            Find(Of ComboBox)(f, "cboDatabaseTypes").SelectedIndex = 1
+            Find(Of TextBox)(f, "txtConnection").Text = "lookupdb"
+            Find(Of TextBox)(f, "txtUserName").Text = "dbval"
+            Find(Of TextBox)(f, "txtPassword").Text = "wrong"
+            Find(Of TextBox)(f, "txtPassword").Select()
+            MouseClick(Find(Of TabControl)(f, "tabDatabase"), Find(Of TabControl)(f, "tabDatabase").GetTabRect(1))
+         End Sub).OnMessage(DialogResult.OK) _
+         .On(AddressOf IsProperties, Sub(f) MouseClick(Find(Of Button)(f, "cmdApply"), Find(Of Button)(f, "cmdApply").ClientRectangle)).OnMessage(DialogResult.OK) _
+         .On(AddressOf IsProperties, Sub(f) Click(f, "cmdCancel")).OnMessage(DialogResult.No))
+
+      Assert.Equal(2, oAnswerer.Messages.Where(Function(s) s.Contains("password authentication failed")).Count())
+   End Sub
+
    <Fact>
    Public Sub TableSettingsPageRefusesAMissingFieldAndAFieldMappedTwice()
       Dim oAnswerer As New Answerer()
