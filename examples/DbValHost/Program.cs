@@ -59,7 +59,15 @@ namespace DbValHost
                         oDocument.IndexFields[strArg.Substring(0, strArg.IndexOf('='))].Value = strArg.Substring(strArg.IndexOf('=') + 1);
                     }
                     oDocument.Caller = args.Contains("-verification") ? DorvolinValPluginRuntimeCaller.DorvolinVpRuntimeCallerVerification : DorvolinValPluginRuntimeCaller.DorvolinVpRuntimeCallerValidation;
-                    DorvolinValPluginRuntimeResult eResult = RunDocument((int) oValidation.Attribute("Events"), oDocument);
+                    DorvolinValPluginRuntimeResult eResult;
+                    try
+                    {
+                        eResult = RunDocument((int) oValidation.Attribute("Events"), oDocument);
+                    }
+                    catch (Exception e)
+                    {
+                        return Failed(e);
+                    }
                     foreach (string strField in IndexFields)
                     {
                         Console.WriteLine("{0} = {1}", strField, oDocument.IndexFields[strField].Value);
@@ -71,13 +79,29 @@ namespace DbValHost
                     IValPluginRuntime oRuntime = new DbValPluginRuntime();
                     oRuntime.RuntimeEvent(DorvolinValPluginRuntimeEvent.DorvolinVpRuntimeLoadValidation, oScriptData);
                     oScriptData.IndexFields[oScriptData.IndexFieldName].Value = args[2];
-                    Console.WriteLine(oRuntime.RuntimeScriptEvent(oScriptData, string.Format("<Q><CommandText ParameterDataType=\"{0}\">{1}</CommandText></Q>",
-                        args.Length > 4 ? args[4] : "System.String", SecurityElement.Escape(args[3]))));
+                    try
+                    {
+                        Console.WriteLine(oRuntime.RuntimeScriptEvent(oScriptData, string.Format("<Q><CommandText ParameterDataType=\"{0}\">{1}</CommandText></Q>",
+                            args.Length > 4 ? args[4] : "System.String", SecurityElement.Escape(args[3]))));
+                    }
+                    catch (Exception e)
+                    {
+                        return Failed(e);
+                    }
                     oRuntime.RuntimeEvent(DorvolinValPluginRuntimeEvent.DorvolinVpRuntimeUnloadValidation, oScriptData);
                     return 0;
             }
             Console.WriteLine("Unknown command " + args[0]);
             return 1;
+        }
+
+        /// <summary>
+        /// The host's part when the plug-in throws: it reports the exception and ends the document or script with it.
+        /// </summary>
+        private static int Failed(Exception e)
+        {
+            Console.WriteLine("{0}: {1}", e.GetType().FullName, e.Message);
+            return 3;
         }
 
         public static ValPluginSetupData SetupData(XElement oValidation)
