@@ -104,6 +104,7 @@ namespace Galtarix.VRS.Administration.Console
 
 			m_oPreferences = new UserControlVrsPreferences();
 			m_oPreferences.LoadSettings();
+			m_oPreferences.updateNow = DownloadSharedProfiles;
 			AddPanel(AdminConsolePanel.PreferencesPanel, HelpID.PreferencesTab, m_oPreferences, () =>
 			{
 				LicenseState oState = m_oLicensing.CurrentLicenseState;
@@ -155,14 +156,23 @@ namespace Galtarix.VRS.Administration.Console
 			{
 				if (MsgBox.AskQuestion(this, oToolsResources.GetString("Warning_DownloadSharedProfiles"), strCaption, MessageBoxDefaultButton.Button2) == DialogResult.Yes)
 				{
-					InitializeProfileManager();
-					m_oProfileManager.DownloadProfiles();
-					InitializeProfileManager();
+					DownloadSharedProfiles();
 				}
 			});
 			MainMenuStrip = new MenuStrip();
 			MainMenuStrip.Items.Add(oDownload);
 			Controls.Add(MainMenuStrip);
+		}
+
+		/// <summary>
+		/// The shared profiles of the default scanner replace the local ones and are listed: the
+		/// Download menu's steps, and the Preferences panel's Update Now.
+		/// </summary>
+		private void DownloadSharedProfiles()
+		{
+			InitializeProfileManager();
+			m_oProfileManager.DownloadProfiles();
+			InitializeProfileManager();
 		}
 
 		private void AddPanel(AdminConsolePanel ePanel, HelpID eHelpID, Control oControl, Action oBeforeShow = null, Action oLeave = null)

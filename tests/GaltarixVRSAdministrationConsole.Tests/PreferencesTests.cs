@@ -107,16 +107,6 @@ namespace GaltarixVRSAdministrationConsole.Tests
 		}
 
 		[Fact]
-		public void UpdateNowNeedsTheHostsUpdate()
-		{
-			using (AdminConsoleForm oForm = StartConsole())
-			{
-				SimpleButton oUpdate = Find<SimpleButton>(ShowPreferences(oForm), "simpleButtonUpdate");
-				Assert.Equal(new[] { Text("Caption_VrsPreferences") + ": " + Text("Error_UpdateEventNotSet") }, WithDialogs(oUpdate.PerformClick));
-			}
-		}
-
-		[Fact]
 		public void AnOemInstallationOffersTheDemoModeWhichUnlocksMulticore()
 		{
 			using (Form oHost = new Form())

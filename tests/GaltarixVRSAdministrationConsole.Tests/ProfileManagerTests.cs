@@ -296,6 +296,23 @@ namespace GaltarixVRSAdministrationConsole.Tests
 		}
 
 		[Fact]
+		public void UpdateNowOnThePreferencesPanelDownloadsTheSharedProfiles()
+		{
+			StartRepository();
+			Directory.CreateDirectory(Published());
+			File.WriteAllText(Published("Sales.cps"), "16867334/0/0=18|shared");
+			using (AdminConsoleForm oForm = StartConsole())
+			{
+				Select(oForm, "Preferences");
+				Assert.Equal(new[] { "Download Profiles: The shared profiles were downloaded from the VRS repository." },
+					Dialogs.Run(Find<SimpleButton>(Shown(oForm), "simpleButtonUpdate").PerformClick, DialogResult.OK));
+
+				Select(oForm, "Profiles");
+				Assert.Equal(new[] { "Default settings", "Sales <S>" }, List(oForm).Items.Cast<string>());
+			}
+		}
+
+		[Fact]
 		public void WithTheServiceDownPublishAndDownloadShowTheError()
 		{
 			AddProfile("Sales", "s");
