@@ -1,9 +1,12 @@
 // Stand-in for the licensing client library (ValnoRex KLC), which cannot be had here. The SAL
-// licence server it talks to is not to be had either: every ping is answered as by an unreachable
-// server, so nothing is learnt from it and no licence is granted.
+// licence server it talks to is the project's own (022): a ping reaches it over .NET Remoting at
+// the configured name, on the server's default port and under its own URI. Nothing else is asked
+// of it, so nothing is learnt from it and no licence is granted.
 using System;
 using System.Security.Cryptography;
 using System.Text;
+using Galtarix.SAL.Inf;
+using Galtarix.SAL.Server;
 using Microsoft.Win32;
 
 namespace Galtarix.ValnoRex.KLC
@@ -39,7 +42,7 @@ namespace Galtarix.ValnoRex.KLC
             }
         }
 
-        // What the server reports of its own licence; none answers, so nothing is known.
+        // What the server reports of its own licence; it is not asked, so nothing is known.
         public string SALicServerSerialNumber { get { return string.Empty; } }
 
         public string SALicServerProductCode { get { return string.Empty; } }
@@ -67,13 +70,20 @@ namespace Galtarix.ValnoRex.KLC
         }
 
         /// <summary>
-        /// Throws, as for a server that does not answer.
+        /// Pings the configured server; throws when none is configured or it does not answer.
         /// </summary>
         public void PingSalLicenseServer()
         {
             if (string.IsNullOrEmpty(SALicServerName))
                 throw new InvalidOperationException("No license server is configured.");
-            throw new TimeoutException(string.Format("The license server {0} did not answer.", SALicServerName));
+            try
+            {
+                ((ILicInterface)Activator.GetObject(typeof(ILicInterface), string.Format("http://{0}:{1}/{2}", SALicServerName, SALicSvr.DEFAULT_PORT, SALicSvr.REMOTING_URI))).Ping();
+            }
+            catch (Exception ex)
+            {
+                throw new TimeoutException(string.Format("The license server {0} did not answer.", SALicServerName), ex);
+            }
         }
     }
 }

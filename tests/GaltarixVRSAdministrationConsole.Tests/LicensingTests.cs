@@ -1,9 +1,13 @@
 using System;
+using System.Collections;
 using System.Collections.Generic;
 using System.IO;
 using System.Linq;
+using System.Runtime.Remoting.Channels;
+using System.Runtime.Remoting.Channels.Http;
 using System.Windows.Forms;
 using DevExpress.XtraEditors;
+using Galtarix.SAL.Server;
 using Galtarix.ValnoRex.KLC;
 using Galtarix.VRS.Administration.Console;
 using Galtarix.VRS.Administration.Console.Licensing;
@@ -168,6 +172,45 @@ namespace GaltarixVRSAdministrationConsole.Tests
 
 				Assert.Equal(InstallationType.Standalone, Commons.GetInstallationType());
 				Assert.Equal(InstallationType.Standalone, oPanel.InstallType);
+			}
+		}
+
+		[Fact]
+		public void JoinServerJoinsARunningLicenceServerWhoseClientPingsItAgain()
+		{
+			HttpChannel oChannel = new HttpChannel(new Hashtable { ["port"] = SALicSvr.DEFAULT_PORT, ["bindTo"] = "127.0.0.1" }, null, null);
+			ChannelServices.RegisterChannel(oChannel, false);
+			SALicSvr oServer = new SALicSvr();
+			oServer.Init(new SALicSvrOptions());
+			oServer.Start();
+			try
+			{
+				using (AdminConsoleForm oForm = StartConsole())
+				{
+					UserControlLicensing oPanel = ShowLicensing(oForm);
+					Action<Form> oJoin = oDialog =>
+					{
+						Find<TextEdit>(oDialog, "textServerName").Text = "127.0.0.1";
+						Find<SimpleButton>(oDialog, "simpleButtonJoin").PerformClick();
+					};
+					string strServerName = null;
+					Action<Form> oReopened = oDialog =>
+					{
+						strServerName = Find<TextEdit>(oDialog, "textServerName").Text;
+						Find<SimpleButton>(oDialog, "simpleButtonCancel").PerformClick();
+					};
+					Assert.Equal(new[] { "Join License Server" }, WithDialogs(Find<SimpleButton>(oPanel, "simpleButtonServer").PerformClick, oJoin));
+					Assert.Equal(InstallationType.Client, oPanel.InstallType);
+					Assert.Equal("127.0.0.1", Commons.GetConfigParamString(Commons.VirtualRescanCategory, "SharedElementServer"));
+					Assert.Equal(new[] { "Join License Server" }, WithDialogs(Find<SimpleButton>(oPanel, "simpleButtonServer").PerformClick, oReopened));
+					Assert.Equal("127.0.0.1", strServerName);
+					Assert.Equal(TheLicenseState.NoLicense, oPanel.CurrentLicenseState.TheLicenseState);
+				}
+			}
+			finally
+			{
+				oServer.Stop();
+				ChannelServices.UnregisterChannel(oChannel);
 			}
 		}
 
