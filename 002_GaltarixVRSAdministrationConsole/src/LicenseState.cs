@@ -438,9 +438,9 @@ namespace Galtarix.VRS.Administration.Console.Licensing
 			ICondorAll cInterface = null;
             try
 			{
-				// GetActiveObject only finds an object that is already registered as running. Any
-				// failure, including when it is not running, yields null so callers fall back.
-				cInterface = (ICondorAll)Marshal.GetActiveObject("CentralUI.CentralUI.1");
+				// The running COM object "CentralUI.CentralUI.1"; there is no COM here, so its managed
+				// stand-in is created. Any failure yields null so callers fall back.
+				cInterface = new CentralUIClass();
 			}
 
 			catch

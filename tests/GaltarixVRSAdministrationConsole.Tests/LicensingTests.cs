@@ -243,11 +243,22 @@ namespace GaltarixVRSAdministrationConsole.Tests
 		}
 
 		[Fact]
-		public void TheNativeSecurityManagerFindsNoLicenceForTheAboutData()
+		public void AnOemNameAloneLicensesNothing()
+		{
+			KAdminServices.SetOEMName("Canon");
+			using (AdminConsoleForm oForm = StartConsole())
+			{
+				Assert.Equal(Text("Enum_InstallationType_Standalone"), Find<LabelControl>(Shown(oForm), "labelStateValue").Text);
+				Assert.Equal(TheLicenseState.NoLicense, ShowLicensing(oForm).CurrentLicenseState.TheLicenseState);
+			}
+		}
+
+		[Fact]
+		public void TheCaptureSettingsFindNoLicenceForTheAboutData()
 		{
 			string[] aData;
 			new UserControlLicensing(out aData).Dispose();
-			Assert.Equal(new[] { Text("Enum_LicenseLevel_NoLicense"), Text("Enum_InstallationType_Standalone"), Commons.GetVersionInfo(null), string.Empty, string.Empty, string.Empty, string.Empty, string.Empty }, aData);
+			Assert.Equal(new[] { Text("Enum_LicenseLevel_none"), Text("Enum_InstallationType_Standalone"), Commons.GetVersionInfo(null), string.Empty, string.Empty, string.Empty, string.Empty, string.Empty }, aData);
 		}
 
 		[Fact]
