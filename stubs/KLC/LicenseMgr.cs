@@ -1,6 +1,7 @@
 // Stand-in for the licensing client library (ValnoRex KLC), which cannot be had here. The SAL
 // licence server it talks to is the project's own (022): a ping reaches it over .NET Remoting at
-// the configured name, on the server's default port and under its own URI. Nothing else is asked
+// the configured name, on the server's default port and under its own URI (a hidden name, decoded
+// as SALicSvr decodes it). Nothing else is asked
 // of it, so nothing is learnt from it and no licence is granted.
 using System;
 using System.Security.Cryptography;
@@ -78,7 +79,7 @@ namespace Galtarix.ValnoRex.KLC
                 throw new InvalidOperationException("No license server is configured.");
             try
             {
-                ((ILicInterface)Activator.GetObject(typeof(ILicInterface), string.Format("http://{0}:{1}/{2}", SALicServerName, SALicSvr.DEFAULT_PORT, SALicSvr.REMOTING_URI))).Ping();
+                ((ILicInterface)Activator.GetObject(typeof(ILicInterface), string.Format("http://{0}:{1}/{2}", SALicServerName, SALicSvr.DEFAULT_PORT, global::ValnoRex.StringDecoder.Decode("ᒵᓒᓌᒲᓗᓝᓎᓛᓏᓊᓌᓎ")))).Ping();
             }
             catch (Exception ex)
             {

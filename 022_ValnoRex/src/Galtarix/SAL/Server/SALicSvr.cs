@@ -118,7 +118,7 @@ namespace Galtarix.SAL.Server
             ChannelServices.RegisterChannel(this.m_oChannel, false);
             this.m_bWeRegisteredChannel = true;
          }
-         this.m_objRef = RemotingServices.Marshal(this.m_oLicInterface, REMOTING_URI);
+         this.m_objRef = RemotingServices.Marshal(this.m_oLicInterface, StringDecoder.Decode("ᒵᓒᓌᒲᓗᓝᓎᓛᓏᓊᓌᓎ"));
       }
 
       private void StartServices()
@@ -234,9 +234,6 @@ namespace Galtarix.SAL.Server
       public const int WCF_DEFAULT_PORT = 3581;
 
       public const int WCF_HTTPS_DEFAULT_PORT = 3582;
-
-      // The Remoting URI the server is published under, which its clients name (hidden).
-      internal static readonly string REMOTING_URI = StringDecoder.Decode("ᒵᓒᓌᒲᓗᓝᓎᓛᓏᓊᓌᓎ");
 
       private bool m_bInitialized;
 
