@@ -138,7 +138,7 @@ namespace CaptureAdministration.Tests
 
                 Assert.True(oUi.Done);
                 Assert.Equal(strNames, string.Join(",", oSite.Values("SELECT Name AS V FROM BatchDef ORDER BY Name")));
-                Assert.Equal(strImageDir, oSite.Values("SELECT ImageDir AS V FROM BatchDef WHERE Name = '" + strChecked + "'").Single());
+                Assert.Equal(strImageDir, oSite.Values("SELECT ImageDir AS V FROM BatchDef WHERE Name = @p0", strChecked).Single());
                 Assert.Equal(new[] { "keeper" }, oSite.Users());
                 Assert.DoesNotContain(typeof(DataSubstitutionForm), oUi.Seen);
             }

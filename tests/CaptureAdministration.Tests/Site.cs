@@ -43,14 +43,19 @@ namespace CaptureAdministration.Tests
         }
 
         /// <summary>
-        /// Column V of the query's rows in the current site's admin database.
+        /// Column V of the query's rows in the current site's admin database; the values are bound to @p0, @p1, ...
         /// </summary>
-        public string[] Values(string strSql)
+        public string[] Values(string strSql, params object[] arrValues)
         {
             KdoDatabase oDatabase = new KdoDatabase();
             oDatabase.Open(Path.Combine(AscentInfo.ServerPath, "AdminDB.sqlite"));
+            KdoCommand oCommand = oDatabase.GetNewCommand(strSql, CommandType.SQL);
+            for (int i = 0; i < arrValues.Length; i++)
+            {
+                oCommand.AddParameter("p" + i, arrValues[i], 0, ParameterType.kdoParamInput);
+            }
             List<string> oValues = new List<string>();
-            for (IKdoRecordset oRows = oDatabase.GetNewCommand(strSql, CommandType.SQL).OpenRecordset(); !oRows.EOF; oRows.MoveNext())
+            for (IKdoRecordset oRows = oCommand.OpenRecordset(); !oRows.EOF; oRows.MoveNext())
             {
                 oValues.Add(oRows.get_FieldValueString("V"));
             }
