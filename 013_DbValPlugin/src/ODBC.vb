@@ -1,6 +1,3 @@
-Imports System.Runtime.InteropServices
-Imports System.Text
-
 ''' <summary>
 ''' Lets the user pick one of the driver manager's ODBC data sources and give a user name and password.
 ''' ConnectionString is then "DSN=...;UID=...;PWD=...".

@@ -1,8 +1,3 @@
-Imports System.IO
-Imports System.Runtime.Serialization
-Imports Galtarix.SharePoint.Connector
-Imports Galtarix.SharePoint.ConnectorInterface
-
 ''' <summary>
 ''' A SharePoint site as a validation's data source (its URL is the connection name): its lists are the tables,
 ''' their fields the columns. Each table carries its list's description as AdditionalData, which the lookup

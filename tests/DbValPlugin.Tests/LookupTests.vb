@@ -1,13 +1,8 @@
-Imports System.Data.Odbc
-Imports System.Net
-Imports Galtarix.DBLookup
-Imports Xunit
-
 ''' <summary>
 ''' The database lookup library (010) as the plug-in calls it: the checksum refusal, result caching and remote
 ''' lookups through the central site's ACI service.
 ''' </summary>
-<Collection("Validation host")>
+<Xunit.Collection("Validation host")>
 Public Class LookupTests
    Private Shared Function City(ByVal strResult As String) As String
       Return XElement.Parse(strResult).Descendants("Column").Single(Function(c) c.Attribute("Name").Value = "city").Value

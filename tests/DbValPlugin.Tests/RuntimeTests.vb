@@ -1,12 +1,7 @@
-Imports DbValPlugin
-Imports Galtarix.DBLookup
-Imports Galtarix.ValPMgr
-Imports Xunit
-
 ''' <summary>
 ''' The plug-in's runtime events for one document, as the validation host sends them, against the lookup table.
 ''' </summary>
-<Collection("Validation host")>
+<Xunit.Collection("Validation host")>
 Public Class RuntimeTests
    Private Const NonCustom As DorvolinValPluginRuntimeResult = DorvolinValPluginRuntimeResult.DorvolinValPluginRuntimeResultNonCustom
    Private Const Reject As DorvolinValPluginRuntimeResult = DorvolinValPluginRuntimeResult.DorvolinValPluginRuntimeResultReject

@@ -1,13 +1,8 @@
-Imports System.IO
-Imports DbValPlugin
-Imports Galtarix.ValPMgr
-Imports Xunit
-
 ''' <summary>
 ''' The plug-in's setup as the validation host runs it: the properties dialog, driven through its controls, and
 ''' publishing.
 ''' </summary>
-<Collection("Validation host")>
+<Xunit.Collection("Validation host")>
 Public Class SetupTests
    Private m_nApplied As Integer
 

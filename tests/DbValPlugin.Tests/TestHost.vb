@@ -1,8 +1,3 @@
-Imports System.IO
-Imports System.Reflection
-Imports Galtarix.DBLookup
-Imports Galtarix.ValPMgr
-
 <Assembly: Xunit.CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>
