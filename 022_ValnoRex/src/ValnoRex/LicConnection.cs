@@ -19,11 +19,11 @@ namespace ValnoRex
     {
         internal class LicConnectionShuttingDownArgs : EventArgs
         {
-            public LicConnectionShuttingDownArgs(long lLicConnectionKey, LicenseTracker oLicHost, SALicSession oSession)
+            public LicConnectionShuttingDownArgs(long licConnectionKey, LicenseTracker licHost, SALicSession session)
             {
-                LicConnectionKey = lLicConnectionKey;
-                LicHost = oLicHost;
-                Session = oSession;
+                LicConnectionKey = licConnectionKey;
+                LicHost = licHost;
+                Session = session;
             }
 
             public long LicConnectionKey { get; }
@@ -31,22 +31,22 @@ namespace ValnoRex
             public SALicSession Session { get; }
         }
 
-        private readonly ILicInterfaceImp m_oImp;
-        private readonly SALicSession m_oSession;
-        private readonly string m_strName;
+        private readonly ILicInterfaceImp licenseImp;
+        private readonly SALicSession session;
+        private readonly string name;
         /// <summary>
         /// Feature licences requested and not yet released, one entry per request.
         /// </summary>
-        private readonly List<int> m_lstFeatures = new List<int>();
-        private bool m_bClusterClient;
+        private readonly List<int> features = new List<int>();
+        private bool isClusterClient;
 
-        internal LicConnection(ILicInterfaceImp oImp, LicenseTracker oLicHost, SALicSession oSession, string strName, long lLicConnectionKey)
+        internal LicConnection(ILicInterfaceImp imp, LicenseTracker licHost, SALicSession session, string name, long licConnectionKey)
         {
-            m_oImp = oImp;
-            LicHost = oLicHost;
-            m_oSession = oSession;
-            m_strName = strName;
-            LicConnectionKey = lLicConnectionKey;
+            licenseImp = imp;
+            LicHost = licHost;
+            this.session = session;
+            this.name = name;
+            LicConnectionKey = licConnectionKey;
             LastUsed = DateTime.Now;
         }
 
@@ -61,7 +61,7 @@ namespace ValnoRex
 
         internal long LicConnectionKey { get; }
 
-        internal string MachineName => m_oSession.MachineName;
+        internal string MachineName => session.MachineName;
 
         internal bool IsDisposed { get; private set; }
 
@@ -77,106 +77,106 @@ namespace ValnoRex
         {
             get
             {
-                lock (m_lstFeatures)
+                lock (features)
                 {
-                    return m_lstFeatures.Count + (m_bClusterClient ? 1 : 0);
+                    return features.Count + (isClusterClient ? 1 : 0);
                 }
             }
         }
 
         public override string ToString()
         {
-            return $"CONNECTION={LicConnectionKey};NAME={m_strName};{m_oSession}";
+            return $"CONNECTION={LicConnectionKey};NAME={name};{session}";
         }
 
         /// <summary>
         /// Returns null on success, else the serialized SALicSrvException.
         /// </summary>
-        internal byte[] Execute(LicOperationEnum eOperation, object[] oArgArray, ref object oReturn, ref object[] oRefArgArray)
+        internal byte[] Execute(LicOperationEnum operation, object[] args, ref object returnValue, ref object[] refArgs)
         {
             LastUsed = DateTime.Now;
             try
             {
-                int nGraceDays = 0;
-                switch (eOperation)
+                int graceDays = 0;
+                switch (operation)
                 {
                     case LicOperationEnum.LIC_OPERATION_DISPOSE:
                         Dispose();
                         break;
 
                     case LicOperationEnum.LIC_OPERATION_REQUEST_FEATURE_LICENSE:
-                        LicHost.RequestFeatureLicense((int)oArgArray[0], ref nGraceDays);
-                        lock (m_lstFeatures)
+                        LicHost.RequestFeatureLicense((int)args[0], ref graceDays);
+                        lock (features)
                         {
-                            m_lstFeatures.Add((int)oArgArray[0]);
+                            features.Add((int)args[0]);
                         }
-                        oReturn = nGraceDays;
+                        returnValue = graceDays;
                         break;
 
                     case LicOperationEnum.LIC_OPERATION_RELEASE_FEATURE_LICENSE:
-                        lock (m_lstFeatures)
+                        lock (features)
                         {
-                            if (m_lstFeatures.Remove((int)oArgArray[0]))
+                            if (features.Remove((int)args[0]))
                             {
-                                LicHost.ReleaseFeatureLicense((int)oArgArray[0]);
+                                LicHost.ReleaseFeatureLicense((int)args[0]);
                             }
                         }
                         break;
 
                     case LicOperationEnum.LIC_OPERATION_CHECK_FEATURE_LICENSE:
-                        int nCurrentUsage = 0;
-                        m_oImp.CheckFeatureLicense((int)oArgArray[0], ref nCurrentUsage);
-                        oReturn = nCurrentUsage;
+                        int currentUsage = 0;
+                        licenseImp.CheckFeatureLicense((int)args[0], ref currentUsage);
+                        returnValue = currentUsage;
                         break;
 
                     case LicOperationEnum.LIC_OPERATION_REQUEST_CLUSTER_LICENSE:
-                        oReturn = LicHost.RequestClusterLicense((int)oArgArray[0], (int)oArgArray[1], ref nGraceDays, out int nReserveId, out int nExpireTime, out int nUsedLicenses);
-                        oRefArgArray = new object[] { nGraceDays, nReserveId, nExpireTime, nUsedLicenses };
+                        returnValue = LicHost.RequestClusterLicense((int)args[0], (int)args[1], ref graceDays, out int reserveId, out int expireTime, out int usedLicenses);
+                        refArgs = new object[] { graceDays, reserveId, expireTime, usedLicenses };
                         // The host releases its cluster licences when its last client is gone.
-                        lock (m_lstFeatures)
+                        lock (features)
                         {
-                            if (!m_bClusterClient)
+                            if (!isClusterClient)
                             {
-                                LicHost.AddClientName(m_strName);
-                                m_bClusterClient = true;
+                                LicHost.AddClientName(name);
+                                isClusterClient = true;
                             }
                         }
                         break;
 
                     case LicOperationEnum.LIC_OPERATION_REQUEST_NAMED_USER_LICENSE:
-                        LicHost.RequestNamedUserLicense((int)oArgArray[0], (string)oArgArray[1], (string)oArgArray[2], (string)oArgArray[3], ref nGraceDays);
-                        oReturn = nGraceDays;
+                        LicHost.RequestNamedUserLicense((int)args[0], (string)args[1], (string)args[2], (string)args[3], ref graceDays);
+                        returnValue = graceDays;
                         break;
 
                     case LicOperationEnum.LIC_OPERATION_GET_LICENSE_INFO:
-                        CLicenseInfoImp oInfo = m_oImp.GetLicenseInfoFromID((int)oArgArray[0]);
-                        using (new SAComDisposer(oInfo))
+                        CLicenseInfoImp info = licenseImp.GetLicenseInfoFromID((int)args[0]);
+                        using (new SAComDisposer(info))
                         {
-                            oReturn = SALicObjectSerializer.SerializeObject(LicenseInfoFactory.GetLicenseInfoObject(oInfo));
+                            returnValue = SALicObjectSerializer.SerializeObject(LicenseInfoFactory.GetLicenseInfoObject(info));
                         }
                         break;
 
                     case LicOperationEnum.LIC_OPERATION_GET_LICENSE_INFO_ALL:
-                        ArrayList lstInfos = new ArrayList();
-                        int nLicenseCount = m_oImp.GetLicenseCount();
-                        for (int i = 0; i < nLicenseCount; i++)
+                        ArrayList infos = new ArrayList();
+                        int licenseCount = licenseImp.GetLicenseCount();
+                        for (int i = 0; i < licenseCount; i++)
                         {
-                            CLicenseInfoImp oIndexInfo = m_oImp.GetLicenseInfoFromIndex(i);
-                            using (new SAComDisposer(oIndexInfo))
+                            CLicenseInfoImp indexInfo = licenseImp.GetLicenseInfoFromIndex(i);
+                            using (new SAComDisposer(indexInfo))
                             {
-                                lstInfos.Add(LicenseInfoFactory.GetLicenseInfoObject(oIndexInfo));
+                                infos.Add(LicenseInfoFactory.GetLicenseInfoObject(indexInfo));
                             }
                         }
-                        oRefArgArray = new object[] { lstInfos };
+                        refArgs = new object[] { infos };
                         break;
 
                     default:
-                        throw new SALicSrvException(this, (int)SALogErrorEnum.LIC_SERVER_ERROR_UNKNOWN, SALicClientErrResponseEnum.EDRT_FATAL_ERROR, "Unknown operation " + eOperation);
+                        throw new SALicSrvException(this, (int)SALogErrorEnum.LIC_SERVER_ERROR_UNKNOWN, SALicClientErrResponseEnum.EDRT_FATAL_ERROR, "Unknown operation " + operation);
                 }
             }
             catch (Exception ex)
             {
-                return SALicObjectSerializer.SerializeObject(SALicInterface.TranslateToLicSrvException(this, ex, m_oImp));
+                return SALicObjectSerializer.SerializeObject(SALicInterface.TranslateToLicSrvException(this, ex, licenseImp));
             }
             return null;
         }
@@ -186,22 +186,22 @@ namespace ValnoRex
         /// </summary>
         public void Dispose()
         {
-            lock (m_lstFeatures)
+            lock (features)
             {
                 if (IsDisposed) return;
                 IsDisposed = true;
-                foreach (int nFeature in m_lstFeatures)
+                foreach (int feature in features)
                 {
-                    LicHost.ReleaseFeatureLicense(nFeature);
+                    LicHost.ReleaseFeatureLicense(feature);
                 }
-                m_lstFeatures.Clear();
-                if (m_bClusterClient)
+                features.Clear();
+                if (isClusterClient)
                 {
-                    LicHost.RemoveClientName(m_strName);
-                    m_bClusterClient = false;
+                    LicHost.RemoveClientName(name);
+                    isClusterClient = false;
                 }
             }
-            EvtConnectionShuttingDown?.Invoke(this, new LicConnectionShuttingDownArgs(LicConnectionKey, LicHost, m_oSession));
+            EvtConnectionShuttingDown?.Invoke(this, new LicConnectionShuttingDownArgs(LicConnectionKey, LicHost, session));
         }
     }
 }
