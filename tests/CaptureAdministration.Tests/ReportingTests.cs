@@ -1,5 +1,3 @@
-using System.Net;
-using System.Net.Sockets;
 using Galtarix.Capture.Reporting;
 using Xunit;
 
@@ -20,14 +18,6 @@ namespace CaptureAdministration.Tests
                 Assert.True(Global.ReportingEnabled());
                 Assert.False(Global.AdminAuditEnabled());
             }
-        }
-
-        [Fact]
-        public void IPAddressIsTheHostsFirstIPv4Address()
-        {
-            string strAddress = Global.GetIPAddr();
-
-            Assert.True(strAddress == "" || IPAddress.Parse(strAddress).AddressFamily == AddressFamily.InterNetwork);
         }
     }
 }

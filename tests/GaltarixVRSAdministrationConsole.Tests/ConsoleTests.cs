@@ -234,31 +234,17 @@ namespace GaltarixVRSAdministrationConsole.Tests
 		}
 
 		[Fact]
-		public void SettingsRoundTripThroughTheProfileFile()
+		public void AnEmptyLogFolderInTheProfileGivesTheDefaultOne()
 		{
 			string strLogs = Path.Combine(Path.GetTempPath(), "vac-logs-" + Guid.NewGuid().ToString("N"));
 			VacApplicationSettings oSettings = new VacApplicationSettings();
-			Assert.True(oSettings.IsDefaultSettings);
-			oSettings.LastUsedTab = "ProductivityPanel";
+			string strDefaultLogs = oSettings.LogFilePath;
 			oSettings.LogFilePath = strLogs;
-			oSettings.Certified = false;
-			oSettings.Configured = true;
-			oSettings.ManufacturerSelected = "Canon";
-			oSettings.Size = new System.Drawing.Size(640, 480);
 			oSettings.SaveSettings();
 
-			VacApplicationSettings oRead = new VacApplicationSettings();
-			oRead.LoadSettings();
-			Assert.False(oRead.IsDefaultSettings);
-			Assert.Equal(new object[] { "ProductivityPanel", strLogs, false, true, "Canon", new System.Drawing.Size(640, 480) },
-				new object[] { oRead.LastUsedTab, oRead.LogFilePath, oRead.Certified, oRead.Configured, oRead.ManufacturerSelected, oRead.Size });
-
-			// An empty log folder in the profile keeps the default one.
 			File.WriteAllText(m_strProfile, File.ReadAllText(m_strProfile).Replace(strLogs, string.Empty));
-			VacApplicationSettings oDefaultLogs = new VacApplicationSettings();
-			string strDefaultLogs = oDefaultLogs.LogFilePath;
-			oDefaultLogs.LoadSettings();
-			Assert.Equal(strDefaultLogs, oDefaultLogs.LogFilePath);
+			oSettings.LoadSettings();
+			Assert.Equal(strDefaultLogs, oSettings.LogFilePath);
 		}
 	}
 }

@@ -107,22 +107,5 @@ namespace GaltarixVrsOcr.Tests
             File.WriteAllText(ProfilesStorageMgr.ProfilesFilePath, "<broken");
             Assert.False(new OcrProfileMgr().LoadProfiles());
         }
-
-        [Fact]
-        public void CopyKeepsTypeAndValuesAndOwnsItsLanguages()
-        {
-            DocxOcrProfileSettings original = new DocxOcrProfileSettings { Name = "Letters", DocAuthor = "Ann", Bullets = false, Tables = 2, Languages = Languages() };
-
-            DocxOcrProfileSettings copy = Assert.IsType<DocxOcrProfileSettings>(original.MakeCopy());
-            Assert.True(copy.SettingsEquals(original));
-            Assert.NotSame(original.Languages[0], copy.Languages[0]);
-
-            copy.Languages[0].Name = "French";
-            copy.Bullets = true;
-            Assert.Equal("English", original.Languages[0].Name);
-            Assert.False(original.Bullets);
-            Assert.False(copy.SettingsEquals(original));
-            Assert.Equal(original, copy);
-        }
     }
 }

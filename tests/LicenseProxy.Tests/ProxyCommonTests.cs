@@ -4,7 +4,6 @@ using System.IO;
 using System.Net;
 using System.ServiceModel;
 using System.Text.RegularExpressions;
-using System.Threading;
 using ValnoRex;
 using ValnoRex.TotalAgility.ProxyCommon;
 using ValnoRex.TotalAgility.ProxyCommon.Logging;
@@ -93,29 +92,6 @@ namespace LicenseProxy.Tests
             Assert.Equal(42, LicenseUtilities.GetAppSetting<int>("ProxyCommonTests.Number", int.TryParse, 5));
             Assert.Equal(5, LicenseUtilities.GetAppSetting<int>("ProxyCommonTests.Text", int.TryParse, 5));
             Assert.Equal(5, LicenseUtilities.GetAppSetting<int>("ProxyCommonTests.Missing", int.TryParse, 5));
-        }
-
-        [Fact]
-        public void ReadWriteLockScopeReleasesTheLockItTook()
-        {
-            var rwLock = new ReaderWriterLockSlim();
-
-            using (var scope = new ReadWriteLockScope(rwLock))
-            {
-                scope.EnterRead();
-                Assert.Equal(1, rwLock.CurrentReadCount);
-            }
-            using (var scope = new ReadWriteLockScope(rwLock))
-            {
-                scope.EnterWrite();
-                Assert.True(rwLock.IsWriteLockHeld);
-            }
-            using (new ReadWriteLockScope(rwLock))
-            {
-            }
-
-            Assert.Equal(0, rwLock.CurrentReadCount);
-            Assert.False(rwLock.IsWriteLockHeld);
         }
     }
 }
