@@ -1,3 +1,4 @@
+using System.Collections.Generic;
 using System.IO;
 using System.IO.Compression;
 using System.Linq;
@@ -7,6 +8,7 @@ using Galtarix.AdminDialogs;
 using Galtarix.ASBU.Configuration;
 using Galtarix.AscentCapture.AdminDataSubstitution;
 using Galtarix.CaptureDataObjects;
+using GaltarixVRSAdministrationConsole.Tests;
 using Xunit;
 
 namespace CaptureAdministration.Tests
@@ -42,10 +44,14 @@ namespace CaptureAdministration.Tests
                 string strCab = oSite.Export("Invoices", "Orders");
                 oSite.Use("B");
                 string[] arrUrlUses = null;
-                Ui oUi = new Ui()
-                    .On<BatchImportDialog>(oForm => { oForm.Press("buttonAddAll"); oForm.Press("buttonImport"); })
-                    .OnBox()
-                    .On<DataSubstitutionForm>(oForm =>
+                List<string> oBoxes = Dialogs.Run(() => AdminHost.Program.Main(new[] { "import", strCab }), DialogResult.OK, oForm =>
+                {
+                    if (oForm is BatchImportDialog)
+                    {
+                        oForm.Press("buttonAddAll");
+                        oForm.Press("buttonImport");
+                    }
+                    else if (oForm is DataSubstitutionForm)
                     {
                         DataGridView oGrid = oForm.Get<DataGridView>("dataGridViewListPaths");
                         oGrid.Row(@"C:\Capture\Images\Invoices").Cells[1].Value = @"D:\Images\Invoices";
@@ -53,27 +59,22 @@ namespace CaptureAdministration.Tests
                         oGrid.ClickCell(oGrid.Row("http://intranet/sites/vendors"), 2);
                         oForm.Press("btnHelp");
                         oForm.Press("btnSave");
-                    })
-                    .On<SubstitutionDesForm>(oForm =>
+                    }
+                    else if (oForm is SubstitutionDesForm)
                     {
                         arrUrlUses = oForm.Get<DataGridView>("dataGridViewDescriptions").Rows.Cast<DataGridViewRow>().Select(oRow => (string) oRow.Cells[1].Value).ToArray();
                         oForm.Press("btnOK");
-                    })
-                    .OnBox()
-                    .On<CredentialManagementForm>(oForm =>
+                    }
+                    else
                     {
-                        DataGridViewRow oRow = oForm.Get<DataGridView>("dataGridViewReleaseSetup").Rows[0];
-                        oRow.Cells[1].Value = "capture";
+                        Assert.IsType<CredentialManagementForm>(oForm).Get<DataGridView>("dataGridViewReleaseSetup").Rows[0].Cells[1].Value = "capture";
                         oForm.Press("btnApply");
-                    });
-                using (oUi)
-                {
-                    AdminHost.Program.Main(new[] { "import", strCab });
-                }
+                    }
+                });
 
-                Assert.True(oUi.Done);
-                Assert.Contains("license server", oUi.Boxes[0]);
-                Assert.Contains("135317", oUi.Boxes[1]);
+                Assert.Equal(2, oBoxes.Count);
+                Assert.Contains("license server", oBoxes[0]);
+                Assert.Contains("135317", oBoxes[1]);
                 Assert.Equal(new[] { "Type: Microsoft SharePoint | Batch Class: Invoices" }, arrUrlUses);
                 Assert.Equal(new[] { @"D:\Images\Invoices", @"\\capturesrv\images\orders" }, oSite.Values("SELECT ImageDir AS V FROM BatchDef ORDER BY Name"));
                 Assert.Contains("http://portal/sites/vendors", oSite.Values("SELECT Value AS V FROM FieldDefCustomStringStorage WHERE Name = 'Galtarix.ExternalField.Data'").Single());
@@ -90,15 +91,15 @@ namespace CaptureAdministration.Tests
             {
                 string strCab = oSite.Export("Invoices");
                 oSite.Use("B");
-                Ui oUi = new Ui().On<BatchImportDialog>(oForm => { oForm.Press("buttonAddAll"); oForm.Press("buttonCancel"); });
-                using (oUi)
+                // A substitution or credentials window after the cancel would fail the type check.
+                Assert.Empty(Dialogs.Run(() => AdminHost.Program.Main(new[] { "import", strCab }), DialogResult.OK, oForm =>
                 {
-                    AdminHost.Program.Main(new[] { "import", strCab });
-                }
+                    Assert.IsType<BatchImportDialog>(oForm);
+                    oForm.Press("buttonAddAll");
+                    oForm.Press("buttonCancel");
+                }));
 
                 Assert.Empty(oSite.Values("SELECT Name AS V FROM BatchDef"));
-                Assert.DoesNotContain(typeof(DataSubstitutionForm), oUi.Seen);
-                Assert.DoesNotContain(typeof(CredentialManagementForm), oUi.Seen);
             }
         }
 
@@ -114,33 +115,24 @@ namespace CaptureAdministration.Tests
             using (Site oSite = new Site())
             {
                 string strCab = oSite.Export("Invoices", "Orders");
-                using (new Ui().On<CredentialManagementForm>(oForm =>
+                Dialogs.Run(() => AdminHost.Program.Main(new[] { "credentials" }), DialogResult.OK, oForm =>
                 {
                     oForm.Get<DataGridView>("dataGridViewReleaseSetup").Rows[0].Cells[1].Value = "keeper";
                     oForm.Press("btnApply");
-                }))
-                {
-                    AdminHost.Program.Main(new[] { "credentials" });
-                }
+                });
                 oSite.WriteConfig(@"<ACConfig><AdminDataSubstitution><Replace Old='C:\Capture\Images\Invoices' New='E:\Images\Invoices'/></AdminDataSubstitution></ACConfig>");
-                Ui oUi = new Ui()
-                    .On<BatchImportDialog>(oForm =>
-                    {
-                        oForm.Get<RadioButton>(strMode).Checked = true;
-                        oForm.Press("buttonAddAll");
-                        oForm.Press("buttonImport");
-                    })
-                    .OnBox();
-                using (oUi)
+                // The saved rules apply silently: a substitution window would fail the type check.
+                List<string> oBoxes = Dialogs.Run(() => AdminHost.Program.Main(new[] { "import", strCab }), DialogResult.OK, oForm =>
                 {
-                    AdminHost.Program.Main(new[] { "import", strCab });
-                }
+                    Assert.IsType<BatchImportDialog>(oForm).Get<RadioButton>(strMode).Checked = true;
+                    oForm.Press("buttonAddAll");
+                    oForm.Press("buttonImport");
+                });
 
-                Assert.True(oUi.Done);
+                Assert.Single(oBoxes);
                 Assert.Equal(strNames, string.Join(",", oSite.Values("SELECT Name AS V FROM BatchDef ORDER BY Name")));
                 Assert.Equal(strImageDir, oSite.Values("SELECT ImageDir AS V FROM BatchDef WHERE Name = @p0", strChecked).Single());
                 Assert.Equal(new[] { "keeper" }, oSite.Users());
-                Assert.DoesNotContain(typeof(DataSubstitutionForm), oUi.Seen);
             }
         }
 
@@ -151,14 +143,8 @@ namespace CaptureAdministration.Tests
             {
                 string strCab = oSite.File("Broken.cab");
                 File.WriteAllText(strCab, "not a package");
-                Ui oUi = new Ui().OnBox();
-                using (oUi)
-                {
-                    AdminHost.Program.Main(new[] { "import", strCab });
-                }
-
-                Assert.True(oUi.Done);
-                Assert.DoesNotContain(typeof(DataSubstitutionForm), oUi.Seen);
+                // Without a handler, any window but a message box fails the run.
+                Assert.Single(Dialogs.Run(() => AdminHost.Program.Main(new[] { "import", strCab }), DialogResult.OK));
                 Assert.Empty(oSite.Values("SELECT Name AS V FROM BatchDef"));
             }
         }
@@ -168,35 +154,21 @@ namespace CaptureAdministration.Tests
         {
             using (Site oSite = new Site())
             {
-                DataGridViewRow oRow = null;
-                Ui oUi = new Ui()
-                    .On<CredentialManagementForm>(oForm =>
-                    {
-                        oRow = oForm.Get<DataGridView>("dataGridViewReleaseSetup").Rows[0];
-                        oRow.Cells[1].Value = " ";
-                        oForm.Press("btnApply");
-                    })
-                    .OnBox()
-                    .On<CredentialManagementForm>(oForm =>
-                    {
-                        oRow.Cells[1].Value = "capture";
-                        oRow.Cells[2].Value = "pw1";
-                        oRow.Cells[3].Value = "pw2";
-                        oForm.Press("btnApply");
-                    })
-                    .OnBox()
-                    .On<CredentialManagementForm>(oForm =>
-                    {
-                        oRow.Cells[3].Value = "pw1";
-                        oForm.Press("btnApply");
-                    });
-                using (oUi)
+                // The dialog stays open after a refusal, so it is handed over again for the next entry.
+                Queue<string[]> oEntries = new Queue<string[]>(new[] { new[] { " " }, new[] { "capture", "pw1", "pw2" }, new[] { "capture", "pw1", "pw1" } });
+                List<string> oBoxes = Dialogs.Run(() => AdminHost.Program.Main(new[] { "credentials" }), DialogResult.OK, oForm =>
                 {
-                    AdminHost.Program.Main(new[] { "credentials" });
-                }
+                    DataGridViewRow oRow = oForm.Get<DataGridView>("dataGridViewReleaseSetup").Rows[0];
+                    string[] arrEntry = oEntries.Dequeue();
+                    for (int i = 0; i < arrEntry.Length; i++)
+                    {
+                        oRow.Cells[i + 1].Value = arrEntry[i];
+                    }
+                    oForm.Press("btnApply");
+                });
 
-                Assert.True(oUi.Done);
-                Assert.Equal(new[] { "The specified user name is invalid.", "Passwords did not match" }, oUi.Boxes);
+                Assert.Empty(oEntries);
+                Assert.Equal(new[] { "Release Login Credentials: The specified user name is invalid.", "Release Login Credentials: Passwords did not match" }, oBoxes);
                 Assert.DoesNotContain("capture", oSite.Values("SELECT UserName AS V FROM ReleaseSetup"));
                 Assert.DoesNotContain("pw1", oSite.Values("SELECT Password AS V FROM ReleaseSetup"));
                 Assert.Equal(new[] { "capture" }, oSite.Users());
@@ -208,26 +180,23 @@ namespace CaptureAdministration.Tests
         {
             using (Site oSite = new Site())
             {
-                Ui oUi = new Ui()
-                    .On<ExternalFieldDialog>(oForm => oForm.Press("btnOk"))
-                    .On(oForm => oForm.Text == "URL Field", oForm =>
-                    {
-                        TextBox[] arrBoxes = oForm.Controls.OfType<TextBox>().ToArray();
-                        arrBoxes[0].Text = "Customer Portal";
-                        arrBoxes[1].Text = "http://intranet/customers";
-                        ((Button) oForm.AcceptButton).PerformClick();
-                    })
-                    .On(oForm => oForm.Text == "URL Field", oForm =>
-                    {
-                        oForm.Controls.OfType<TextBox>().ToArray()[1].Text = "http://portal/customers";
-                        ((Button) oForm.AcceptButton).PerformClick();
-                    });
-                using (oUi)
+                // The plug-in's URL Field window comes twice: to add the field, then to edit its properties.
+                Queue<string> oUrls = new Queue<string>(new[] { "http://intranet/customers", "http://portal/customers" });
+                Assert.Empty(Dialogs.Run(() => AdminHost.Program.Main(new[] { "field" }), DialogResult.OK, oForm =>
                 {
-                    AdminHost.Program.Main(new[] { "field" });
-                }
+                    if (oForm is ExternalFieldDialog)
+                    {
+                        oForm.Press("btnOk");
+                        return;
+                    }
+                    Assert.Equal("URL Field", oForm.Text);
+                    TextBox[] arrBoxes = oForm.Controls.OfType<TextBox>().ToArray();
+                    arrBoxes[0].Text = "Customer Portal";
+                    arrBoxes[1].Text = oUrls.Dequeue();
+                    ((Button) oForm.AcceptButton).PerformClick();
+                }));
 
-                Assert.True(oUi.Done);
+                Assert.Empty(oUrls);
                 Assert.Equal("255", oSite.Values("SELECT Width AS V FROM FieldDef WHERE Name = 'Customer Portal'").Single());
                 Assert.Equal(new[] { "Galtarix.ExternalField.Type=Site URL (example)", "Galtarix.ExternalField.Assembly=" + AdminHost.Program.PluginAssembly,
                                      "Galtarix.ExternalField.Data=<UrlField Name=\"Customer Portal\" Url=\"http://portal/customers\" />" },
@@ -245,21 +214,14 @@ namespace CaptureAdministration.Tests
                 AdminHost.Program.OpenSession(true);
                 oLock.Seize(1);
                 string strCab = oSite.File("Locked.cab");
-                Ui oUi = new Ui()
-                    .On<BatchExportDialog>(oForm =>
-                    {
-                        oForm.Get<TextBox>("txtSaveAs").Text = strCab;
-                        oForm.Press("buttonAddAll");
-                        oForm.Press("buttonExport");
-                    })
-                    .OnBox();
-                using (oUi)
+                List<string> oBoxes = Dialogs.Run(() => AdminHost.Program.Main(new[] { "export" }), DialogResult.OK, oForm =>
                 {
-                    AdminHost.Program.Main(new[] { "export" });
-                }
+                    oForm.Get<TextBox>("txtSaveAs").Text = strCab;
+                    oForm.Press("buttonAddAll");
+                    oForm.Press("buttonExport");
+                });
 
-                Assert.True(oUi.Done);
-                Assert.Contains("already locked", oUi.Boxes.Single());
+                Assert.Contains("already locked", oBoxes.Single());
                 Assert.False(File.Exists(strCab));
             }
         }
@@ -269,21 +231,14 @@ namespace CaptureAdministration.Tests
         {
             using (new Site())
             {
-                Ui oUi = new Ui()
-                    .On<BatchExportDialog>(oForm =>
-                    {
-                        oForm.Get<TabControl>("tabImport").SelectedIndex = 3;
-                        oForm.Press("buttonHelp");
-                        oForm.Press("buttonCancel");
-                    })
-                    .OnBox();
-                using (oUi)
+                List<string> oBoxes = Dialogs.Run(() => AdminHost.Program.Main(new[] { "export" }), DialogResult.OK, oForm =>
                 {
-                    AdminHost.Program.Main(new[] { "export" });
-                }
+                    oForm.Get<TabControl>("tabImport").SelectedIndex = 3;
+                    oForm.Press("buttonHelp");
+                    oForm.Press("buttonCancel");
+                });
 
-                Assert.True(oUi.Done);
-                Assert.StartsWith("Help topic 135315", oUi.Boxes.Single());
+                Assert.StartsWith("Help: Help topic 135315", oBoxes.Single());
             }
         }
     }

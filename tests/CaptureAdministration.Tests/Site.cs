@@ -6,6 +6,7 @@ using Microsoft.Win32;
 using Galtarix.AdminDialogs;
 using Galtarix.ASBU.Configuration;
 using Galtarix.IKdoLib;
+using GaltarixVRSAdministrationConsole.Tests;
 using Xunit;
 
 [assembly: CollectionBehavior(DisableTestParallelization = true)]
@@ -82,7 +83,7 @@ namespace CaptureAdministration.Tests
         public string Export(params string[] arrNames)
         {
             string strCab = File("Export.cab");
-            using (new Ui().On<BatchExportDialog>(oForm =>
+            Dialogs.Run(() => AdminHost.Program.Main(new[] { "export" }), System.Windows.Forms.DialogResult.OK, oForm =>
             {
                 oForm.Get<System.Windows.Forms.TextBox>("txtSaveAs").Text = strCab;
                 System.Windows.Forms.ListBox lstAvailable = oForm.Get<System.Windows.Forms.ListBox>("lstAvailableBC");
@@ -92,10 +93,7 @@ namespace CaptureAdministration.Tests
                     oForm.Press("buttonAdd");
                 }
                 oForm.Press("buttonExport");
-            }))
-            {
-                AdminHost.Program.Main(new[] { "export" });
-            }
+            });
             return strCab;
         }
 

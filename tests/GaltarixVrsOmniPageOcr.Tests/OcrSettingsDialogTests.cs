@@ -5,26 +5,16 @@ using System.IO;
 using System.IO.Compression;
 using System.Linq;
 using System.Reflection;
-using System.Threading;
 using System.Windows.Forms;
 using DevExpress.XtraEditors;
 using Galtarix.Vrs.Ocr;
+using GaltarixVRSAdministrationConsole.Tests;
 using GaltarixVrsOcr.Tests;
 using ProfilesStorageMgr = Galtarix.Vrs.OcrProfile.Serialization.ProfilesStorageMgr;
 using Xunit;
 
 namespace GaltarixVrsOmniPageOcr.Tests
 {
-    /// <summary>
-    /// One step of a user at the dialogs: what to do on the dialog of that class once it is the
-    /// topmost window.
-    /// </summary>
-    public class Step
-    {
-        public string Form;
-        public Action<Form> Act;
-    }
-
     /// <summary>
     /// The OCR engine's settings dialogs, opened by ConfigureEngine as a host opens them, with the
     /// OCR profiles in a file of the tests' own and a drawn two-page TIFF to OCR.
@@ -36,6 +26,7 @@ namespace GaltarixVrsOmniPageOcr.Tests
         private readonly OCREngineFactory m_factory;
         private readonly IOcrEngine m_engine;
         private readonly string m_strPages;
+        private List<string> m_messages;
 
         public OcrSettingsDialogTests()
         {
@@ -57,9 +48,14 @@ namespace GaltarixVrsOmniPageOcr.Tests
 
         #region Helpers
 
-        private static Step On(string strForm, Action<Form> act)
+        /// <summary>A step of a user on the dialog of that class.</summary>
+        private static Action<Form> On(string strForm, Action<Form> act)
         {
-            return new Step { Form = strForm, Act = act };
+            return dlg =>
+            {
+                Assert.Equal(strForm, dlg.GetType().Name);
+                act(dlg);
+            };
         }
 
         private static T Get<T>(Form form, string strField)
@@ -72,73 +68,26 @@ namespace GaltarixVrsOmniPageOcr.Tests
             Get<SimpleButton>(form, strButton).PerformClick();
         }
 
-        /// <summary>The text of a message box, found among its fields.</summary>
-        private static string MessageText(Form form)
-        {
-            return string.Join("|", form.GetType().GetFields(BindingFlags.NonPublic | BindingFlags.Instance)
-                .Where(field => field.FieldType == typeof(string)).Select(field => field.GetValue(form)));
-        }
-
-        /// <summary>Answers a message box that says the text.</summary>
-        private static Step Answer(string strText, DialogResult result = DialogResult.OK)
-        {
-            return On("MessageBoxForm", form =>
-            {
-                Assert.Contains(strText, MessageText(form));
-                form.DialogResult = result;
-            });
-        }
-
         /// <summary>
-        /// Opens the engine's dialog for the type, as a host does, on a thread of its own, and
-        /// takes the steps as their dialogs come up. Returns ConfigureEngine's result.
+        /// Opens the engine's dialog for the type, as a host does, and hands the dialogs that come
+        /// up to the steps in turn; message boxes are answered Yes (or their only button) and kept
+        /// in m_messages. Returns ConfigureEngine's result.
         /// </summary>
-        private bool Configure(OcrType type, params Step[] arrSteps)
+        private bool Configure(OcrType type, params Action<Form>[] arrSteps)
         {
-            Queue<Step> steps = new Queue<Step>(arrSteps);
+            Queue<Action<Form>> steps = new Queue<Action<Form>>(arrSteps);
             bool bResult = false;
-            Exception error = null;
-            Thread thread = new Thread(() =>
-            {
-                DateTime dtEnd = DateTime.Now.AddSeconds(60);
-                System.Windows.Forms.Timer timer = new System.Windows.Forms.Timer { Interval = 100 };
-                timer.Tick += (sender, e) =>
-                {
-                    Form top = Application.OpenForms.Cast<Form>().LastOrDefault(form => form.Visible);
-                    if (top == null)
-                        return;
-                    if (error != null || DateTime.Now > dtEnd)
-                    {
-                        error = error ?? new TimeoutException("No " + (steps.Count > 0 ? steps.Peek().Form : "end") + " over " + top.GetType().Name);
-                        top.DialogResult = DialogResult.Cancel;
-                    }
-                    else if (steps.Count > 0 && steps.Peek().Form == top.GetType().Name)
-                    {
-                        Step step = steps.Dequeue();
-                        top.BeginInvoke((Action)(() =>
-                        {
-                            try
-                            {
-                                step.Act(top);
-                            }
-                            catch (Exception ex)
-                            {
-                                error = error ?? ex;
-                            }
-                        }));
-                    }
-                };
-                timer.Start();
-                bResult = m_engine.ConfigureEngine(null, type);
-                timer.Stop();
-            });
-            thread.SetApartmentState(ApartmentState.STA);
-            thread.Start();
-            thread.Join();
-            if (error != null)
-                throw new Exception("Dialog step failed", error);
+            m_messages = Dialogs.Run(() => bResult = m_engine.ConfigureEngine(null, type), DialogResult.Yes, dlg => steps.Dequeue()(dlg));
             Assert.Empty(steps);
             return bResult;
+        }
+
+        /// <summary>The message boxes of the last Configure said these texts, in this order.</summary>
+        private void AssertMessages(params string[] arrTexts)
+        {
+            Assert.Equal(arrTexts.Length, m_messages.Count);
+            for (int i = 0; i < arrTexts.Length; i++)
+                Assert.Contains(arrTexts[i], m_messages[i]);
         }
 
         /// <summary>The settings of a type that the engine's next run applies.</summary>
@@ -265,15 +214,14 @@ namespace GaltarixVrsOmniPageOcr.Tests
                     Get<TextEdit>(dlg, "txtEditOverviewSheetName").Text = " ";
                     Click(dlg, "btnOK");
                 }),
-                Answer("Overview"),
                 On("XlsxSettingsDlg", dlg =>
                 {
                     Get<TextEdit>(dlg, "txtEditOverviewSheetName").Text = "Summary";
                     Get<TextEdit>(dlg, "txtEditSheetNamePrefix").Text = string.Empty;
                     Click(dlg, "btnOK");
                 }),
-                Answer("Page"),
                 On("XlsxSettingsDlg", dlg => Click(dlg, "btnCancel"))));
+            AssertMessages("Overview", "Page");
         }
 
         [Fact]
@@ -317,13 +265,13 @@ namespace GaltarixVrsOmniPageOcr.Tests
                     Assert.True(Get<CheckEdit>(dlg, "chkEditPageColor").Checked);
                     Click(dlg, "btnDelete");
                 }),
-                Answer("\"Archive\"", DialogResult.Yes),
                 On("XlsxSettingsDlg", dlg =>
                 {
                     Assert.Equal(new[] { "Default" }, ProfileNames(dlg));
                     Assert.Equal("Default", Get<ComboBoxEdit>(dlg, "cboEditProfileName").Text);
                     Click(dlg, "btnOK");
                 })));
+            AssertMessages("\"Archive\"");
 
             Assert.True(profiles.LoadProfiles());
             Assert.Equal(new[] { "Default" }, profiles.GetXlsxProfiles().Select(p => p.Name));
@@ -339,15 +287,14 @@ namespace GaltarixVrsOmniPageOcr.Tests
                     Get<TextEdit>(dlg, "txtEditProfileName").Text = "  ";
                     Click(dlg, "btnOK");
                 }),
-                Answer("name is empty"),
                 On("SaveAsProfile", dlg =>
                 {
                     Get<TextEdit>(dlg, "txtEditProfileName").Text = "DEFAULT";
                     Click(dlg, "btnOK");
                 }),
-                Answer("\"DEFAULT\" already exists"),
                 On("SaveAsProfile", dlg => Click(dlg, "btnCancel")),
                 On("DocxSettingsDlg", dlg => Click(dlg, "btnCancel"))));
+            AssertMessages("name is empty", "\"DEFAULT\" already exists");
 
             OcrProfileMgr profiles = new OcrProfileMgr();
             Assert.True(profiles.LoadProfiles());
@@ -392,7 +339,6 @@ namespace GaltarixVrsOmniPageOcr.Tests
                     MoveLanguage(dlg, "lbSelectedLanguages", "English", "btnRemove");
                     Click(dlg, "btnOK");
                 }),
-                Answer("is required for OCR"),
                 On("Languages", dlg =>
                 {
                     MoveLanguage(dlg, "lbAvailableLanguages", "Hebrew", "btnAdd");
@@ -403,7 +349,6 @@ namespace GaltarixVrsOmniPageOcr.Tests
                     foreach (string strLanguage in new[] { "German", "French", "Dutch", "Danish", "Finnish", "Swedish" })
                         MoveLanguage(dlg, "lbAvailableLanguages", strLanguage, "btnAdd");
                 }),
-                Answer("up to 5 languages"),
                 On("Languages", dlg =>
                 {
                     Assert.Equal(5, Get<ListBoxControl>(dlg, "lbSelectedLanguages").Items.Count);
@@ -414,6 +359,7 @@ namespace GaltarixVrsOmniPageOcr.Tests
                     Assert.Equal("English", Get<TextEdit>(dlg, "txtEditLanguages").Text);
                     Click(dlg, "btnCancel");
                 })));
+            AssertMessages("is required for OCR", "up to 5 languages");
         }
 
         [Fact]
@@ -454,7 +400,6 @@ namespace GaltarixVrsOmniPageOcr.Tests
                     Get<TextEdit>(dlg, "textEditPassword").Text = "open1234";
                     Click(dlg, "btnOK");
                 }),
-                Answer("must match"),
                 On("ConfirmUserPasswordDlg", dlg =>
                 {
                     Get<TextEdit>(dlg, "textEditPassword").Text = "Open1234";
@@ -466,6 +411,7 @@ namespace GaltarixVrsOmniPageOcr.Tests
                     Get<TextEdit>(dlg, "textEditPassword").Text = "Owner5678";
                     Click(dlg, "btnOK");
                 })));
+            AssertMessages("must match");
 
             string strPdf = Run(OcrType.PDF, "secret.pdf");
             Assert.Contains("/Encrypt", File.ReadAllText(strPdf));
@@ -475,7 +421,7 @@ namespace GaltarixVrsOmniPageOcr.Tests
         [Fact]
         public void PdfPasswordRulesKeepTheDialogOpen()
         {
-            Func<string, string, Step> enter = (strOpen, strPermissions) => On("PdfSettingsDlg", dlg =>
+            Func<string, string, Action<Form>> enter = (strOpen, strPermissions) => On("PdfSettingsDlg", dlg =>
             {
                 SelectItem(Get<ComboBoxEdit>(dlg, "cboEditEncryption"), "AES 256 bits");
                 Get<TextEdit>(dlg, "txtEditOpenPassword").Text = strOpen;
@@ -483,13 +429,10 @@ namespace GaltarixVrsOmniPageOcr.Tests
                 Click(dlg, "btnOK");
             });
             Assert.False(Configure(OcrType.PDF,
-                enter("ab cd", string.Empty), Answer("correct open password"),
-                enter("abc", string.Empty), Answer("no more than 32"),
-                enter("abcd", "wx yz"), Answer("correct permission password"),
-                enter(string.Empty, string.Empty), Answer("Cannot specify empty string"),
-                enter("Same1234", "sAME1234"), Answer("cannot be the same"),
-                enter("Good1234", string.Empty), On("ConfirmUserPasswordDlg", dlg => Click(dlg, "btnCancel")),
+                enter("ab cd", string.Empty), enter("abc", string.Empty), enter("abcd", "wx yz"), enter(string.Empty, string.Empty),
+                enter("Same1234", "sAME1234"), enter("Good1234", string.Empty), On("ConfirmUserPasswordDlg", dlg => Click(dlg, "btnCancel")),
                 On("PdfSettingsDlg", dlg => Click(dlg, "btnCancel"))));
+            AssertMessages("correct open password", "no more than 32", "correct permission password", "Cannot specify empty string", "cannot be the same");
         }
     }
 }
