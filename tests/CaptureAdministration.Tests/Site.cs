@@ -6,6 +6,7 @@ using Microsoft.Win32;
 using Galtarix.AdminDialogs;
 using Galtarix.ASBU.Configuration;
 using Galtarix.IKdoLib;
+using GaltarixVRSAdministrationConsole.Tests;
 using Xunit;
 
 [assembly: CollectionBehavior(DisableTestParallelization = true)]
@@ -43,14 +44,19 @@ namespace CaptureAdministration.Tests
         }
 
         /// <summary>
-        /// Column V of the query's rows in the current site's admin database.
+        /// Column V of the query's rows in the current site's admin database; the values are bound to @p0, @p1, ...
         /// </summary>
-        public string[] Values(string strSql)
+        public string[] Values(string strSql, params object[] arrValues)
         {
             KdoDatabase oDatabase = new KdoDatabase();
             oDatabase.Open(Path.Combine(AscentInfo.ServerPath, "AdminDB.sqlite"));
+            KdoCommand oCommand = oDatabase.GetNewCommand(strSql, CommandType.SQL);
+            for (int i = 0; i < arrValues.Length; i++)
+            {
+                oCommand.AddParameter("p" + i, arrValues[i], 0, ParameterType.kdoParamInput);
+            }
             List<string> oValues = new List<string>();
-            for (IKdoRecordset oRows = oDatabase.GetNewCommand(strSql, CommandType.SQL).OpenRecordset(); !oRows.EOF; oRows.MoveNext())
+            for (IKdoRecordset oRows = oCommand.OpenRecordset(); !oRows.EOF; oRows.MoveNext())
             {
                 oValues.Add(oRows.get_FieldValueString("V"));
             }
@@ -77,7 +83,7 @@ namespace CaptureAdministration.Tests
         public string Export(params string[] arrNames)
         {
             string strCab = File("Export.cab");
-            using (new Ui().On<BatchExportDialog>(oForm =>
+            Dialogs.Run(() => AdminHost.Program.Main(new[] { "export" }), System.Windows.Forms.DialogResult.OK, oForm =>
             {
                 oForm.Get<System.Windows.Forms.TextBox>("txtSaveAs").Text = strCab;
                 System.Windows.Forms.ListBox lstAvailable = oForm.Get<System.Windows.Forms.ListBox>("lstAvailableBC");
@@ -87,10 +93,7 @@ namespace CaptureAdministration.Tests
                     oForm.Press("buttonAdd");
                 }
                 oForm.Press("buttonExport");
-            }))
-            {
-                AdminHost.Program.Main(new[] { "export" });
-            }
+            });
             return strCab;
         }
 

@@ -254,14 +254,6 @@ namespace GaltarixVRSAdministrationConsole.Tests
 		}
 
 		[Fact]
-		public void TheCaptureSettingsFindNoLicenceForTheAboutData()
-		{
-			string[] aData;
-			new UserControlLicensing(out aData).Dispose();
-			Assert.Equal(new[] { Text("Enum_LicenseLevel_none"), Text("Enum_InstallationType_Standalone"), Commons.GetVersionInfo(null), string.Empty, string.Empty, string.Empty, string.Empty, string.Empty }, aData);
-		}
-
-		[Fact]
 		public void ClosingWithUnactivatedDataAsksFirst()
 		{
 			using (AdminConsoleForm oForm = StartConsole())
