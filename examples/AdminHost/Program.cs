@@ -1,4 +1,5 @@
-// Example host of the admin dialogs (009): does the Administration module's part. It opens a session on the
+// Example host of the admin dialogs (009): does the Administration module's part. It applies the work-around
+// for Mono's modal dialog buttons (stubs/MonoFixes), opens a session on the
 // admin database in the server folder (seeding two batch classes when it creates it, except for an import:
 // a new site that receives a package starts empty), registers the example external-field plug-in, and calls
 // the AdminDialogCom entry point its command names.
@@ -21,6 +22,7 @@ namespace AdminHost
         [STAThread]
         public static int Main(string[] args)
         {
+            MonoFixes.ModalButtons.Apply();
             string strCommand = args.Length > 0 ? args[0] : "";
             RegisterPlugin();
             AdminDialogCom oDialogs = new AdminDialogCom();

@@ -43,12 +43,19 @@ namespace CaptureAdministration.Tests
                 string strCab = oSite.Export("Invoices", "Orders");
                 oSite.Use("B");
                 string[] arrUrlUses = null;
+                bool bImported = false;
                 List<string> oBoxes = Dialogs.Run(() => AdminHost.Program.Main(new[] { "import", strCab }), DialogResult.OK, oForm =>
                 {
-                    if (oForm is BatchImportDialog)
+                    if (oForm is BatchImportDialog && bImported)
+                    {
+                        // The dialog stays open after the licence server's message on the profile refresh: Cancel closes it.
+                        oForm.Press("buttonCancel");
+                    }
+                    else if (oForm is BatchImportDialog)
                     {
                         oForm.Press("buttonAddAll");
                         oForm.Press("buttonImport");
+                        bImported = true;
                     }
                     else if (oForm is DataSubstitutionForm)
                     {
@@ -121,11 +128,20 @@ namespace CaptureAdministration.Tests
                 });
                 oSite.WriteConfig(@"<ACConfig><AdminDataSubstitution><Replace Old='C:\Capture\Images\Invoices' New='E:\Images\Invoices'/></AdminDataSubstitution></ACConfig>");
                 // The saved rules apply silently: a substitution window would fail the type check.
+                bool bImported = false;
                 List<string> oBoxes = Dialogs.Run(() => AdminHost.Program.Main(new[] { "import", strCab }), DialogResult.OK, oForm =>
                 {
-                    Assert.IsType<BatchImportDialog>(oForm).Get<RadioButton>(strMode).Checked = true;
-                    oForm.Press("buttonAddAll");
-                    oForm.Press("buttonImport");
+                    BatchImportDialog oImport = Assert.IsType<BatchImportDialog>(oForm);
+                    if (bImported)
+                    {
+                        // Kept open after the licence server's message, as on a new site.
+                        oImport.Press("buttonCancel");
+                        return;
+                    }
+                    oImport.Get<RadioButton>(strMode).Checked = true;
+                    oImport.Press("buttonAddAll");
+                    oImport.Press("buttonImport");
+                    bImported = true;
                 });
 
                 Assert.Single(oBoxes);
@@ -205,7 +221,7 @@ namespace CaptureAdministration.Tests
         }
 
         [Fact]
-        public void BatchClassLockedByAnotherStationIsNotExported()
+        public void BatchClassLockedByAnotherStationIsExportedOnlyAfterItIsReleased()
         {
             using (Site oSite = new Site())
             {
@@ -215,16 +231,27 @@ namespace CaptureAdministration.Tests
                 Directory.CreateDirectory(Path.GetDirectoryName(strLock));
                 File.WriteAllText(strLock, "");
                 string strCab = oSite.File("Locked.cab");
+                bool bCabAfterMessage = true;
                 List<string> oBoxes = Dialogs.Run(() => AdminHost.Program.Main(new[] { "export" }), DialogResult.OK, oForm =>
                 {
-                    oForm.Get<TextBox>("txtSaveAs").Text = strCab;
-                    oForm.Press("buttonAddAll");
-                    oForm.Press("buttonExport");
+                    if (File.Exists(strLock))
+                    {
+                        oForm.Get<TextBox>("txtSaveAs").Text = strCab;
+                        oForm.Press("buttonAddAll");
+                        oForm.Press("buttonExport");
+                        bCabAfterMessage = File.Exists(strCab);
+                        // The dialog stays open and is handed back: the other station releases and Export is pressed again.
+                        File.Delete(strLock);
+                    }
+                    else
+                    {
+                        oForm.Press("buttonExport");
+                    }
                 });
 
                 Assert.Contains("already locked", oBoxes.Single());
-                Assert.False(File.Exists(strCab));
-                Assert.True(File.Exists(strLock));
+                Assert.False(bCabAfterMessage);
+                Assert.True(File.Exists(strCab));
             }
         }
 
