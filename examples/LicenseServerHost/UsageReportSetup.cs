@@ -26,11 +26,11 @@ namespace LicenseServerHost
         /// <summary>
         /// The report's table and its columns, in the order the writer inserts them.
         /// </summary>
-        internal static string Table => Insert.Groups[1].Value;
+        internal static string Table => sm_oInsert.Groups[1].Value;
 
-        internal static string[] Columns => Insert.Groups[2].Value.Split(',').Select(s => s.Trim()).ToArray();
+        internal static string[] Columns => sm_oInsert.Groups[2].Value.Split(',').Select(s => s.Trim()).ToArray();
 
-        private static Match Insert => Regex.Match(StringDecoder.Decode("ᒲᒷᒼᒮᒻᒽᒉᒲᒷᒽᒸᒉᒾᓜᓊᓐᓎᓜᒑᒭᓊᓝᓎᒽᓒᓖᓎᒕᒼᓎᓛᓒᓊᓕᒷᓞᓖᓋᓎᓛᒕᒶᓊᓌᓑᓒᓗᓎᒷᓊᓖᓎᒕᒲᒹᒪᓍᓍᓛᓎᓜᓜᒕᒵᓒᓌᓎᓗᓜᓎᒲᓍᒕᒵᓒᓌᓎᓗᓜᓎᒷᓊᓖᓎᒕᒾᓜᓊᓐᓎᒕᒬᓞᓛᓛᓎᓗᓝᒿᓘᓕᓞᓖᓎᒕᒮᓟᓎᓗᓝᒕᒵᓘᓐᒲᓗᓝᓎᓛᓟᓊᓕᒕᒬᓑᓎᓌᓔᒼᓞᓖᒒᒉᒿᒪᒵᒾᒮᒼᒑᒩᓍᓝᒕᒉᒩᒼᓎᓛᓒᓊᓕᒷᓞᓖᓋᓎᓛᒕᒉᒩᒶᓊᓌᓑᓒᓗᓎᒷᓊᓖᓎᒕᒉᒩᒲᓙᒪᓍᓍᓛᓎᓜᓜᒕᒉᒩᒵᓒᓌᓎᓗᓜᓎᒲᓍᒕᒉᒩᒵᓒᓌᓎᓗᓜᓎᒷᓊᓖᓎᒕᒉᒩᒾᓜᓊᓐᓎᒕᒉᒩᒬᓞᓛᓛᓎᓗᓝᒿᓘᓕᓞᓖᓎᒕᒉᒩᒮᓟᓎᓗᓝᒕᒉᒩᒵᓘᓐᒲᓗᓝᓎᓛᓟᓊᓕᒕᒉᒩᒬᓑᓎᓌᓔᓜᓞᓖᒒ"), @"INTO\s+(\w+)\s*\(([^)]*)\)", RegexOptions.IgnoreCase);
+        private static readonly Match sm_oInsert = Regex.Match(StringDecoder.Decode("ᒲᒷᒼᒮᒻᒽᒉᒲᒷᒽᒸᒉᒾᓜᓊᓐᓎᓜᒑᒭᓊᓝᓎᒽᓒᓖᓎᒕᒼᓎᓛᓒᓊᓕᒷᓞᓖᓋᓎᓛᒕᒶᓊᓌᓑᓒᓗᓎᒷᓊᓖᓎᒕᒲᒹᒪᓍᓍᓛᓎᓜᓜᒕᒵᓒᓌᓎᓗᓜᓎᒲᓍᒕᒵᓒᓌᓎᓗᓜᓎᒷᓊᓖᓎᒕᒾᓜᓊᓐᓎᒕᒬᓞᓛᓛᓎᓗᓝᒿᓘᓕᓞᓖᓎᒕᒮᓟᓎᓗᓝᒕᒵᓘᓐᒲᓗᓝᓎᓛᓟᓊᓕᒕᒬᓑᓎᓌᓔᒼᓞᓖᒒᒉᒿᒪᒵᒾᒮᒼᒑᒩᓍᓝᒕᒉᒩᒼᓎᓛᓒᓊᓕᒷᓞᓖᓋᓎᓛᒕᒉᒩᒶᓊᓌᓑᓒᓗᓎᒷᓊᓖᓎᒕᒉᒩᒲᓙᒪᓍᓍᓛᓎᓜᓜᒕᒉᒩᒵᓒᓌᓎᓗᓜᓎᒲᓍᒕᒉᒩᒵᓒᓌᓎᓗᓜᓎᒷᓊᓖᓎᒕᒉᒩᒾᓜᓊᓐᓎᒕᒉᒩᒬᓞᓛᓛᓎᓗᓝᒿᓘᓕᓞᓖᓎᒕᒉᒩᒮᓟᓎᓗᓝᒕᒉᒩᒵᓘᓐᒲᓗᓝᓎᓛᓟᓊᓕᒕᒉᒩᒬᓑᓎᓌᓔᓜᓞᓖᒒ"), @"INTO\s+(\w+)\s*\(([^)]*)\)", RegexOptions.IgnoreCase);
 
         /// <summary>
         /// Writes the configuration file when it is missing, then creates the table when it is

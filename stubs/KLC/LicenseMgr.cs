@@ -1,8 +1,8 @@
 // Stand-in for the licensing client library (ValnoRex KLC), which cannot be had here. The SAL
 // licence server it talks to is the project's own (022): a ping reaches it over .NET Remoting at
 // the configured name, on the server's default port and under its own URI (a hidden name, decoded
-// as SALicSvr decodes it). Nothing else is asked
-// of it, so nothing is learnt from it and no licence is granted.
+// as SALicSvr decodes it). Nothing else is asked of it, so nothing is learnt from it and no licence
+// is granted.
 using System;
 using System.Security.Cryptography;
 using System.Text;
