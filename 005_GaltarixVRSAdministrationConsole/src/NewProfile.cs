@@ -109,7 +109,8 @@ namespace Galtarix.VRS.Administration.Console.ProfileManager
     /// <summary>  
     /// Called when [new profile name validated].  
     /// </summary>  
-    protected virtual void OnNewProfileNameValidated()
+    /// <returns>False when the user declines to replace an existing profile.</returns>
+    protected virtual bool OnNewProfileNameValidated()
     {
       // Did the user enter an existing profile name?  
       if (m_ProfList.IsExistingProfile(NewProfileName))
@@ -122,12 +123,17 @@ namespace Galtarix.VRS.Administration.Console.ProfileManager
           // is changed.
           m_ProfList.ReplaceProfile(NewProfileName);
         }
+        else
+        {
+          return false;
+        }
       }
       else
       {
         // Add new profile.  
         m_ProfList.AddProfile(NewProfileName);
       }
+      return true;
     }
 
     #endregion
@@ -193,8 +199,13 @@ namespace Galtarix.VRS.Administration.Console.ProfileManager
       }
       else
       {
-        // Only this branch leaves the result at OK.
-        OnNewProfileNameValidated();
+        // Only this branch can leave the result at OK. Declining to replace an existing profile
+        // keeps the dialog open for another name.
+        if (!OnNewProfileNameValidated())
+        {
+          dr = DialogResult.None;
+          textProfileName.Focus();
+        }
       }
 
       // None keeps the modal dialog open for another try; OK closes it.

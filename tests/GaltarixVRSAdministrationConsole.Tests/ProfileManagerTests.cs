@@ -166,6 +166,22 @@ namespace GaltarixVRSAdministrationConsole.Tests
 				Assert.Equal(new[] { "Profile Exists: The profile sales already exists. Do you want to replace it?" }, oMessages);
 				Assert.Equal(new[] { "Default settings", "Sales" }, ProfileRows());
 				Assert.Equal("16867334/0/0=18|changed", File.ReadAllText(Path.Combine(Commons.ProfilesFolder, "Sales.cps")).Trim());
+
+				// No replaces nothing and hands the dialog back for another name.
+				SetSetting("again");
+				int nShown = 0;
+				Dialogs.Run(() => Button(oForm, "simpleButtonSaveAs").PerformClick(), DialogResult.No, oDialog =>
+				{
+					if (nShown++ > 0)
+					{
+						Find<SimpleButton>(oDialog, "simpleButtonCancel").PerformClick();
+						return;
+					}
+					Find<TextEdit>(oDialog, "textProfileName").Text = "sales";
+					Find<SimpleButton>(oDialog, "simpleButtonOK").PerformClick();
+				});
+				Assert.Equal(2, nShown);
+				Assert.Equal("16867334/0/0=18|changed", File.ReadAllText(Path.Combine(Commons.ProfilesFolder, "Sales.cps")).Trim());
 			}
 		}
 
