@@ -344,7 +344,7 @@ namespace Galtarix.VRS.Administration.Console.ProfileManager
       {
         // This skips the first dash and one character after it: "F1 - Default settings" has its
         // dash at 3, leaving "Default settings".
-        return String.Equals(profile.Substring(idx + 2), c_DefaultSettings, StringComparison.InvariantCultureIgnoreCase);
+        return idx + 2 <= profile.Length && String.Equals(profile.Substring(idx + 2), c_DefaultSettings, StringComparison.InvariantCultureIgnoreCase);
       }
     }
 

@@ -130,6 +130,14 @@ namespace GaltarixVRSAdministrationConsole.Tests
 				Assert.False(Button(oForm, "simpleButtonDelete").Enabled);
 				Assert.True(Button(oForm, "simpleButtonLoad").Enabled);
 			}
+
+			// A name ending in its only dash is no default profile.
+			AddProfile("Scan-", "x");
+			using (AdminConsoleForm oForm = StartConsole())
+			{
+				SelectOnly(oForm, "Scan-");
+				Assert.True(Button(oForm, "simpleButtonSave").Enabled);
+			}
 		}
 
 		[Fact]
