@@ -899,10 +899,11 @@ namespace Galtarix.VRS.Administration.Console.ScannerConfiguration
 				}
 				if (!m_ScannerData.ScannerExists(m_CurrentDefaultScanner))
 				{
-					// The busy form is the owner because this runs during LoadScannerInformation
-					// while the busy form is still shown. The default is cleared only if the user
+					// The busy form is the owner while it is still shown during LoadScannerInformation;
+					// otherwise this control is. The default is cleared only if the user
 					// says Yes and the reset returns 0.
-					if (MsgBox.AskQuestion(m_BusyForm, string.Format(Resources.Warning_SystemClearDefaultScanner, m_CurrentDefaultScanner), Resources.DialogTitle_ConfigurationError, MessageBoxDefaultButton.Button2) == DialogResult.Yes)
+					Control owner = (m_BusyForm != null && !m_BusyForm.IsDisposed) ? m_BusyForm : (Control)this;
+					if (MsgBox.AskQuestion(owner, string.Format(Resources.Warning_SystemClearDefaultScanner, m_CurrentDefaultScanner), Resources.DialogTitle_ConfigurationError, MessageBoxDefaultButton.Button2) == DialogResult.Yes)
 					{
 						if (ScannerConfigUtils.ScannerConfig_ResetDefaultScanner() == 0)
 						{
