@@ -84,32 +84,32 @@ namespace Galtarix.AscentCapture.AdminDataSubstitution
                 // character after it, so "OCR Storage Folder 2" gives index 2. Only indexes 0 to 9
                 // can be read, and if the character is not a digit, TryParse leaves the index at
                 // 0.
-                int.TryParse(strDestination.Substring(ReleaseLink.c_strOCR_STORAGE_FOLDER.Length + 1, 1), out m_nIndex);
+                if (strDestination.Length > ReleaseLink.c_strOCR_STORAGE_FOLDER.Length + 1) int.TryParse(strDestination.Substring(ReleaseLink.c_strOCR_STORAGE_FOLDER.Length + 1, 1), out m_nIndex);
             }
             else if ((!string.IsNullOrEmpty(strDestination)) && strDestination.StartsWith(ReleaseLink.c_strPDF_STORAGE_FOLDER))
             {
                 m_eType = StorageFolderType.PDF;
-                int.TryParse(strDestination.Substring(ReleaseLink.c_strPDF_STORAGE_FOLDER.Length + 1, 1), out m_nIndex);
+                if (strDestination.Length > ReleaseLink.c_strPDF_STORAGE_FOLDER.Length + 1) int.TryParse(strDestination.Substring(ReleaseLink.c_strPDF_STORAGE_FOLDER.Length + 1, 1), out m_nIndex);
             }
             else if ((!string.IsNullOrEmpty(strDestination)) && strDestination.StartsWith(ReleaseLink.c_strIMG_STORAGE_FOLDER))
             {
                 m_eType = StorageFolderType.IMAGE;
-                int.TryParse(strDestination.Substring(ReleaseLink.c_strIMG_STORAGE_FOLDER.Length + 1, 1), out m_nIndex);
+                if (strDestination.Length > ReleaseLink.c_strIMG_STORAGE_FOLDER.Length + 1) int.TryParse(strDestination.Substring(ReleaseLink.c_strIMG_STORAGE_FOLDER.Length + 1, 1), out m_nIndex);
             }
             else if ((!string.IsNullOrEmpty(strDestination)) && strDestination.StartsWith(ReleaseLink.c_strDEFAULT_STORAGE_FOLDER))
             {
                 m_eType = StorageFolderType.DEFAULT;
-                int.TryParse(strDestination.Substring(ReleaseLink.c_strDEFAULT_STORAGE_FOLDER.Length + 1, 1), out m_nIndex);
+                if (strDestination.Length > ReleaseLink.c_strDEFAULT_STORAGE_FOLDER.Length + 1) int.TryParse(strDestination.Substring(ReleaseLink.c_strDEFAULT_STORAGE_FOLDER.Length + 1, 1), out m_nIndex);
             }
             else if ((!string.IsNullOrEmpty(strDestination)) && strDestination.StartsWith(ReleaseLink.c_strINDEX_STORAGE_FOLDER))
             {
                 m_eType = StorageFolderType.INDEX;
-                int.TryParse(strDestination.Substring(ReleaseLink.c_strINDEX_STORAGE_FOLDER.Length + 1, 1), out m_nIndex);
+                if (strDestination.Length > ReleaseLink.c_strINDEX_STORAGE_FOLDER.Length + 1) int.TryParse(strDestination.Substring(ReleaseLink.c_strINDEX_STORAGE_FOLDER.Length + 1, 1), out m_nIndex);
             }
             else if ((!string.IsNullOrEmpty(strDestination)) && strDestination.StartsWith(ReleaseLink.c_strDEFAULT_FILE_NAME))
             {
                 m_eType = StorageFolderType.DEFAULT_FILE_NAME;
-                int.TryParse(strDestination.Substring(ReleaseLink.c_strDEFAULT_FILE_NAME.Length + 1, 1), out m_nIndex);
+                if (strDestination.Length > ReleaseLink.c_strDEFAULT_FILE_NAME.Length + 1) int.TryParse(strDestination.Substring(ReleaseLink.c_strDEFAULT_FILE_NAME.Length + 1, 1), out m_nIndex);
             }
             else
             {
