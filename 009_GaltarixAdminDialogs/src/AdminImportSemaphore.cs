@@ -61,6 +61,7 @@ namespace Galtarix.AdminDialogs {
                     // batch classes are locked only once because of the ID checks.
                     SeizeBatchClassDocs(oBatchDef);
                     SeizeBatchClassFolders(oBatchDef);
+                    SeizeBatchClassFieldTypes();
                 }
             }
         }
