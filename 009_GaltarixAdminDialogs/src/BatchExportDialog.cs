@@ -372,12 +372,18 @@ namespace Galtarix.AdminDialogs
 				Utility.ShowExclamationBox(objComExce.Message);
 				Utility.LogError(objComExce.Source, (short)objComExce.ErrorCode, objComExce.Message);
 
+				// Release the lock on the batch classes already locked
+				UnlockBatchClassesAfterExport();
+
 				DialogResult = DialogResult.Abort;
 			}
 			catch (DorvolinException objDorvolinExce)
 			{
 				Utility.ShowExclamationBox(objDorvolinExce.Message);
 				Utility.LogError(objDorvolinExce.Source, (short)objDorvolinExce.Error, objDorvolinExce.Message);
+
+				// Release the lock on the batch classes already locked
+				UnlockBatchClassesAfterExport();
 
 				DialogResult = DialogResult.Abort;
 			}

@@ -32,6 +32,17 @@ namespace CaptureAdministration.Tests
                     Assert.Equal("Order export", (string) oPackage.Descendants("ReleaseSetup").Single().Attribute("Name"));
                 }
                 Assert.Empty(Directory.GetFiles(Path.Combine(AscentInfo.ServerPath, "Locks")));
+
+                // A selected class deleted after the dialog opened aborts the export, and the classes locked before it are released.
+                List<string> oBoxes = Dialogs.Run(() => AdminHost.Program.Main(new[] { "export" }), DialogResult.OK, oForm =>
+                {
+                    oForm.Get<TextBox>("txtSaveAs").Text = oSite.File("Missing.cab");
+                    oForm.Press("buttonAddAll");
+                    oSite.Values("DELETE FROM BatchDef WHERE Name = 'Orders'");
+                    oForm.Press("buttonExport");
+                });
+                Assert.Contains("do not exist", oBoxes.Single());
+                Assert.Empty(Directory.GetFiles(Path.Combine(AscentInfo.ServerPath, "Locks")));
             }
         }
 
