@@ -141,7 +141,7 @@ namespace Galtarix.AdminDialogs
 
         private bool ValidateItemData(string strUser, string strPassword, string strConfirmPassword, int nLine)
         {
-            // Values arrive trimmed, so a user name of only spaces is rejected too. An empty
+            // User names arrive trimmed, so a user name of only spaces is rejected too. An empty
             // password is accepted when the confirmation is also empty.
             if(strUser.Equals(""))
             {
@@ -184,7 +184,11 @@ namespace Galtarix.AdminDialogs
             }
             else
             {
-                // Trimming also drops leading and trailing spaces from passwords.
+                // User names are trimmed; passwords are kept exactly as entered.
+                if (nColumn == cm_nPassword_Index || nColumn == cm_nConfirmPassword_Index)
+                {
+                    return oCellValue.ToString();
+                }
                 return (oCellValue.ToString().Trim());
             }
         }
