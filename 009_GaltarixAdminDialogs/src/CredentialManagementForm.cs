@@ -305,9 +305,11 @@ namespace Galtarix.AdminDialogs
 					SaveExportCredentials();
 					m_oDatabase.CommitTransaction();
 				}
-				catch (System.Exception)
+				catch (System.Exception ex)
 				{
 					m_oDatabase.RollbackTransaction();
+					MessageBox.Show(ex.Message, this.Text, MessageBoxButtons.OK, MessageBoxIcon.Error);
+					return;
 				}
 				this.DialogResult = DialogResult.OK;
 				Close();
@@ -734,6 +736,8 @@ namespace Galtarix.AdminDialogs
 				oReleaseSetupInfo.m_strDocClassName = oCurReleaseSetupInfo.m_strDocClassName;
 				oReleaseSetupInfo.m_strObjectID = oCurReleaseSetupInfo.m_strObjectID;
 				oReleaseSetupInfo.m_bEnhancedEncryption = oCurReleaseSetupInfo.m_bEnhancedEncryption;
+				oReleaseSetupInfo.m_bEnableEncryption = oCurReleaseSetupInfo.m_bEnableEncryption;
+				oReleaseSetupInfo.m_strSetupProgID = oCurReleaseSetupInfo.m_strSetupProgID;
 
 				foreach(ExportCredentialsInfo oCurCredential in m_oExportCredentialsCol)
 				{
