@@ -80,7 +80,7 @@ namespace ValnoRex.TotalAgility.ProxyCommon.Logging
 
         private static string GetFormat(string initializeData)
         {
-            if (string.IsNullOrEmpty(initializeData))
+            if (initializeData == null)
             {
                 throw new ArgumentNullException("initializeData");
             }
