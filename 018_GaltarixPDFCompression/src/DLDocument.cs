@@ -825,7 +825,12 @@ namespace Galtarix.PDFCompression
                                     }
                                     CopyTexts((element as Container).Content, container.Content, bIncludePath, bTextUnderImage);
                                     if (container.Content.NumElements > 0)
-                                        destContent.AddElement(container);
+                                    {
+                                        if (bTextUnderImage)
+                                            destContent.AddElement(container, -1);
+                                        else
+                                            destContent.AddElement(container);
+                                    }
                                 }
                             }
                             else
@@ -840,7 +845,12 @@ namespace Galtarix.PDFCompression
                                         }
                                         CopyTexts((element as Form).Content, form.Content, bIncludePath, bTextUnderImage);
                                         if (form.Content.NumElements > 0)
-                                            destContent.AddElement(form);
+                                        {
+                                            if (bTextUnderImage)
+                                                destContent.AddElement(form, -1);
+                                            else
+                                                destContent.AddElement(form);
+                                        }
                                     }
                                 }
                                 else
@@ -855,7 +865,12 @@ namespace Galtarix.PDFCompression
                                             }
                                             CopyTexts((element as Group).Content, group.Content, bIncludePath, bTextUnderImage);
                                             if (group.Content.NumElements > 0)
-                                                destContent.AddElement(group);
+                                            {
+                                                if (bTextUnderImage)
+                                                    destContent.AddElement(group, -1);
+                                                else
+                                                    destContent.AddElement(group);
+                                            }
                                         }
                                     }
                                 }
@@ -961,15 +976,15 @@ namespace Galtarix.PDFCompression
 
         /// <summary>
         /// Effective DPI is pixels divided by placed size in inches. For example, a 2400 px wide
-        /// image placed with Matrix.A = 576 points (8 in) gives 2400 * 72 / 576 = 300 DPI. Abs
-        /// handles flipped matrices, and a zero A or D yields infinity.
+        /// image placed with Matrix.A = 576 points (8 in) gives 2400 * 72 / 576 = 300 DPI. The
+        /// length of each matrix axis is used, so flipped and rotated placements are handled.
         /// </summary>
         private Tuple<int, int> GetImageDpi(Image img)
         {
             double inputImgWidth = img.Width * 72.0;
             double inputImgHeight = img.Height * 72.0;
-            double xDPI = Math.Abs(inputImgWidth / img.Matrix.A);
-            double yDPI = Math.Abs(inputImgHeight / img.Matrix.D);
+            double xDPI = Math.Abs(inputImgWidth / Math.Sqrt(img.Matrix.A * img.Matrix.A + img.Matrix.B * img.Matrix.B));
+            double yDPI = Math.Abs(inputImgHeight / Math.Sqrt(img.Matrix.C * img.Matrix.C + img.Matrix.D * img.Matrix.D));
             return new Tuple<int, int>((int)Math.Round(xDPI), (int)Math.Round(yDPI));
         }
 
@@ -1538,7 +1553,7 @@ namespace Galtarix.PDFCompression
                 string profileFile = System.IO.Path.Combine(resourceDirectory, "Color") + System.IO.Path.DirectorySeparatorChar + "Profiles" + System.IO.Path.DirectorySeparatorChar + "AdobeRGB1998.icc";
                 using (PDFArray oia = new PDFArray(doc, false))
                 {
-                    using (FileStream fileStream = new FileStream(profileFile, FileMode.Open))
+                    using (FileStream fileStream = new FileStream(profileFile, FileMode.Open, FileAccess.Read, FileShare.Read))
                     {
                         using (PDFStream profileStream = new PDFStream(fileStream, doc, null, null))
                         {
