@@ -175,11 +175,11 @@ namespace Galtarix.Vrs.Ocr
 
             if (theobj.AllowPrint != other.AllowPrint) { return false; }
 
-            // Passwords are compared ordinally and ignoring case, so two passwords differing only
-            // in letter case count as equal here.
-            if (string.Compare(theobj.OpenPassword, other.OpenPassword, StringComparison.OrdinalIgnoreCase) != 0) { return false; }
+            // Passwords are compared ordinally and with case, so two passwords differing only
+            // in letter case count as different here.
+            if (string.Compare(theobj.OpenPassword, other.OpenPassword, StringComparison.Ordinal) != 0) { return false; }
 
-            if (string.Compare(theobj.PermissionPassword, other.PermissionPassword, StringComparison.OrdinalIgnoreCase) != 0) { return false; }
+            if (string.Compare(theobj.PermissionPassword, other.PermissionPassword, StringComparison.Ordinal) != 0) { return false; }
 
             if (theobj.Compatibility != other.Compatibility) { return false; }
 
