@@ -4,6 +4,7 @@ using System.Linq;
 using System.Reflection;
 using System.Windows.Forms;
 using System.Security;
+using System.Runtime.InteropServices;
 
 namespace Galtarix.Vrs.Ocr
 {
@@ -37,6 +38,10 @@ namespace Galtarix.Vrs.Ocr
         private static object sm_objectLck = new object();
         private static OcrEngineLoader m_oInstance = null;
         private OCREngineFactory m_oOnlyOneOCREngineFactory;
+
+        [DllImport("mscoree.dll", CharSet = CharSet.Unicode)]
+        [return: MarshalAs(UnmanagedType.U1)]
+        private static extern bool StrongNameSignatureVerificationEx(string wszFilePath, [MarshalAs(UnmanagedType.U1)] bool fForceVerification, [MarshalAs(UnmanagedType.U1)] ref bool pfWasVerified);
         
         private OcrEngineLoader()
         {
@@ -137,6 +142,22 @@ namespace Galtarix.Vrs.Ocr
             } 
         }
 
+        // Verifies the strong-name signature of the file. Mono has no mscoree.dll; there its own
+        // Mono.Security library verifies the signature against the public key.
+        private static bool IsSignatureValid(string strFullPath, byte[] publickeys)
+        {
+            bool bWasVerified = false;
+            try
+            {
+                return StrongNameSignatureVerificationEx(strFullPath, true, ref bWasVerified);
+            }
+            catch (DllNotFoundException)
+            {
+                Type oStrongName = Type.GetType("Mono.Security.StrongName, Mono.Security, Version=4.0.0.0, Culture=neutral, PublicKeyToken=0738eb9f132ed756", true);
+                return (bool)oStrongName.GetMethod("Verify", new Type[] { typeof(string) }).Invoke(Activator.CreateInstance(oStrongName, publickeys), new object[] { strFullPath });
+            }
+        }
+
         // Verify the assembly is signed with specific private key.
         // If it does, return true and the engine factory implementation's Type.
         private bool VerifyAndLoad(String strFullPath, byte[] publickeys, ref Type oType)
@@ -150,7 +171,7 @@ namespace Galtarix.Vrs.Ocr
                 byte[] asmpublickeys = asmName.GetPublicKey();
                 if (publickeys != null && asmpublickeys != null && publickeys.Length == asmpublickeys.Length)
                 {
-                    if (publickeys.SequenceEqual(asmpublickeys))
+                    if (publickeys.SequenceEqual(asmpublickeys) && IsSignatureValid(strFullPath, asmpublickeys))
                     {
                         Assembly theAssembly = Assembly.LoadFrom(strFullPath);
                         Type[] asmTypes = null;
