@@ -36,10 +36,10 @@ namespace Galtarix.Vrs.Ocr
             PageColor = other.PageColor;
 
             // Sets the overview sheet name of Xlsx OCR profile settings.
-            OverviewSheetName = string.Copy(other.OverviewSheetName);
+            OverviewSheetName = other.OverviewSheetName == null ? null : string.Copy(other.OverviewSheetName);
 
             // Sets string to be added at front of the sheet.
-            SheetNamePrefix = string.Copy(other.SheetNamePrefix);
+            SheetNamePrefix = other.SheetNamePrefix == null ? null : string.Copy(other.SheetNamePrefix);
 
             // Sets the bullets option.
             Bullets = other.Bullets;
