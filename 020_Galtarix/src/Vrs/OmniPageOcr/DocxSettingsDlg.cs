@@ -625,9 +625,12 @@ namespace Galtarix.Vrs.OmniPageOcr
 		{
 			// Fill profiles combo box
 			List<string> profileNames = new List<string>();
-			foreach( var profile in m_oDocxOcrProfiles )
+			if( m_oDocxOcrProfiles != null )
 			{
-				profileNames.Add( profile.Name );
+				foreach( var profile in m_oDocxOcrProfiles )
+				{
+					profileNames.Add( profile.Name );
+				}
 			}
 			// The combo is refilled from the cached list on every load, so names added or removed
 			// by Save As or Delete appear.
