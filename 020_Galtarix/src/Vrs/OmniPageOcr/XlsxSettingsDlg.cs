@@ -320,6 +320,10 @@ namespace Galtarix.Vrs.OmniPageOcr
       if (OmniPageConstants.IsDefautlProfileActive(m_strActiveProfileName))
         return;
 
+      // Validate currently displayed data
+      if (!ValidateSettingsDlgData())
+        return;
+
       SaveSettingsDlgData();
 
       string strProfileName = Settings.Name;
