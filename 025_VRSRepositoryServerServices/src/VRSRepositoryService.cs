@@ -78,7 +78,7 @@ namespace VRSRepositoryServer.Services
             if (virtualPath.LastIndexOf(".") < 0 && getFileInfo.Profile) virtualPath += c_ProfileExt;
             string filepath = Path.Combine(Profile, virtualPath);
 
-            if (!IsInsideFolder(filepath, ProfilesFolder))
+            if (!IsInsideFolder(filepath, ProfilesFolder) || IsInsideFolder(filepath, PasswordFile) || IsInsideFolder(filepath, Path.Combine(RepositoryDirectory, c_ServiceLog)))
             {
                 Log($"GetFile rejected path {filepath} outside the repository.");
                 return null;
@@ -160,6 +160,7 @@ namespace VRSRepositoryServer.Services
             {
                 Log($"Exception in PutFile attempting to upload file {msg.VirtualPath} to directory {parentDir}.");
                 Log($"Exception: {e.ToString()}");
+                throw;
             }
         }
 
@@ -182,7 +183,7 @@ namespace VRSRepositoryServer.Services
                 virtualPath = splits.Length > 0 ? splits[0] : string.Empty;
             }
 
-            filepath = deleteFileInfo.Profile ? Path.Combine(Profile, virtualPath) : Path.Combine(Path.Combine(Profile, c_APC), virtualPath);
+            filepath = deleteFileInfo.Profile ? Path.Combine(Profile, virtualPath.LastIndexOf(".") < 0 ? virtualPath + c_ProfileExt : virtualPath) : Path.Combine(Path.Combine(Profile, c_APC), virtualPath);
             if (!IsInsideFolder(filepath, ProfilesFolder))
             {
                 Log($"DeleteFile rejected path {filepath} outside the repository.");

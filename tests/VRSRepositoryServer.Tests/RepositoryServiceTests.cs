@@ -63,6 +63,10 @@ namespace VRSRepositoryServer.Tests
 
             Assert.Equal("front settings", Get(VPath("Top", "Scan1"), "Front", true));
             Assert.EndsWith("Front.cps", uploaded);
+
+            // An upload that cannot be written fails at the client too.
+            Directory.CreateDirectory(Path.Combine(m_strRepository, "Top", "Scan1", "Back.cps"));
+            Assert.ThrowsAny<Exception>(() => Put(VPath("Top", "Scan1", "Back.cps"), "back settings"));
         }
 
         [Fact]
