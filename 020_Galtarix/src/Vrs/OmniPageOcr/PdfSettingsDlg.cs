@@ -758,10 +758,12 @@ namespace Galtarix.Vrs.OmniPageOcr
 		private void LoadSettingsDlgData()
 		{
 			List<string> oProfileNames = new List<string>();
-			// This needs m_oPdfOcrProfiles to be loaded; a null list would throw here.
-			foreach (IPdfOcrProfileSettings sets in m_oPdfOcrProfiles)
+			if (m_oPdfOcrProfiles != null)
 			{
-				oProfileNames.Add(sets.Name);
+				foreach (IPdfOcrProfileSettings sets in m_oPdfOcrProfiles)
+				{
+					oProfileNames.Add(sets.Name);
+				}
 			}
 
 			cboEditProfileName.AddComboBoxEditItems(oProfileNames);
