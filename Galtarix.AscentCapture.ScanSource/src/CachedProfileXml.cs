@@ -80,10 +80,10 @@ namespace Galtarix.AscentCapture.ScanSource
 
             using (var oMemoryStream = new MemoryStream())
             {
-                using (var xmlTextWriter1 = new XmlTextWriter(oMemoryStream, new UTF8Encoding()))
+                using (var oXmlTextWriter = new XmlTextWriter(oMemoryStream, new UTF8Encoding()))
                 {
-                    xmlTextWriter1.Formatting = Formatting.Indented;
-                    oSerializer.Serialize(xmlTextWriter1, oSharedProfileFolder);
+                    oXmlTextWriter.Formatting = Formatting.Indented;
+                    oSerializer.Serialize(oXmlTextWriter, oSharedProfileFolder);
                     strContents = Encoding.UTF8.GetString(oMemoryStream.ToArray());
                 }
             }

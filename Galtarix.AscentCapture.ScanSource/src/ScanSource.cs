@@ -1802,10 +1802,8 @@ namespace Galtarix.AscentCapture.ScanSource
             {
                 return;
             }
-            // The variable names run opposite to the extensions: strSyncFile is the .local marker
-            // and strLocalFile is the .sync marker.
-            String strSyncFile = Path.Combine(m_strLocalProfilePath, m_strFSSourceName + cm_strLocalExt);
-            String strLocalFile = Path.Combine(m_strLocalProfilePath, m_strFSSourceName + cm_strSyncExt);
+            String strModifiedFile = Path.Combine(m_strLocalProfilePath, m_strFSSourceName + cm_strLocalExt);
+            String strSyncFile = Path.Combine(m_strLocalProfilePath, m_strFSSourceName + cm_strSyncExt);
 
             // Record when shared profile was archived last
             try
@@ -1817,17 +1815,17 @@ namespace Galtarix.AscentCapture.ScanSource
                     if (bLocal)
                     {
                         // Delete sync file 
-                        if (File.Exists(strLocalFile))
+                        if (File.Exists(strSyncFile))
                         {
-                            File.Delete(strLocalFile);
+                            File.Delete(strSyncFile);
                         }
                                 
                         // Create local (modified) file
-                        using (StreamWriter sw = File.CreateText(strSyncFile))
+                        using (StreamWriter sw = File.CreateText(strModifiedFile))
                         {
                             sw.Close();
                         }
-                        File.SetLastWriteTime(strSyncFile, dtModified);
+                        File.SetLastWriteTime(strModifiedFile, dtModified);
 
                         m_bSourceProfilesAreShared = false;
                         m_bSourceIsModified = true;
@@ -1835,20 +1833,20 @@ namespace Galtarix.AscentCapture.ScanSource
                     else
                     {
                         // Delete local (modified) file 
-                        if (File.Exists(strSyncFile))
+                        if (File.Exists(strModifiedFile))
                         {
-                            File.Delete(strSyncFile);
+                            File.Delete(strModifiedFile);
                         }
                                 
                         // Create sync file
-                        using (StreamWriter sw = File.CreateText(strLocalFile))
+                        using (StreamWriter sw = File.CreateText(strSyncFile))
                         {
                             sw.Close();
                         }
                         // The .sync marker's write time is what LocalProfilesNeedUpdating later
                         // compares with the shared xml entry, so dtModified must be the shared
                         // folder time, not the current time.
-                        File.SetLastWriteTimeUtc(strLocalFile, dtModified.ToUniversalTime());
+                        File.SetLastWriteTimeUtc(strSyncFile, dtModified.ToUniversalTime());
 
                         m_bSourceProfilesAreShared = true;
                         m_bSourceIsModified = false;
@@ -2037,8 +2035,7 @@ namespace Galtarix.AscentCapture.ScanSource
                         {
                             XmlSerializer xs = new XmlSerializer(typeof(SharedProfileFolders));
                             // Now properly decode the text file, if it is encoded with some other incompatible format, this will throw an exception.
-                            Encoding oCurrentCodePage = new UTF8Encoding();
-                            using (StreamReader oxr = new StreamReader(strFilePath, oCurrentCodePage))
+                            using (StreamReader oxr = new StreamReader(strFilePath, new UTF8Encoding()))
                             {
                                 oSharedFolders = (SharedProfileFolders)xs.Deserialize(oxr);
                             }
@@ -2175,13 +2172,13 @@ namespace Galtarix.AscentCapture.ScanSource
                                     cm_strSyncExt,
                                     cm_strExtSettingExt,
                                     cm_strStateFile} );
-                    IEnumerable<String> reExcept =
+                    IEnumerable<String> oImproperFiles =
                     Directory.GetFiles(strFromPath, "*.*", System.IO.SearchOption.AllDirectories)
                     .Where(s => oLstExt.All(e => !s.EndsWith(e)));
 
-                    if (reExcept.Count() > 0)
+                    if (oImproperFiles.Count() > 0)
                     {
-                        foreach (String v in reExcept)
+                        foreach (String v in oImproperFiles)
                         {
                             oFileSystem.DeleteFile(v);
                         }
@@ -2260,15 +2257,15 @@ namespace Galtarix.AscentCapture.ScanSource
                 if (!String.IsNullOrEmpty(strSourceName))
                 {
                     // delete sync, local temporary file
-                    String strDictionary = Path.Combine(strToPath, strSourceName + cm_strLocalExt);
-                    if (oFileSystem.FileExists(strDictionary))
+                    String strMarkerFile = Path.Combine(strToPath, strSourceName + cm_strLocalExt);
+                    if (oFileSystem.FileExists(strMarkerFile))
                     {
-                        oFileSystem.DeleteFile(strDictionary, true);
+                        oFileSystem.DeleteFile(strMarkerFile, true);
                     }
-                    strDictionary = Path.Combine(strToPath, strSourceName + cm_strSyncExt);
-                    if (oFileSystem.FileExists(strDictionary))
+                    strMarkerFile = Path.Combine(strToPath, strSourceName + cm_strSyncExt);
+                    if (oFileSystem.FileExists(strMarkerFile))
                     {
-                        oFileSystem.DeleteFile(strDictionary, true);
+                        oFileSystem.DeleteFile(strMarkerFile, true);
                     }
                 }
             }
@@ -2377,8 +2374,7 @@ namespace Galtarix.AscentCapture.ScanSource
                 {
                     // ACI config for testing will be different from Ascent Capture
                     DataElement ACIServerElement = new DataElement();
-                    var elem = sm_oAcConfig.Read();
-                    ACIServerElement.SetXmlString(elem);
+                    ACIServerElement.SetXmlString(sm_oAcConfig.Read());
 
                     DataElement ServerElement = ACIServerElement.FindChildElementByName("ACIServer");
                     if (ServerElement != null && !ServerElement.IsNull())
@@ -2410,8 +2406,7 @@ namespace Galtarix.AscentCapture.ScanSource
                     {
                         // ACI config for testing will be different from Ascent Capture
                         DataElement ACIServerElement = new DataElement();
-                        var elem = sm_oAcConfig.Read();
-                        ACIServerElement.SetXmlString(elem);
+                        ACIServerElement.SetXmlString(sm_oAcConfig.Read());
 
                         DataElement ServerElement = ACIServerElement.FindChildElementByName("SharedScannerProfile");
                         if (ServerElement != null && !ServerElement.IsNull())
