@@ -203,7 +203,7 @@ namespace Galtarix.AdminDialogs {
 
                 // A null xml makes the plug-in factory show its create dialog. A null result means
                 // the user cancelled or loading failed, and no field is added.
-                var field = FieldFromAssembly(dlg.SelectedItem.Asssembly, null);
+                var field = FieldFromAssembly(dlg.SelectedItem.Assembly, null);
                 if (field == null)
                     return null;
 
@@ -218,7 +218,7 @@ namespace Galtarix.AdminDialogs {
                     // These keys are read back by ShowExternalFieldProperties, and the names must
                     // stay identical in both methods.
                     absField.AddFieldDefCustomStringStorage("Galtarix.ExternalField.Type", dlg.SelectedItem.Name);
-                    absField.AddFieldDefCustomStringStorage("Galtarix.ExternalField.Assembly", dlg.SelectedItem.Asssembly);
+                    absField.AddFieldDefCustomStringStorage("Galtarix.ExternalField.Assembly", dlg.SelectedItem.Assembly);
                     absField.AddFieldDefCustomStringStorage("Galtarix.ExternalField.Data", field.ToXml());
                     session.EndTransaction();
                     return absField;

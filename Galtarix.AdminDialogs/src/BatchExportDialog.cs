@@ -140,10 +140,10 @@ namespace Galtarix.AdminDialogs
 
 		void InitSaveAsPath()
 		{
-			string strLogPath = Environment.GetFolderPath(Environment.SpecialFolder.Personal);
+			string strDocumentsPath = Environment.GetFolderPath(Environment.SpecialFolder.Personal);
 			// The folder is created before the text box and SaveFileDialog point into it, so the
 			// initial directory exists.
-			string strDefaultExportPath = strLogPath + Path.DirectorySeparatorChar + AdminDialogResources.DefaultExportSubDirectory;
+			string strDefaultExportPath = strDocumentsPath + Path.DirectorySeparatorChar + AdminDialogResources.DefaultExportSubDirectory;
 
 			if (!Directory.Exists(strDefaultExportPath))
 			{
@@ -181,7 +181,7 @@ namespace Galtarix.AdminDialogs
 		{
 			// The result is kept in m_oBatchClasses so Dispose can release the COM collection.
 			// Each call replaces the previous reference.
-			m_oBatchClasses = (AbsBatchDefColl)m_oAdminSession.GetBatchDefColl((int)AbsBatchDefVer.absbatchdefverLatestExisting, AbsCollType.abscolltypeUnfiltered);
+			m_oBatchClasses = m_oAdminSession.GetBatchDefColl((int)AbsBatchDefVer.absbatchdefverLatestExisting, AbsCollType.abscolltypeUnfiltered);
 			return m_oBatchClasses;
 		}//GetBatchClassColl()
 

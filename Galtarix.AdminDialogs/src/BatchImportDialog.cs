@@ -263,7 +263,7 @@ namespace Galtarix.AdminDialogs
       private void buttonImport_Click(object sender, EventArgs e)
       {
         int nSelectedBCLstCount = lstSelectedBC.Items.Count;
-        bool bImportKNCSProfiles = chkImportKCNSProfiles.Checked;
+        bool bImportKCNSProfiles = chkImportKCNSProfiles.Checked;
         bool bImportUserProfiles = chkImportUserProfiles.Checked;
 
         try
@@ -293,7 +293,7 @@ namespace Galtarix.AdminDialogs
             m_work.ImportBatchClassAssignmentData = chkImportBCAssignment.Checked;
           }
 
-          m_work.ImportExportKCNSProfile = bImportKNCSProfiles;
+          m_work.ImportExportKCNSProfile = bImportKCNSProfiles;
           m_work.ImportExportUserProfile = bImportUserProfiles;
 
           m_work.DestinationDirectory = AscentInfo.ServerPath;
@@ -365,7 +365,7 @@ namespace Galtarix.AdminDialogs
             m_bSuccessfulImport = frmRel.SuccessfulImport;
 
             // Refresh profile manager data
-            if (bImportKNCSProfiles || nSelectedBCLstCount > 0)
+            if (bImportKCNSProfiles || nSelectedBCLstCount > 0)
             {
               // Update the ACIS Service XML storage to reflect changes in the database
               try

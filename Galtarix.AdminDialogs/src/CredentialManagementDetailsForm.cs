@@ -60,7 +60,7 @@ namespace Galtarix.AdminDialogs
                     oRelInfo.m_strPassword,
                     oRelInfo.m_nRelSetupID.ToString()
                 };
-                int nIndex = dataGridViewDescription.Rows.Add(szItems);
+                dataGridViewDescription.Rows.Add(szItems);
                 // Apply finds setups by the ID text in the last column, so if an ID repeats, only
                 // the last setup with it is kept here.
                 m_oDicRelSetup[oRelInfo.m_nRelSetupID] = oRelInfo;

@@ -416,8 +416,8 @@ namespace Galtarix.AdminDialogs
 			{
 				// Matches on the original user name in column 5, not the edited one, because the
 				// dictionary still holds the loaded names.
-				string strUserName = GetDataGridViewCellString(e.RowIndex, 5, dataGridViewReleaseSetup);
-				string strConnectorType = GetDataGridViewCellString(e.RowIndex, 0, dataGridViewReleaseSetup);
+				string strUserName = GetDataGridViewCellString(e.RowIndex, cm_nUserName_Index, dataGridViewReleaseSetup);
+				string strConnectorType = GetDataGridViewCellString(e.RowIndex, cm_nType_Index, dataGridViewReleaseSetup);
 				List<ReleaseSetupInfo> releaseSetupInfoCol = new List<ReleaseSetupInfo>();
 				
 				foreach(ReleaseSetupInfo oCurReleaseSetupInfo in m_oDicReleaseData.Values)
@@ -513,9 +513,9 @@ namespace Galtarix.AdminDialogs
 				// Ignore READ ONLY ITEM
 				if (!dataGridViewReleaseSetup.Rows[nIndex].Cells[cm_nNewUserName_Index].ReadOnly)
 				{
-					string strUser =  GetDataGridViewCellString(nIndex, 1, dataGridViewReleaseSetup);
-					string strPassword = GetDataGridViewCellString(nIndex, 2, dataGridViewReleaseSetup);
-					string strConfirmPassword = GetDataGridViewCellString(nIndex, 3, dataGridViewReleaseSetup);
+					string strUser =  GetDataGridViewCellString(nIndex, cm_nNewUserName_Index, dataGridViewReleaseSetup);
+					string strPassword = GetDataGridViewCellString(nIndex, cm_nPassword_Index, dataGridViewReleaseSetup);
+					string strConfirmPassword = GetDataGridViewCellString(nIndex, cm_nConfirmPassword_Index, dataGridViewReleaseSetup);
 
 					if (!ValidateItemData(nIndex, strUser, strPassword, strConfirmPassword))
 					{
@@ -794,7 +794,7 @@ namespace Galtarix.AdminDialogs
 		{
 			for (int nIndex = 0; nIndex < dataGridViewReleaseSetup.RowCount; nIndex++ )
 			{			
-				if (!dataGridViewReleaseSetup.Rows[nIndex].Cells[1].ReadOnly)
+				if (!dataGridViewReleaseSetup.Rows[nIndex].Cells[cm_nNewUserName_Index].ReadOnly)
 				{					
 					UpdateDataGridRowToCache(nIndex);
 				}
@@ -807,9 +807,9 @@ namespace Galtarix.AdminDialogs
 			{
 				if (oCurInfo.m_strUserName.Equals(strUser) && oCurInfo.m_strRelSetupType.Equals(strConnectorType))
 				{
-					dataGridViewReleaseSetup.Rows[nIndexRow].Cells[1].Value = oCurInfo.m_strUserNameHistory;
-					dataGridViewReleaseSetup.Rows[nIndexRow].Cells[2].Value = oCurInfo.m_strPasswordHistory;
-					dataGridViewReleaseSetup.Rows[nIndexRow].Cells[3].Value = oCurInfo.m_strConfirmPasswordHistory;
+					dataGridViewReleaseSetup.Rows[nIndexRow].Cells[cm_nNewUserName_Index].Value = oCurInfo.m_strUserNameHistory;
+					dataGridViewReleaseSetup.Rows[nIndexRow].Cells[cm_nPassword_Index].Value = oCurInfo.m_strPasswordHistory;
+					dataGridViewReleaseSetup.Rows[nIndexRow].Cells[cm_nConfirmPassword_Index].Value = oCurInfo.m_strConfirmPasswordHistory;
 				}
 			}
 		}
@@ -822,11 +822,11 @@ namespace Galtarix.AdminDialogs
 			{
 				CredentialsManagementFormHistory oCurInfo = new CredentialsManagementFormHistory();
 
-				oCurInfo.m_strUserName = GetDataGridViewCellString(nIndexRow, 5, dataGridViewReleaseSetup);
-				oCurInfo.m_strRelSetupType = GetDataGridViewCellString(nIndexRow, 0, dataGridViewReleaseSetup);
-				oCurInfo.m_strUserNameHistory = GetDataGridViewCellString(nIndexRow, 1, dataGridViewReleaseSetup);
-				oCurInfo.m_strPasswordHistory = GetDataGridViewCellString(nIndexRow, 2, dataGridViewReleaseSetup);
-				oCurInfo.m_strConfirmPasswordHistory = GetDataGridViewCellString(nIndexRow, 3, dataGridViewReleaseSetup);
+				oCurInfo.m_strUserName = GetDataGridViewCellString(nIndexRow, cm_nUserName_Index, dataGridViewReleaseSetup);
+				oCurInfo.m_strRelSetupType = GetDataGridViewCellString(nIndexRow, cm_nType_Index, dataGridViewReleaseSetup);
+				oCurInfo.m_strUserNameHistory = GetDataGridViewCellString(nIndexRow, cm_nNewUserName_Index, dataGridViewReleaseSetup);
+				oCurInfo.m_strPasswordHistory = GetDataGridViewCellString(nIndexRow, cm_nPassword_Index, dataGridViewReleaseSetup);
+				oCurInfo.m_strConfirmPasswordHistory = GetDataGridViewCellString(nIndexRow, cm_nConfirmPassword_Index, dataGridViewReleaseSetup);
 				
 				m_oCredentialsHistory.Add(oCurInfo);
 			}
@@ -839,12 +839,12 @@ namespace Galtarix.AdminDialogs
 		/// </summary>
 		private void UpdateDataGridRowToCache(int nIndex)
 		{
-			string strUserName = GetDataGridViewCellString(nIndex, 5, dataGridViewReleaseSetup);
+			string strUserName = GetDataGridViewCellString(nIndex, cm_nUserName_Index, dataGridViewReleaseSetup);
 			string strConnectorType = GetDataGridViewCellString(nIndex, cm_nType_Index, dataGridViewReleaseSetup);
 			string strUser = GetDataGridViewCellString(nIndex, cm_nNewUserName_Index, dataGridViewReleaseSetup);			
 			string strPassword = GetDataGridViewCellString(nIndex, cm_nPassword_Index, dataGridViewReleaseSetup);
 			string strConfirmPassword = GetDataGridViewCellString(nIndex, cm_nConfirmPassword_Index, dataGridViewReleaseSetup);
-			Dictionary<int, ReleaseSetupInfo> m_oDicReleaseDataNext = new Dictionary<int, ReleaseSetupInfo>();
+			Dictionary<int, ReleaseSetupInfo> oDicReleaseDataNext = new Dictionary<int, ReleaseSetupInfo>();
 			
 			foreach(ReleaseSetupInfo oCurReleaseSetupInfo in m_oDicReleaseData.Values)
 			{
@@ -859,11 +859,11 @@ namespace Galtarix.AdminDialogs
 					{
 						oReleaseSetupInfo.m_strPassword = strPassword;
 					}
-					m_oDicReleaseDataNext[oCurReleaseSetupInfo.m_nRelSetupID] = oReleaseSetupInfo;
+					oDicReleaseDataNext[oCurReleaseSetupInfo.m_nRelSetupID] = oReleaseSetupInfo;
 				}
 			}
 
-			foreach(ReleaseSetupInfo oCurReleaseSetupInfo in m_oDicReleaseDataNext.Values)
+			foreach(ReleaseSetupInfo oCurReleaseSetupInfo in oDicReleaseDataNext.Values)
 			{
 				m_oDicReleaseData[oCurReleaseSetupInfo.m_nRelSetupID] = oCurReleaseSetupInfo;
 			}

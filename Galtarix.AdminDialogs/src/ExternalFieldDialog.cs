@@ -19,7 +19,7 @@ namespace Galtarix.AdminDialogs
         public class Item
         {
             public string Name { get; set; }
-            public string Asssembly { get; set; }
+            public string Assembly { get; set; }
 
             public override string ToString()
             {
@@ -30,23 +30,23 @@ namespace Galtarix.AdminDialogs
         private void ExternalFieldDialog_Load(object sender, EventArgs e)
         {
             // Each subkey of this key describes one plugin through its Name and Assembly values.
-            RegistryKey ep1Key = Registry.LocalMachine.OpenSubKey(@"Software\Galtarix Image Products\Validation Plugins");
-            if (ep1Key == null || ep1Key.SubKeyCount == 0)
+            RegistryKey oPluginsKey = Registry.LocalMachine.OpenSubKey(@"Software\Galtarix Image Products\Validation Plugins");
+            if (oPluginsKey == null || oPluginsKey.SubKeyCount == 0)
             {
                 MessageBox.Show(ExternalFieldResources.NoExternalFields);
                 Close();
                 return;
             }
 
-            string[] extFields = ep1Key.GetSubKeyNames();
+            string[] extFields = oPluginsKey.GetSubKeyNames();
             foreach (string s in extFields)
             {
-                RegistryKey ep2Key = ep1Key.OpenSubKey(s);
+                RegistryKey oPluginKey = oPluginsKey.OpenSubKey(s);
                 var item = new Item();
                 // A missing or non-string value becomes null. The list shows Name through
                 // ToString.
-                item.Name = ep2Key.GetValue("Name") as string;
-                item.Asssembly = ep2Key.GetValue("Assembly") as string;
+                item.Name = oPluginKey.GetValue("Name") as string;
+                item.Assembly = oPluginKey.GetValue("Assembly") as string;
                 extFieldList.Items.Add(item);                
             }
 

@@ -103,7 +103,7 @@ namespace Galtarix.AscentCapture.AdminDataSubstitution
                 // Cell order follows the column indices above. The third cell is the caption of
                 // the description button.
                 object[] oRow = { oItem.m_strCurrentItem, oItem.m_strNewItem, "..." };
-                int nIndex = dataGridViewListPaths.Rows.Add(oRow);
+                dataGridViewListPaths.Rows.Add(oRow);
                 // Both are keyed by the trimmed value because the cell-click and Save lookups use
                 // the trimmed cell text.
                 m_oDicDescription[oItem.m_strCurrentItem.Trim()] = oItem.m_oDescriptionColl;

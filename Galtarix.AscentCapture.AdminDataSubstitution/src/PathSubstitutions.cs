@@ -60,9 +60,9 @@ namespace Galtarix.AscentCapture.AdminDataSubstitution
 
             XmlDocument doc = new XmlDocument();
 
-            ACConfiguration.IACConfig thread = new ACConfiguration.ACConfig();
-            thread.Initialize(null, null);
-            doc.LoadXml(thread.Read());
+            ACConfiguration.IACConfig oConfig = new ACConfiguration.ACConfig();
+            oConfig.Initialize(null, null);
+            doc.LoadXml(oConfig.Read());
 
 
             XmlNode nodeDataSub = doc.SelectSingleNode("/ACConfig/AdminDataSubstitution");
@@ -474,8 +474,8 @@ SELECT DISTINCT FieldDefID FROM IndexField WHERE FieldDefID IN (Select FieldDefI
         /// </summary>
         public string XmlSubstitution(string value)
         {
-            StringReader ms = new StringReader(value);
-            XPathDocument doc = new XPathDocument(ms);
+            StringReader oReader = new StringReader(value);
+            XPathDocument doc = new XPathDocument(oReader);
 
             // Now transform.
             StringWriter stream = new StringWriter();
@@ -1658,7 +1658,7 @@ ORDER BY RelSetupID";
         /// Writes the serialized field to every Data row of this FieldDefID in custom string
         /// storage.
         /// </summary>
-        private void UpdateExternalField(IKdoDatabase kdoDb, int nFieldDefId, string strExternalFileToXml)
+        private void UpdateExternalField(IKdoDatabase kdoDb, int nFieldDefId, string strExternalFieldXml)
         {
             KdoCommand command = kdoDb.GetNewCommand("#", CommandType.kdoCmdSQLStatement);
             using (new KcCommand(ref command))
@@ -1673,7 +1673,7 @@ WHERE FieldDefID=" + kdoDb.FormatCommandValue ("FieldDefCustomStringStorage", "F
                     recordset.Table = "FieldDefCustomStringStorage";
                     while (!recordset.EOF)
                     {
-                        recordset.set_FieldValue("Value", strExternalFileToXml);
+                        recordset.set_FieldValue("Value", strExternalFieldXml);
                         recordset.MoveNext();
                     }
                     recordset.Close();

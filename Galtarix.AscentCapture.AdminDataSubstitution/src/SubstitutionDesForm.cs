@@ -78,14 +78,13 @@ namespace Galtarix.AscentCapture.AdminDataSubstitution
 				string strContent = strType+strBTCLS+strDoccls+strConnectorType+strConnectorName;
 				if (strContent != "")
 				{
-					int nLenths = strContent.Length;
 					// Every non-empty part ends with the three-character " | ", so this drops only
 					// the last separator: "Type: A | Batch Class: B | " (27 characters) becomes
 					// "Type: A | Batch Class: B".
-					strContent = strContent.Substring(0,nLenths-3);
+					strContent = strContent.Substring(0,strContent.Length-3);
 				}
 				string[] strRows = {oDes.m_strProperty , strContent};
-                int nIndex = this.dataGridViewDescriptions.Rows.Add(strRows);
+                this.dataGridViewDescriptions.Rows.Add(strRows);
 
 			}
 		}

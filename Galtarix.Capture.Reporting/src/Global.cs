@@ -87,7 +87,7 @@ namespace Galtarix.Capture.Reporting
         /// </summary>
         public static string GetIPAddr()
         {
-            string strHostName = "";
+            string strIPAddress = "";
 
             // Returns the first IPv4 address in the host's address list. Returns an empty string
             // if there is none.
@@ -95,12 +95,12 @@ namespace Galtarix.Capture.Reporting
             {
                 if (oAddress.AddressFamily == AddressFamily.InterNetwork)
                 {
-                    strHostName = oAddress.ToString();
+                    strIPAddress = oAddress.ToString();
                     break;
                 }
             }
 
-            return strHostName;
+            return strIPAddress;
         }
 
         /// <summary>
