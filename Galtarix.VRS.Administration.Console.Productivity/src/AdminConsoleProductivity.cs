@@ -190,13 +190,12 @@ namespace Galtarix.VRS.Administration.Console.Productivity
             CheckEdit oCheck = sender as CheckEdit;
             if ( oCheck != null ) {
                 int nValue = 0;
-                int nReadValue = 0;
                 AddInSetting oAddIn = this.GetAddIn ( oCheck.Name );
                 if ( oAddIn != null ) {
                     nValue = ( oCheck.Checked ) ? cm_LoadBehaviorEnabled : cm_LoadBehaviorDisabled;
                     // This changes only the in-memory value; nothing is written to the registry
                     // until Save is clicked.
-                    nReadValue = oAddIn.SetLoadBehavior ( nValue );
+                    oAddIn.SetLoadBehavior ( nValue );
                     string strSettings = this.GetCheckControlStates ( );
                     // Save stays enabled only while the current check states differ from the
                     // baseline. Switching a box back to its loaded state disables it again.

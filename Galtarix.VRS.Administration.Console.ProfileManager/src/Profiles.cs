@@ -175,7 +175,7 @@ namespace Galtarix.VRS.Administration.Console.ProfileManager
       {
         // Remove the global profile name.  
         Object objProfile = null;
-        m_ProfileManager.CondorSettings.SetSetting(Galtarix.CondorCentral.eCondor_SettingID.SETTING_VRSMainSettings_Profile_Global_Settings_Profile_Name, ref objProfile, 4, 0);
+        m_ProfileManager.CondorSettings.SetSetting(Galtarix.CondorCentral.eCondor_SettingID.SETTING_VRSMainSettings_Profile_Global_Settings_Profile_Name, ref objProfile, c_Update, 0);
 
         // Load the profiles.  
         InitializeProfiles();
@@ -367,7 +367,7 @@ namespace Galtarix.VRS.Administration.Console.ProfileManager
       Object objProfile = profile;
       // The name is added, selected and serialized before Refresh, so the reloaded list already
       // contains it.
-      m_ProfileManager.CondorSettings.SetSetting(Galtarix.CondorCentral.eCondor_SettingID.SETTING_VRSMainSettings_Profile_Global_Settings_Profile_Name, ref objProfile, 3, 0);
+      m_ProfileManager.CondorSettings.SetSetting(Galtarix.CondorCentral.eCondor_SettingID.SETTING_VRSMainSettings_Profile_Global_Settings_Profile_Name, ref objProfile, c_Add, 0);
 
       // Select it as the current profile.  
       m_ProfileManager.CondorSettings.SetSetting(Galtarix.CondorCentral.eCondor_SettingID.SETTING_VRSMainSettings_Profile_Name,

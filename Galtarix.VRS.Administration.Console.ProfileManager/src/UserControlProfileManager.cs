@@ -327,7 +327,7 @@ namespace Galtarix.VRS.Administration.Console.ProfileManager
 
             // The setting is read as a string and sent to the server unchanged with the profile
             // list.
-            string bPersistNextTimeUseIsOn = (string)m_CondorSettings.GetSetting((Galtarix.CondorCentral.eCondor_SettingID)16867334, 0, 0);
+            string strPersistNextTimeUse = (string)m_CondorSettings.GetSetting((Galtarix.CondorCentral.eCondor_SettingID)16867334, 0, 0);
                       
             foreach (string profileItem in listBoxProfiles.Items)
             {           
@@ -345,7 +345,7 @@ namespace Galtarix.VRS.Administration.Console.ProfileManager
             // case as a missing profile.
             RepositoryActionResult action_result = (
                 arlProfiles.Count == 0 ? RepositoryActionResult.NoFilesDownloaded :
-                VRSRepositoryServiceProxy.GetInstance().PublishProfile(arlProfiles, bPersistNextTimeUseIsOn,
+                VRSRepositoryServiceProxy.GetInstance().PublishProfile(arlProfiles, strPersistNextTimeUse,
                 m_CurrentDefaultScanner, out strExceptionMessage)
                 );
 
@@ -448,9 +448,9 @@ namespace Galtarix.VRS.Administration.Console.ProfileManager
                 if (selectedIndex > 0)
                 {
                     object strSelectedProfileName = m_ProfileList.RemoveSharedTag((string)listBoxProfiles.SelectedItem);
-                    // Passing 1 with this setting moves the named profile one place up; the list
+                    // Passing c_MoveUp with this setting moves the named profile one place up; the list
                     // is then reread and the moved item reselected at its new index.
-                    m_CondorSettings.SetSetting((Galtarix.CondorCentral.eCondor_SettingID)16867331, ref strSelectedProfileName, 1, 0); 
+                    m_CondorSettings.SetSetting(Galtarix.CondorCentral.eCondor_SettingID.SETTING_VRSMainSettings_Profile_Global_Settings_Profile_Name, ref strSelectedProfileName, Profiles.c_MoveUp, 0); 
                     m_ProfileList.Refresh();
                     InitializeProfileList(false);
                     listBoxProfiles.SetSelected(selectedIndex - 1, true);
@@ -466,9 +466,9 @@ namespace Galtarix.VRS.Administration.Console.ProfileManager
                 if (selectedIndex < (listBoxProfiles.Items.Count - 1))
                 {
                     object strSelectedProfileName = m_ProfileList.RemoveSharedTag((string)listBoxProfiles.SelectedItem);
-                    // Passing 2 with the same setting used by the Up button moves the profile one
+                    // Passing c_MoveDown with the same setting used by the Up button moves the profile one
                     // place down.
-                    m_CondorSettings.SetSetting((Galtarix.CondorCentral.eCondor_SettingID)16867331, ref strSelectedProfileName, 2, 0); 
+                    m_CondorSettings.SetSetting(Galtarix.CondorCentral.eCondor_SettingID.SETTING_VRSMainSettings_Profile_Global_Settings_Profile_Name, ref strSelectedProfileName, Profiles.c_MoveDown, 0); 
                     m_ProfileList.Refresh();
                     InitializeProfileList(false);
                     listBoxProfiles.SetSelected(selectedIndex + 1, true); 
@@ -491,9 +491,9 @@ namespace Galtarix.VRS.Administration.Console.ProfileManager
             if ((listBoxProfiles.SelectedIndices.Count == 1) && (listBoxProfiles.SelectedIndex < listBoxProfiles.Items.Count))
             {
                 object strSelectedProfileName = m_ProfileList.RemoveSharedTag((string) listBoxProfiles.SelectedItem);
-                // Setting 16867329 only changes data that is not persisted; Serialize writes it so
+                // This setting only changes data that is not persisted; Serialize writes it so
                 // it is saved with the rest of the scanner settings.
-                m_CondorSettings.SetSetting((Galtarix.CondorCentral.eCondor_SettingID)16867329, ref strSelectedProfileName, 0, 0); 
+                m_CondorSettings.SetSetting(Galtarix.CondorCentral.eCondor_SettingID.SETTING_VRSMainSettings_Profile_Name, ref strSelectedProfileName, 0, 0); 
 
                 // Explicitly write to Registry
                 m_CondorSettings.Serialize(0);
@@ -552,9 +552,9 @@ namespace Galtarix.VRS.Administration.Console.ProfileManager
 
                     // Set object to match profile.
                     object strSelectedProfileName = strProfileName;
-                    // Passing 0 with this setting deletes the named profile; the list box itself
+                    // Passing c_Delete with this setting deletes the named profile; the list box itself
                     // is not rebuilt until the loop ends.
-                    m_CondorSettings.SetSetting((Galtarix.CondorCentral.eCondor_SettingID)16867331, ref strSelectedProfileName, 0, 0);                    
+                    m_CondorSettings.SetSetting(Galtarix.CondorCentral.eCondor_SettingID.SETTING_VRSMainSettings_Profile_Global_Settings_Profile_Name, ref strSelectedProfileName, Profiles.c_Delete, 0);                    
 
                     // Delete and re-initialize profile list
                     //KiosK shouldn't delete shared profiles

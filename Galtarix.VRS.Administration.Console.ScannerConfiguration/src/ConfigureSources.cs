@@ -89,7 +89,7 @@ namespace Galtarix.VRS.Administration.Console.ScannerConfiguration
 				if (sourceInfo.Value.Equals(sourceType))
 				{
 					int type;
-					return (Int32.TryParse(sourceInfo.Key.ToString(), out type)) ? type : -1;
+					return (Int32.TryParse(sourceInfo.Key, out type)) ? type : -1;
 				}
 			}
 			return -1;
@@ -140,7 +140,7 @@ namespace Galtarix.VRS.Administration.Console.ScannerConfiguration
 			int retCode = ScannerConfigUtils.ScannerConfig_GetScannerSources(m_ScannerInfo.Name, sourceList, sourceList.Capacity, typeList, typeList.Capacity);
 			// This return code only raises a warning. Whatever the call placed in the buffers is
 			// still listed below, unlike the other failures, which are reported and logged.
-			if (retCode == -181)
+			if (retCode == (int)ScannerConfigUtils.ErrorCodes.scTooManySources)
 			{
 				MsgBox.ShowWarning(this, String.Format(Properties.Resources.Warning_TooManySourcesToDisplay, m_ScannerInfo.Name), Properties.Resources.DialogTitle_ConfigurationError);
 			}

@@ -228,8 +228,7 @@ namespace Galtarix.VRS.Administration.Console.ScannerConfiguration
                                 i++;
                                 if (i < valList.Length)
                                 {
-                                    string cName = valList[i];
-                                    m_strDriver = cName;
+                                    m_strDriver = valList[i];
                                 }
                                 break;
                             }
@@ -287,8 +286,7 @@ namespace Galtarix.VRS.Administration.Console.ScannerConfiguration
                                 i++;
                                 if (i < valList.Length)
                                 {
-                                    string mvalue = valList[i];
-                                    m_strMfg = mvalue;
+                                    m_strMfg = valList[i];
                                 }
                                 break;
                             }
@@ -297,8 +295,7 @@ namespace Galtarix.VRS.Administration.Console.ScannerConfiguration
                                 i++;
                                 if (i < valList.Length)
                                 {
-                                    string sValue = valList[i];
-                                    m_strName = sValue;
+                                    m_strName = valList[i];
                                 }
                                 break;
                             }
@@ -307,10 +304,9 @@ namespace Galtarix.VRS.Administration.Console.ScannerConfiguration
                                 i++;
                                 if (i < valList.Length)
                                 {
-                                    string sValue = valList[i];
                                     // Any value other than the exact, case-sensitive "Yes" reads
                                     // as false.
-                                    m_bVRSCertified = ("Yes" == sValue);
+                                    m_bVRSCertified = ("Yes" == valList[i]);
                                 }
                                 break;
                             }
@@ -319,8 +315,7 @@ namespace Galtarix.VRS.Administration.Console.ScannerConfiguration
                                 i++;
                                 if (i < valList.Length)
                                 {
-                                    string sValue = valList[i];
-                                    m_bDriverInstalled = ("Yes" == sValue);
+                                    m_bDriverInstalled = ("Yes" == valList[i]);
                                 }
                                 break;
                             }

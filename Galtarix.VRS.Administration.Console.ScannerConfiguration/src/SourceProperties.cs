@@ -573,7 +573,7 @@ namespace Galtarix.VRS.Administration.Console.ScannerConfiguration
         {
             // This is to prevent multiple pop ups because F1 (help) behaviour is programmed already
             // However for clicking on the "?" button no behavior is defined, so it behave the same like F1
-            // Hotfix: VI94604 Right clicking on cursor will cause multiple text document windows to appear
+            // Right clicking on cursor will cause multiple text document windows to appear
             simpleButtonHelp_Click(sender, hlpevent);
             // Marking the event handled stops the default help handling, so one request opens only
             // one help window.

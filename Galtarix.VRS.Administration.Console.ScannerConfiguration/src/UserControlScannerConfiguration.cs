@@ -1217,7 +1217,7 @@ namespace Galtarix.VRS.Administration.Console.ScannerConfiguration
 				TreeListHitInfo hitInfo = ((TreeList)e.SelectedControl).CalcHitInfo(e.ControlMousePosition);
 				if (hitInfo.HitInfoType == HitInfoType.Cell)
 				{
-					object obj = new TreeListCellToolTipInfo(hitInfo.Node, hitInfo.Column, (object)null);
+					object obj = new TreeListCellToolTipInfo(hitInfo.Node, hitInfo.Column, null);
 					DeviceListNodeTag tag = (DeviceListNodeTag)hitInfo.Node.Tag;
 					if (tag.tagType == DeviceType.Scanner || tag.tagType == DeviceType.FileImport)
 					{

@@ -25,7 +25,7 @@ namespace Galtarix.VRS.Administration.Console
 		private int m_nAppState;
 		private string m_strLastUsedTab;
 		private bool m_bDevHealthAnalysisEnabled;
-		private string m_strDefautlLogPath;
+		private string m_strDefaultLogPath;
 		private string m_strLogFilePath;
 
 		private bool m_bCertified;
@@ -73,10 +73,10 @@ namespace Galtarix.VRS.Administration.Console
 			Certified = true;
 
 			// VAC - set a path to logging if the profile doesn't exist.
-			m_strDefautlLogPath = Path.Combine(m_strApplicationDataPath, "Logs");
+			m_strDefaultLogPath = Path.Combine(m_strApplicationDataPath, "Logs");
 			// The default path must be assigned before this line, because the setter falls back to
 			// it for null or empty values.
-			LogFilePath = m_strDefautlLogPath;
+			LogFilePath = m_strDefaultLogPath;
 
 			// Create the APP Data directory so that I'll have something when Settings are saved.
 			CreateDirectory(m_strApplicationDataPath);
@@ -193,7 +193,7 @@ namespace Galtarix.VRS.Administration.Console
 			{
 				// Null or empty resets the path to the Logs folder, so a profile without a log
 				// path keeps the default.
-				m_strLogFilePath = string.IsNullOrEmpty(value) ? m_strDefautlLogPath : value;
+				m_strLogFilePath = string.IsNullOrEmpty(value) ? m_strDefaultLogPath : value;
 			}
 		}
 

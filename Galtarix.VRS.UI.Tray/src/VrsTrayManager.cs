@@ -70,9 +70,9 @@ namespace Galtarix.VRS.UI.Tray
 		#region constructor
 		private VrsTrayManager()
 		{
-			Galtarix.VRS.Administration.Console.Licensing.LicenseState m_oLicenseState = new Galtarix.VRS.Administration.Console.Licensing.LicenseState();
+			Galtarix.VRS.Administration.Console.Licensing.LicenseState oLicenseState = new Galtarix.VRS.Administration.Console.Licensing.LicenseState();
 			Galtarix.VRS.UI.Common.Utilities.InstallationType eInstallationType = Galtarix.VRS.UI.Common.Utilities.Commons.GetInstallationType();
-			string[] aFeatures = m_oLicenseState.GetAboutBoxData(eInstallationType, Galtarix.Eclipse.Toolkit.ToolkitManager.CondorSettings);
+			string[] aFeatures = oLicenseState.GetAboutBoxData(eInstallationType, Galtarix.Eclipse.Toolkit.ToolkitManager.CondorSettings);
 			// A null or empty sixth entry selects the Elite name, and any other text selects the
 			// plain name. The array must hold at least six entries.
 			ProductName = string.IsNullOrEmpty(aFeatures[5]) ? GaltarixVRSElite : VrsTrayManager.GaltarixVRS;
