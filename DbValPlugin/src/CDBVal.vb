@@ -249,27 +249,27 @@ Friend Class DbValConnection
         If String.IsNullOrEmpty(config.SetupDataName) = False Then
 
             Try
-                Dim pSphere As DbValRestriction = Nothing
+                Dim oRestriction As DbValRestriction = Nothing
 
                 ' Callers reach this only after IsEnableRestriction returned True, which
                 ' requires the cache to be loaded.
                 If m_oSchemaRestriction.ContainsKey(config.SetupDataName) Then
-                    pSphere = m_oSchemaRestriction(config.SetupDataName)
+                    oRestriction = m_oSchemaRestriction(config.SetupDataName)
                 ElseIf m_oSchemaRestriction.ContainsKey(DbValRestriction.c_strDefaultResName) Then
-                    pSphere = m_oSchemaRestriction(DbValRestriction.c_strDefaultResName)
+                    oRestriction = m_oSchemaRestriction(DbValRestriction.c_strDefaultResName)
                 End If
 
-                If Not pSphere Is Nothing Then
+                If Not oRestriction Is Nothing Then
 
-                    arRestrictions(1) = pSphere.Schema
-                    If Not pSphere.Restrictions Is Nothing Then
-                        If pSphere.Restrictions.Count > 0 And String.IsNullOrEmpty(pSphere.Schema) Then
-                            ReDim arRestrictions(pSphere.Restrictions.Count - 1)
-                            For i As Integer = 0 To pSphere.Restrictions.Count - 1
-                                If String.IsNullOrEmpty(pSphere.Restrictions(i)) Then
+                    arRestrictions(1) = oRestriction.Schema
+                    If Not oRestriction.Restrictions Is Nothing Then
+                        If oRestriction.Restrictions.Count > 0 And String.IsNullOrEmpty(oRestriction.Schema) Then
+                            ReDim arRestrictions(oRestriction.Restrictions.Count - 1)
+                            For i As Integer = 0 To oRestriction.Restrictions.Count - 1
+                                If String.IsNullOrEmpty(oRestriction.Restrictions(i)) Then
                                     arRestrictions(i) = Nothing
                                 Else
-                                    arRestrictions(i) = pSphere.Restrictions(i)
+                                    arRestrictions(i) = oRestriction.Restrictions(i)
                                 End If
                             Next
                         End If

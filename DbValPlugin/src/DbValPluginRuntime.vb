@@ -115,7 +115,7 @@ Public Class DbValPluginRuntime
          Implements Galtarix.ValPMgr.IValPluginRuntime.RuntimeScriptEvent
       ' Creates a DataTable from the RuntimeParam and passes it to the
       ' vbs function for display
-      Dim m_strXML = String.Empty
+      Dim strXML = String.Empty
 
       m_oRuntimeData = oRuntimeData
       m_lEventType = DorvolinValPluginRuntimeEvent.DorvolinVpRuntimeScriptEvent
@@ -132,13 +132,13 @@ Public Class DbValPluginRuntime
       End If
       g_oLookup.Init(False)
       Dim strParams As String = m_oValidation.UpdateRuntimeParam(m_oRuntimeData.CustomStorageString, strParam)
-      m_strXML = g_oLookup.Lookup(strParams, strIndexValue)
+      strXML = g_oLookup.Lookup(strParams, strIndexValue)
 
       Dim mDT As New System.Data.DataTable
-      ' XMLStringToDataTable rewrites m_strXML by reference, so the returned XML carries dates and
+      ' XMLStringToDataTable rewrites strXML by reference, so the returned XML carries dates and
       ' numbers reformatted for the current culture.
-      If Len(m_strXML) > 0 Then mDT = XMLStringToDataTable(m_strXML)
-      Return m_strXML
+      If Len(strXML) > 0 Then mDT = XMLStringToDataTable(strXML)
+      Return strXML
    End Function
 
    ''' <exclude/>
@@ -264,8 +264,7 @@ Public Class DbValPluginRuntime
             Else
                ' Cancel leaves the fields unchanged and returns False, so the user stays on the
                ' field.
-               Dim strErrorMsg As String = My.Resources.strUserCancel
-               m_oRuntimeData.ErrorMessage = strErrorMsg
+               m_oRuntimeData.ErrorMessage = My.Resources.strUserCancel
                Return False
             End If
          Case modEnums.DorvolinDbValMultipleMatch.DorvolinDbValMultipleMatchRemainOnField
@@ -289,25 +288,25 @@ Public Class DbValPluginRuntime
       '     if matching index field is empty or not configured as NeverOverwrite then
       '         set index field
 
-      For Each m_Column As DbValColumn In m_oValidation.LookupTable.Columns.Values
-         If m_Column.IsMapped Then
+      For Each oColumn As DbValColumn In m_oValidation.LookupTable.Columns.Values
+         If oColumn.IsMapped Then
             Dim indexField As Galtarix.ValPMgr.IIndexField
             Try
-               indexField = m_oRuntimeData.IndexFields(m_Column.IndexField)
+               indexField = m_oRuntimeData.IndexFields(oColumn.IndexField)
             Catch ex As Exception
-               Throw New IndexFieldNotFoundException(Nothing, m_Column.IndexField, ex)
+               Throw New IndexFieldNotFoundException(Nothing, oColumn.IndexField, ex)
             End Try
             Dim fieldValue As String = String.Empty
             Try
                ' InternalName, when set, is the key into the result row. Errors still report the
                ' display Name.
-               Dim columnName As String = If(String.IsNullOrEmpty(m_Column.InternalName), m_Column.Name, m_Column.InternalName)
+               Dim columnName As String = If(String.IsNullOrEmpty(oColumn.InternalName), oColumn.Name, oColumn.InternalName)
                Dim objCol As Object = dataRow(columnName)
                ' DBNull becomes an empty string, so a NULL column clears the field when
                ' overwriting is allowed.
                If Not IsDBNull(objCol) Then fieldValue = objCol
             Catch ex As ArgumentException
-               Throw New ColumnNotFoundException(Nothing, m_Column.Name, ex)
+               Throw New ColumnNotFoundException(Nothing, oColumn.Name, ex)
             End Try
 
             ' With NeverOverwrite on, only empty fields are filled. A filled field keeps both its
@@ -317,7 +316,7 @@ Public Class DbValPluginRuntime
                indexField.Confidence = 100
             End If
          End If
-      Next m_Column
+      Next oColumn
    End Sub
 
    ''' <summary>

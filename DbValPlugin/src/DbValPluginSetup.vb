@@ -121,8 +121,7 @@ Public Class DbValPluginSetup
       Return (True)
 
 err1:
-      Dim strMessage As String = My.Resources.strMissingIndexField
-      oSetupData.ReturnMessage(strMessage)
+      oSetupData.ReturnMessage(My.Resources.strMissingIndexField)
       Return (False)
    End Function
 End Class

@@ -391,7 +391,7 @@ Friend Class DbValidation
 
     Private Sub LoadDatabase(ByRef oDatabaseElement As Galtarix.ASBU.Xml.DataElement, Optional ByVal bCheckErrorOnly As Boolean = False)
 
-        Dim oConfig As New Galtarix.ACConfiguration.ACConfigUtil
+        Dim oUtil As New Galtarix.ACConfiguration.ACConfigUtil
         Dim eType As modEnums.DorvolinDbType
         Dim strConnection As String
         Dim strWorkgroup As String
@@ -407,8 +407,8 @@ Friend Class DbValidation
             strWorkgroup = .GetStringAttribute(m_strXmlWorkgroup)
             ' Decryption is tried first. An empty result falls back to the plain UserName or
             ' Password attribute, which Store itself never writes.
-            strUserNameEnc = oConfig.ACUtil(DECRYPT, INIT_STR, .GetStringAttribute(m_strXmlUserNameEnc))
-            strPasswordEnc = oConfig.ACUtil(DECRYPT, INIT_STR, .GetStringAttribute(m_strXmlPasswordEnc))
+            strUserNameEnc = oUtil.ACUtil(DECRYPT, INIT_STR, .GetStringAttribute(m_strXmlUserNameEnc))
+            strPasswordEnc = oUtil.ACUtil(DECRYPT, INIT_STR, .GetStringAttribute(m_strXmlPasswordEnc))
             strUserName = strUserNameEnc
             strPassword = strPasswordEnc
             If Len(strUserName) < 1 Then strUserName = .GetStringAttribute(m_strXmlUserName)
@@ -442,7 +442,7 @@ Friend Class DbValidation
         Dim strTable As String
         Dim strName As String
         Dim bDisplayOnly As Boolean
-        Dim nCols As List(Of Galtarix.ASBU.Xml.DataElement)
+        Dim lstColumns As List(Of Galtarix.ASBU.Xml.DataElement)
         Dim col As DbValColumn
         Dim oColE As Galtarix.ASBU.Xml.DataElement
         Dim p As Galtarix.ASBU.Xml.DataElement
@@ -465,10 +465,10 @@ Friend Class DbValidation
             End If
 
             p = oTableElement.FindSingleChildElementByName(m_strXmlColumns)
-            nCols = p.FindAllChildElementsByName(m_strXmlColumn)
+            lstColumns = p.FindAllChildElementsByName(m_strXmlColumn)
 
             'load columns contained in each table
-            For Each oColE In nCols
+            For Each oColE In lstColumns
                 With oColE
                     strName = .GetStringAttribute(m_strXmlName)
 

@@ -10,14 +10,10 @@ Friend Class DbvMulti
     Public Function ShowForm(ByVal strValidationName As String, _
         ByVal dataTable As System.Data.DataTable, _
         ByVal columnHeaders As String()) As DialogResult
-        Dim dlgResult As DialogResult
-
         Me.txtDatabaseLookup.Text = strValidationName
         Me.dataTable = dataTable
         Me.headers = columnHeaders
-        dlgResult = Me.ShowDialog()
-
-        Return dlgResult
+        Return Me.ShowDialog()
     End Function
 
     Protected Overrides Sub OnLoad(ByVal e As EventArgs)

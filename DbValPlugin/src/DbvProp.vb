@@ -600,7 +600,7 @@ Friend Class DbvProp
         Dim bChanged As Boolean = True
         Dim strLookupTable As String
         Dim oLookupTable As DbValTable
-        Dim oResponse_Renamed As DialogResult
+        Dim oResponse As DialogResult
 
         oLookupTable = m_oValidation.LookupTable
 
@@ -622,8 +622,8 @@ Friend Class DbvProp
         End If
 
         If bChanged Then
-            oResponse_Renamed = MessageBox.Show(My.Resources.strOkToChangeDb, My.Resources.strDatabaseValidation, MessageBoxButtons.YesNo, MessageBoxIcon.Question)
-            bOk = oResponse_Renamed = DialogResult.Yes
+            oResponse = MessageBox.Show(My.Resources.strOkToChangeDb, My.Resources.strDatabaseValidation, MessageBoxButtons.YesNo, MessageBoxIcon.Question)
+            bOk = oResponse = DialogResult.Yes
         End If
 
         If bOk Then
@@ -655,8 +655,7 @@ Friend Class DbvProp
             If cboTables.SelectedIndex < 0 Then
                 .LookupTable = Nothing
             Else
-                Dim value As DbValTable = .Tables.Item(cboTables.Text)
-                .LookupTable = value
+                .LookupTable = .Tables.Item(cboTables.Text)
             End If
         End With
         OnUpdateMatchColumns()
@@ -926,13 +925,13 @@ Friend Class DbvProp
                 m_bClearOnPasswordChange = True
                 Dim clsConfig As New clsConfig()
                 Dim rootElement As New DataElement()
-                Dim dbValidationString As New DataElement()
+                Dim oDbValidationElement As New DataElement()
                 rootElement.SetXmlString(clsConfig.ConfigXml)
-                dbValidationString = rootElement.FindSingleChildElementByName("DBValidation")
-                If Not dbValidationString.IsNull Then
+                oDbValidationElement = rootElement.FindSingleChildElementByName("DBValidation")
+                If Not oDbValidationElement.IsNull Then
                     ' Any attribute value other than "0" keeps mappings cleared on credential
                     ' change.
-                    m_bClearOnPasswordChange = dbValidationString.GetStringAttribute("ClearMappingOnCredentialsChanged") <> "0"
+                    m_bClearOnPasswordChange = oDbValidationElement.GetStringAttribute("ClearMappingOnCredentialsChanged") <> "0"
                 End If
             End If
             Return m_bClearOnPasswordChange.Value
@@ -964,13 +963,13 @@ Friend Class DbvProp
                 If m_oTableSettingCache.AutoIndexFields.Count > 0 Then
                     ' A cached mapping is applied to the column with the same name. Names missing
                     ' from the new table are skipped.
-                    For Each asdf As KeyValuePair(Of String, String) In m_oTableSettingCache.AutoIndexFields
+                    For Each oMapping As KeyValuePair(Of String, String) In m_oTableSettingCache.AutoIndexFields
                         If databaseColumnDataGridView.DataSource IsNot Nothing Then
                             Dim bindingDataSource As BindingSource = CType(databaseColumnDataGridView.DataSource, BindingSource)
                             Dim value As ICollection(Of DbValColumn) = CType(bindingDataSource.DataSource, ICollection(Of DbValColumn))
                             For Each oColumn As DbValColumn In value
-                                If oColumn.Name = asdf.Key Then
-                                    oColumn.IndexField = asdf.Value
+                                If oColumn.Name = oMapping.Key Then
+                                    oColumn.IndexField = oMapping.Value
                                 End If
                             Next
                         End If
@@ -1369,8 +1368,7 @@ Friend Class DbvProp
                             values.Add(col.IndexField, Nothing)
                         End If
                     Catch ex As ArgumentException
-                        Dim errorMessage = String.Format(My.Resources.strIndexFieldMultiplyMatched, col.IndexField)
-                        errorProvider.SetError(databaseColumnDataGridView, errorMessage)
+                        errorProvider.SetError(databaseColumnDataGridView, String.Format(My.Resources.strIndexFieldMultiplyMatched, col.IndexField))
                         e.Cancel = True
                         Exit Sub
                     End Try

@@ -154,8 +154,8 @@ namespace Galtarix.DBLookup
             object oQueryResult = string.Empty;
             var oResult = new DataTable();
 
-            var bIsCustomCommandWithNull = m_oCommand.IsValueNull(strIndexValue);
-            if (bIsCustomCommandWithNull)
+            var bIsValueNull = m_oCommand.IsValueNull(strIndexValue);
+            if (bIsValueNull)
                 oResult = m_oLookup.ExecuteCommand(m_oCommand, null);
             else
                 oQueryResult = m_oCommand.FormatForDataType(strIndexValue, bInvariantValue);
@@ -207,8 +207,8 @@ namespace Galtarix.DBLookup
                                 oColumnElm.ElementText = FormatNumber(dblValue);
                                 continue;
                             case "System.Decimal":
-                                var dblValue2 = (decimal)oRow[oColumn];
-                                oColumnElm.ElementText = FormatNumber(dblValue2);
+                                var decValue = (decimal)oRow[oColumn];
+                                oColumnElm.ElementText = FormatNumber(decValue);
                                 continue;
                             case "System.DateTime":
                                 oColumnElm.ElementText =

@@ -17,7 +17,7 @@ namespace Galtarix.DBLookup
             if (!string.IsNullOrEmpty(value))
                 return false;
 
-            var bIsValueStatic = false;
+            var bIsNull = false;
             switch (_netDataTypeName)
             {
                 case "System.Single":
@@ -26,11 +26,11 @@ namespace Galtarix.DBLookup
                 case "System.Int32":
                 case "System.DateTime":
                 case "System.String":
-                    bIsValueStatic = true;
+                    bIsNull = true;
                     break;
             }
 
-            return bIsValueStatic;
+            return bIsNull;
         }
 
         internal object FormatForDataType(string value, bool hasInvariantForm)

@@ -107,7 +107,7 @@ namespace Galtarix.DBLookup
 
 			// Only Access gets retried: up to 10 more attempts one second apart, so about 10 s at
 			// most before giving up. An ODBC failure ends after the first attempt.
-			Exception exEx = null;
+			Exception exLast = null;
 			int i = 0;
 			bool bKeepTrying = false;
 			do
@@ -127,7 +127,7 @@ namespace Galtarix.DBLookup
 							bKeepTrying = true;
 						}
 					}
-					exEx = ex;
+					exLast = ex;
 				}
 			}
 			while (bKeepTrying);
@@ -136,7 +136,7 @@ namespace Galtarix.DBLookup
 			// wrapped when every attempt fails.
 			if (_dbConnection.State != ConnectionState.Open)
 			{
-				throw new DBLookupException(exEx);
+				throw new DBLookupException(exLast);
 			}
 
 			// Caches the quote character now, because every command text built later quotes
@@ -220,11 +220,11 @@ namespace Galtarix.DBLookup
 		/// </summary>
 		public DataTable ExecuteCommand(DbLookupCommand oCommand, object oValue)
 		{
-			OdbcDbCommand okCommand = (OdbcDbCommand)oCommand;
+			OdbcDbCommand oOdbcCommand = (OdbcDbCommand)oCommand;
 			DataTable dtResult = new DataTable();
 			try
 			{
-    			using (DbCommand oDbCmd = CreateCommand(okCommand.GetCommandText(oValue)))
+    			using (DbCommand oDbCmd = CreateCommand(oOdbcCommand.GetCommandText(oValue)))
 				{
 				    // The single parameter is positional, matching the "?" placeholder. A null
 				    // value adds no parameter, which fits the "IS NULL" command text.
@@ -285,8 +285,8 @@ namespace Galtarix.DBLookup
 
 			string strCommandText = BuildCommandText(strTableOwner, strTableName, strMatchColumn, oColumnElements, false);
 
-			string strTableOnlyCommandText = BuildCommandText(strTableOwner, strTableName, strMatchColumn, oColumnElements, true);
-			return new OdbcDbCommand(strMatchColumnDataType, strCommandText, strTableOnlyCommandText);
+			string strNullCommandText = BuildCommandText(strTableOwner, strTableName, strMatchColumn, oColumnElements, true);
+			return new OdbcDbCommand(strMatchColumnDataType, strCommandText, strNullCommandText);
 		}
 
 		/// <summary>
@@ -356,8 +356,7 @@ namespace Galtarix.DBLookup
 		/// </summary>
 		private string PutQuotesAroundIdentifier(string strIdentifier)
 		{
-			string strQuotedIdentifier = string.Format("{0}{1}{0}", IdentifierQuote, strIdentifier);
-			return strQuotedIdentifier;
+			return string.Format("{0}{1}{0}", IdentifierQuote, strIdentifier);
 		}
 	}
 }

@@ -119,7 +119,7 @@ namespace Galtarix.PDFCompression
                                     oTempDoc.Close();
                                 }
                             }
-                            bool bHasTextElement = true;
+                            bool bRenderPage = true;
                             // Mode 1 renders only pages with no visible text; whitespace-only runs
                             // do not count as text. Mode 2 renders only pages that contain an
                             // image, after first removing text, other non-image items and paths.
@@ -127,12 +127,12 @@ namespace Galtarix.PDFCompression
                             // always renders.
                             if (nBitmapPagesOnly == 1)
                             {
-                                bHasTextElement = !HasTextElement(oContent);
+                                bRenderPage = !HasTextElement(oContent);
                             }
                             else if (nBitmapPagesOnly == 2)
                             {
-                                bHasTextElement = HasImageElement(oContent);
-                                if (bHasTextElement)
+                                bRenderPage = HasImageElement(oContent);
+                                if (bRenderPage)
                                 {
                                     RemoveNonImageObjects(oContent, true);
                                     oPage.UpdateContent();
@@ -143,7 +143,7 @@ namespace Galtarix.PDFCompression
                                 RemoveNonImageObjects(oContent, false);
                                 oPage.UpdateContent();
                             }
-                            if (bHasTextElement)
+                            if (bRenderPage)
                             {
                                 bool bIsGray = true, bIsBitonal = true;
                                 Tuple<int, int> maxDpi = new Tuple<int, int>(0, 0);
@@ -239,15 +239,15 @@ namespace Galtarix.PDFCompression
                                     oTempDoc.Close();
                                 }
                             }
-                            bool bHasTextElement = true;
+                            bool bRenderPage = true;
                             if (nBitmapPagesOnly == 1)
                             {
-                                bHasTextElement = !HasTextElement(oContent);
+                                bRenderPage = !HasTextElement(oContent);
                             }
                             else if (nBitmapPagesOnly == 2)
                             {
-                                bHasTextElement = HasImageElement(oContent);
-                                if (bHasTextElement)
+                                bRenderPage = HasImageElement(oContent);
+                                if (bRenderPage)
                                 {
                                     RemoveNonImageObjects(oContent, true);
                                     oPage.UpdateContent();
@@ -258,7 +258,7 @@ namespace Galtarix.PDFCompression
                                 RemoveNonImageObjects(oContent, false);
                                 oPage.UpdateContent();
                             }
-                            if (bHasTextElement)
+                            if (bRenderPage)
                             {
                                 bool bIsGray = true, bIsBitonal = true;
                                 int dpiRes = nDpiRes;
@@ -924,10 +924,9 @@ namespace Galtarix.PDFCompression
                             bIsGray = false;
                         if (imageElement.BitsPerComponent != 1)
                             bIsBitonal = false;
-                        var resElement = GetImageDpi(element as Image);
                         // dpi holds only the most recent image or path, while the maximum is
                         // tracked in maxDpi below.
-                        dpi = resElement;
+                        dpi = GetImageDpi(imageElement);
                     }
                     else if (element is Path)
                     {
@@ -1253,8 +1252,7 @@ namespace Galtarix.PDFCompression
         {
             // The linearized flag is kept if the opened file was linearized or if a linearized
             // source was ever inserted.
-            SaveFlags oSaveFlags = m_bIsLinearized || m_bInsertedLinearizedDocument ? SaveFlags.Full | SaveFlags.Linearized : SaveFlags.Full;
-            return oSaveFlags;
+            return m_bIsLinearized || m_bInsertedLinearizedDocument ? SaveFlags.Full | SaveFlags.Linearized : SaveFlags.Full;
         }
 
         /// <summary>
@@ -1282,9 +1280,8 @@ namespace Galtarix.PDFCompression
             {
                 List<Tuple<string, string>> nameValuePairs = new List<Tuple<string, string>>();
                 string regex = "pdfx:[A-Za-z0-9]+=\"[^\"]*\"";
-                string xmpMetadata = oDocument.XMPMetadata;
 
-                string processedXmpMetadata = xmpMetadata;
+                string processedXmpMetadata = oDocument.XMPMetadata;
                 Regex re = new Regex(regex);
                 Match match = re.Match(processedXmpMetadata);
                 while (match.Success)

@@ -470,8 +470,8 @@ namespace VRSRepositoryServer.Services
                 File.Delete(PasswordFile);
 
                 //Write a new password file.
-                string S = decrypt(Password);
-                if (S != null && S.Length > 0)
+                string plainPassword = decrypt(Password);
+                if (plainPassword != null && plainPassword.Length > 0)
                 {
                     using (StreamWriter sw = File.CreateText(PasswordFile))
                     {
@@ -524,8 +524,8 @@ namespace VRSRepositoryServer.Services
                             string PwdFile = sr.ReadLine();
                             sr.Close();
 
-                            string C = decrypt(PwdFile);
-                            string D = decrypt(Password);
+                            string storedPlain = decrypt(PwdFile);
+                            string offeredPlain = decrypt(Password);
 
                             if ((PwdFile == null || PwdFile.Length == 0) && (Password == null || Password.Length == 0)) 
                             {
@@ -542,7 +542,7 @@ namespace VRSRepositoryServer.Services
                                 //PwdFile empty but password is not. return false
                                 RetVal = "false";
                             }
-                            else if (string.Compare(C, D) == 0) 
+                            else if (string.Compare(storedPlain, offeredPlain) == 0) 
                             {
                                 //passwords match.
                                 RetVal = "true";
