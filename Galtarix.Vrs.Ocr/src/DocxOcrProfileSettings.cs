@@ -317,8 +317,7 @@ namespace Galtarix.Vrs.Ocr
 			// The protected copy constructor copies each Docx option one by one. A new property
 			// left out of it comes back at its initializer value in every copy. For example,
 			// Bullets set to false would reappear as true in the copy.
-			DocxOcrProfileSettings newCopy = new DocxOcrProfileSettings(this);
-			return newCopy;
+			return new DocxOcrProfileSettings(this);
 		}
 	}
 }

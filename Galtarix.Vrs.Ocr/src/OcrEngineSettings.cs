@@ -137,8 +137,7 @@ namespace Galtarix.Vrs.Ocr
 			// plain OcrEngineSettings copy without its own fields. A new common property must be
 			// copied in the OcrEngineSettings copy constructor for every profile type to carry it.
 			// The result is typed object, so callers cast it back to the profile type they hold.
-			OcrEngineSettings newCopy = new OcrEngineSettings(this);
-			return newCopy;
+			return new OcrEngineSettings(this);
 		}
 	}
 }

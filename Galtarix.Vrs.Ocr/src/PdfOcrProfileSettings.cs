@@ -280,8 +280,7 @@ namespace Galtarix.Vrs.Ocr
 			// accept null, both passwords must be non-null when a copy is made. A new property
 			// left out of that constructor comes back at its default in every copy. For example, a
 			// SecurityMode of 2 would reappear as 0.
-			PdfOcrProfileSettings newCopy = new PdfOcrProfileSettings(this);
-			return newCopy;
+			return new PdfOcrProfileSettings(this);
 		}
 	}
 }

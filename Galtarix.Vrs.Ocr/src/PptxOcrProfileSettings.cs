@@ -261,8 +261,7 @@ namespace Galtarix.Vrs.Ocr
 			// The protected copy constructor copies each Pptx option one by one. A new property
 			// left out of it comes back at its default in every copy. For example, Tabs set to
 			// true would reappear as false, and a SplitMaxSize of 10 would reappear as 0.
-			PptxOcrProfileSettings newCopy = new PptxOcrProfileSettings(this);
-			return newCopy;
+			return new PptxOcrProfileSettings(this);
 		}
 	}
 }

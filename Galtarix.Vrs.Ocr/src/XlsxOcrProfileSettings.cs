@@ -229,8 +229,7 @@ namespace Galtarix.Vrs.Ocr
 			// its own sheet-name string instances through string.Copy. A new property left out of
 			// it comes back at its default in every copy. For example, a SplitMaxPages of 5 would
 			// reappear as 0.
-			XlsxOcrProfileSettings newCopy = new XlsxOcrProfileSettings(this);
-			return newCopy;
+			return new XlsxOcrProfileSettings(this);
 		}
 	}
 }

@@ -17,13 +17,13 @@ namespace Galtarix.VrsOmniPageOcr
 
         public OmniPageErrorInfo(RECERR err)
         {
-            string erromniPageErrSym = string.Empty;
-            int errOmniPageErrExt = 0;
-            string erromniPageErrStr = string.Empty;
-            string erroromniPageErrStrUI = string.Empty;
+            string strErrSym = string.Empty;
+            int nErrExt = 0;
+            string strErrStr = string.Empty;
+            string strErrStrUI = string.Empty;
 
             // The symbol name is fetched for every code, including success.
-            this.RetCodeInfo = RecAPI.kRecGetErrorInfo(err, out erromniPageErrSym);
+            this.RetCodeInfo = RecAPI.kRecGetErrorInfo(err, out strErrSym);
 
             // Extended details are read only for codes that are not RET_OK; for RET_OK, ErrExt
             // stays 0 and the text fields stay empty.
@@ -31,14 +31,14 @@ namespace Galtarix.VrsOmniPageOcr
             {
                 // kRecGetLastError gives the last error the engine recorded, so this object should
                 // be built right after the failing call, before other engine calls replace it.
-                RecAPI.kRecGetLastError(out errOmniPageErrExt, out erromniPageErrStr);
-                RecAPI.kRecGetErrorUIText(err, errOmniPageErrExt, erromniPageErrStr, out erroromniPageErrStrUI);
+                RecAPI.kRecGetLastError(out nErrExt, out strErrStr);
+                RecAPI.kRecGetErrorUIText(err, nErrExt, strErrStr, out strErrStrUI);
             }
 
-            this.ErrSym = erromniPageErrSym;
-            this.ErrExt = errOmniPageErrExt;
-            this.ErrStr = erromniPageErrStr;
-            this.m_strErrStrUI = erroromniPageErrStrUI;
+            this.ErrSym = strErrSym;
+            this.ErrExt = nErrExt;
+            this.ErrStr = strErrStr;
+            this.m_strErrStrUI = strErrStrUI;
         }
 
         public RETCODEINFO RetCodeInfo

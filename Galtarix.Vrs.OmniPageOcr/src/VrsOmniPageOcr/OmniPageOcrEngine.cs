@@ -188,9 +188,9 @@ namespace Galtarix.VrsOmniPageOcr
                 {
                     return ShowDocxOcrEngineSettings(parent);
                 }
-                else if (eOcrType == OcrType.PDF || (int)eOcrType == -1)
+                else if (eOcrType == OcrType.PDF || eOcrType == OcrType.Unknow)
                 {
-                    if ((int)eOcrType == -1)
+                    if (eOcrType == OcrType.Unknow)
                     {
                         // Type -1 reuses the PDF dialog with OCR switched off. The flag is written
                         // to m_PdfSettings before the dialog copies it, so it stays false even if
@@ -312,8 +312,7 @@ namespace Galtarix.VrsOmniPageOcr
 
             //Pages 
             R2_PAGEBREAKS nInsertBreaks = (R2_PAGEBREAKS)0;
-            bool addBreaks = m_DocxSettings.PageBreaks;
-            if (addBreaks == true)
+            if (m_DocxSettings.PageBreaks == true)
             {
                 // Page breaks depend on the output level. Levels 2 and 3 map to 1, and level 4
                 // maps to 2. Any other level sends 0 even when PageBreaks is true.
@@ -337,8 +336,7 @@ namespace Galtarix.VrsOmniPageOcr
 
             //Pictures 
             R2_PICTURES_DPI picturesMode = (R2_PICTURES_DPI)0; //Discard all pictures and image zones
-            bool removePictures = m_DocxSettings.RemovePictures;
-            if (removePictures == true)
+            if (m_DocxSettings.RemovePictures == true)
             {
                 err = CSDK.CAPI.RecAPI.kRecSetIntSetting(m_nSid, "Converters.Text.DOCX.Pictures", (int)picturesMode);
                 AppendToLogFile(string.Format("kRecSetIntSetting(Converters.Text.DOCX.Pictures, {0}) returns RecApi Error Code: {1}.", picturesMode, err));
@@ -449,8 +447,8 @@ namespace Galtarix.VrsOmniPageOcr
             AppendToLogFile(string.Format("kRecSetIntSetting(\"Kernel.OcrMgr.DisableFullPostProc\", 1): {0}", err));
 
             //PDF version
-            int nAppSettingValue = (int)m_PdfSettings.Compatibility;
-            err = CSDK.CAPI.RecAPI.kRecSetIntSetting(m_nSid, "Kernel.Imf.PDF.Compatibility", (int)nAppSettingValue);
+            int nAppSettingValue = m_PdfSettings.Compatibility;
+            err = CSDK.CAPI.RecAPI.kRecSetIntSetting(m_nSid, "Kernel.Imf.PDF.Compatibility", nAppSettingValue);
             AppendToLogFile(string.Format("kRecSetIntSetting(\"Kernel.Imf.PDF.Compatibility\", {0}): {1}", nAppSettingValue, err));
 
             //Black & white image compression format
@@ -471,15 +469,15 @@ namespace Galtarix.VrsOmniPageOcr
             {
                 nAppSettingValue = 0;
             }
-            err = CSDK.CAPI.RecAPI.kRecSetIntSetting(m_nSid, "Kernel.IMF.PDF.ColorFormat", (int)nAppSettingValue);
-            AppendToLogFile(string.Format("kRecSetIntSetting(\"Kernel.IMF.PDF.ColorFormat\", {0}): {1}", (int)nAppSettingValue, err));
+            err = CSDK.CAPI.RecAPI.kRecSetIntSetting(m_nSid, "Kernel.IMF.PDF.ColorFormat", nAppSettingValue);
+            AppendToLogFile(string.Format("kRecSetIntSetting(\"Kernel.IMF.PDF.ColorFormat\", {0}): {1}", nAppSettingValue, err));
 
             // Security
             int nSecurityMode = m_PdfSettings.SecurityMode;
             string pwdOpen = m_PdfSettings.OpenPassword;
             // Security settings are written only when an open password is set and SecurityMode is
             // not 0. A mode with no password leaves the PDF unprotected.
-            if (!string.IsNullOrEmpty(pwdOpen) && nSecurityMode != 0) // set password mode
+            if (!string.IsNullOrEmpty(pwdOpen) && nSecurityMode != (int)PdfSecurity.PDFSECURITYNONE) // set password mode
             {
                 int nSecurityType = 0;
                 // Modes 1 to 4 are passed through unchanged. Any other nonzero mode leaves
@@ -620,7 +618,7 @@ namespace Galtarix.VrsOmniPageOcr
 
             // A PageContent of 0 selects the image-on-text converter. Every other value selects
             // the plain PDF converter.
-            if (m_PdfSettings.PageContent == 0)
+            if (m_PdfSettings.PageContent == (int)PageContent.ImageOnText)
             {
                 strOutputFormat = "Converters.Text.PDFImageOnText";
             }
@@ -896,8 +894,7 @@ namespace Galtarix.VrsOmniPageOcr
 
             //Pictures 
             R2_PICTURES_DPI picturesMode = (R2_PICTURES_DPI)0; //Discard all pictures and image zones
-            bool removePictures = m_PptxSettings.RemovePictures;
-            if (removePictures == true)
+            if (m_PptxSettings.RemovePictures == true)
             {
                 err = CSDK.CAPI.RecAPI.kRecSetIntSetting(m_nSid, "Converters.Text.PPTX.Pictures", (int)picturesMode);
                 AppendToLogFile(string.Format("kRecSetIntSetting(Converters.Text.PPTX.Pictures, {0}) returns RecApi Error Code: {1}.", picturesMode, err));
@@ -1139,11 +1136,11 @@ namespace Galtarix.VrsOmniPageOcr
 
             // The defaults written here apply until a dialog returns OK or Initialize builds new
             // profiles. They are not saved anywhere by this class.
-            m_DocxSettings.EnginePerformance = 1;
+            m_DocxSettings.EnginePerformance = (int)EnginePerformance.BALANCED;
             m_DocxSettings.OcrEnabled = true;
 
             m_DocxSettings.LineNumberingZones = false;
-            m_DocxSettings.Pictures = 1;
+            m_DocxSettings.Pictures = (int)OcrPicture.Original;
             m_DocxSettings.Bullets = true;
             m_DocxSettings.CharColors = true;
             m_DocxSettings.CharScaling = true;
@@ -1155,7 +1152,7 @@ namespace Galtarix.VrsOmniPageOcr
             m_DocxSettings.FieldCodes = true;
             m_DocxSettings.HeadersFooters = 1;
             m_DocxSettings.LineBreaks = false;
-            m_DocxSettings.OutputMode = 4;
+            m_DocxSettings.OutputMode = (int)OcrOutputMode.FlowingDocument;
             m_DocxSettings.PageBreaks = true;
             m_DocxSettings.PageColor = false;
             m_DocxSettings.RemovePictures = false;
@@ -1178,7 +1175,7 @@ namespace Galtarix.VrsOmniPageOcr
             OcrEngineSettings baseSettings = (OcrEngineSettings)m_PdfSettings;
             InitializeCommonSettings(ref baseSettings);
 
-            m_PdfSettings.EnginePerformance = 1;
+            m_PdfSettings.EnginePerformance = (int)EnginePerformance.BALANCED;
             m_PdfSettings.OcrEnabled = true;
 
             m_PdfSettings.LineNumberingZones = false;
@@ -1186,12 +1183,12 @@ namespace Galtarix.VrsOmniPageOcr
             // values 3 and 1, and PageContent 0, which selects the image-on-text converter.
             m_PdfSettings.Compatibility = 1;
             m_PdfSettings.PictureColor = 0;
-            m_PdfSettings.Pictures = 1;
+            m_PdfSettings.Pictures = (int)OcrPicture.Original;
             m_PdfSettings.BlackAndWhiteCompression = 3;
             m_PdfSettings.ColorAndGrayscaleCompression = 1;
             m_PdfSettings.ColorImageQuality = 0;
-            m_PdfSettings.PageContent = 0;
-            m_PdfSettings.SecurityMode = 0;
+            m_PdfSettings.PageContent = (int)PageContent.ImageOnText;
+            m_PdfSettings.SecurityMode = (int)PdfSecurity.PDFSECURITYNONE;
             m_PdfSettings.AllowCopyExtract = true;
             m_PdfSettings.AllowModify = true;
             m_PdfSettings.AllowPrint = true;
@@ -1208,16 +1205,16 @@ namespace Galtarix.VrsOmniPageOcr
             OcrEngineSettings baseSettings = (OcrEngineSettings)m_PptxSettings;
             InitializeCommonSettings(ref baseSettings);
 
-            m_PptxSettings.EnginePerformance = 1;
+            m_PptxSettings.EnginePerformance = (int)EnginePerformance.BALANCED;
             m_PptxSettings.OcrEnabled = true;
 
             m_PptxSettings.LineNumberingZones = false;
-            m_PptxSettings.Pictures = 1;
+            m_PptxSettings.Pictures = (int)OcrPicture.Original;
             m_PptxSettings.Bullets = true;
             m_PptxSettings.CharColors = true;
             m_PptxSettings.HeadersFooters = 5;
             m_PptxSettings.LineBreaks = false;
-            m_PptxSettings.OutputMode = 0;
+            m_PptxSettings.OutputMode = (int)OcrOutputMode.Auto;
             m_PptxSettings.PageBreaks = false;
             m_PptxSettings.RemovePictures = false;
             m_PptxSettings.SplitMaxPages = 0;
@@ -1238,11 +1235,11 @@ namespace Galtarix.VrsOmniPageOcr
             OcrEngineSettings baseSettings = (OcrEngineSettings)m_XlsxSettings;
             InitializeCommonSettings(ref baseSettings);
 
-            m_XlsxSettings.EnginePerformance = 1;
+            m_XlsxSettings.EnginePerformance = (int)EnginePerformance.BALANCED;
             m_XlsxSettings.OcrEnabled = true;
 
             m_XlsxSettings.LineNumberingZones = false;
-            m_XlsxSettings.Pictures = 1;
+            m_XlsxSettings.Pictures = (int)OcrPicture.Original;
             m_XlsxSettings.Bullets = true;
             m_XlsxSettings.HeadersFooters = 5;
             // The sheet names come from resource strings, so they follow the localized resources.
@@ -1308,7 +1305,7 @@ namespace Galtarix.VrsOmniPageOcr
                 {
                     ApplyPdfOcrEngineSettings();
                 }
-                else if ((int)ocrType == -1)
+                else if (ocrType == OcrType.Unknow)
                 {
                     // This writes to the stored PDF profile itself, so OcrEnabled stays false for
                     // later PDF runs. It changes only when the PDF dialog returns new settings or
@@ -1329,7 +1326,7 @@ namespace Galtarix.VrsOmniPageOcr
                 // The page-by-page recognition path runs for every type except PDF or -1 with OCR
                 // disabled; those go to GeneratesPdfImageOnly. m_PdfSettings.OcrEnabled only
                 // matters when ocrType is PDF or -1.
-                if ((m_PdfSettings.OcrEnabled != false) || ((int)ocrType != -1 && ocrType != OcrType.PDF))
+                if ((m_PdfSettings.OcrEnabled != false) || (ocrType != OcrType.Unknow && ocrType != OcrType.PDF))
                 {
                     IntPtr hDocument = new IntPtr(0);
                     int currentPage = 0;
@@ -1340,7 +1337,7 @@ namespace Galtarix.VrsOmniPageOcr
 
                     // A RetCodeInfo of 0 is the only value treated as success. For any other
                     // value, no progress is reported and the method still returns 1.
-                    if (errorInfo.RetCodeInfo == (RETCODEINFO)0)
+                    if (errorInfo.RetCodeInfo == RETCODEINFO.RET_OK)
                     {
                         ReportProgressChanged(worker, 0, m_oListFiles.Count, "");
                         List<string> failedFiles = new List<string>();
@@ -1377,7 +1374,7 @@ namespace Galtarix.VrsOmniPageOcr
                             err = CSDK.CAPI.RecAPI.kRecOpenImgFile(eachFile.FileName, out hImageFile, (FILEOPENMODE)0, (IMF_FORMAT)0);
                             errorInfo = new OmniPageErrorInfo(err);
 
-                            if (errorInfo.RetCodeInfo == (RETCODEINFO)0)
+                            if (errorInfo.RetCodeInfo == RETCODEINFO.RET_OK)
                             {
                                 int totalCount = eachFile.PageCount;
                                 for (int pageNo = 0; pageNo < totalCount; ++pageNo)
@@ -1512,7 +1509,7 @@ namespace Galtarix.VrsOmniPageOcr
             OcrLanguage lang = new OcrLanguage();
             // The default language list holds one entry, LangID 0. It is not built with
             // CreateLanguage, so ClassVersion is left unset.
-            lang.LangID = 0;
+            lang.LangID = (int)LANG_ID.LANG_ENG;
             lang.Name = Resources.LANG_ENG;
             lang.Description = Resources.LANG_ENG;
             languages.Add(lang);
@@ -1595,8 +1592,8 @@ namespace Galtarix.VrsOmniPageOcr
                     AppendToLogFile(string.Format("kRecSetCodePage('{0}') returns RecApi Error Code: {1}.", strCode, err));
                 }
 
-                IOcrLanguage[] arrLangIDs = settings.Languages;
-                if (arrLangIDs != null)
+                IOcrLanguage[] arrLanguages = settings.Languages;
+                if (arrLanguages != null)
                 {
                     // Every entry is cleared before the selected ones are switched on, so
                     // languages from an earlier run do not carry over. When Languages is null,
@@ -1606,7 +1603,7 @@ namespace Galtarix.VrsOmniPageOcr
                         m_arrLangENAs[i] = LANG_ENA.LR_NO;
                     }
 
-                    foreach (IOcrLanguage ocrLangInfo in arrLangIDs)
+                    foreach (IOcrLanguage ocrLangInfo in arrLanguages)
                     {
                         int nSupportedLangID = ocrLangInfo.LangID;
                         // Each selected language's LangID is used directly as an index into
@@ -1790,11 +1787,11 @@ namespace Galtarix.VrsOmniPageOcr
                 RMTRADEOFF preferSpeedOrAccuracy = RMTRADEOFF.TO_ACCURATE;
                 // A value of 0 prefers the fast engine and 2 the accurate one. Any other value,
                 // including the default of 1, turns both preferences off.
-                if (settings.EnginePerformance == 0)
+                if (settings.EnginePerformance == (int)EnginePerformance.FAST)
                 {
                     preferFastEngine = true;
                 }
-                else if (settings.EnginePerformance == 2)
+                else if (settings.EnginePerformance == (int)EnginePerformance.ACCURATE)
                 {
                     preferAccurateEngine = true;
                 }
@@ -2083,14 +2080,13 @@ namespace Galtarix.VrsOmniPageOcr
         /// <returns>IOcrLanguage.</returns>
         private IOcrLanguage CreateLanguage(int nLangID, string strName)
         {
-            OcrLanguage lang = new OcrLanguage()
+            return new OcrLanguage()
             {
                 ClassVersion = 1,
                 LangID = nLangID,
                 Name = strName,
                 Description = strName
             };
-            return lang;
         }
 
         private List<ImageFileInfo> ValidateFiles(List<string> files)
@@ -2116,12 +2112,12 @@ namespace Galtarix.VrsOmniPageOcr
                     {
                         err = CSDK.CAPI.RecAPI.kRecOpenImgFile(eachFile, out hImageFile, (FILEOPENMODE)0, (IMF_FORMAT)0);
                         errorInfo = new OmniPageErrorInfo(err);
-                        if (errorInfo.RetCodeInfo == (RETCODEINFO)0)
+                        if (errorInfo.RetCodeInfo == RETCODEINFO.RET_OK)
                         {
                             int pageCount = 0;
                             err = CSDK.CAPI.RecAPI.kRecGetImgFilePageCount(hImageFile, out pageCount);
                             errorInfo = new OmniPageErrorInfo(err);
-                            if (errorInfo.RetCodeInfo == (RETCODEINFO)0)
+                            if (errorInfo.RetCodeInfo == RETCODEINFO.RET_OK)
                             {
                                 fileInfo.PageCount = pageCount;
                                 fileList.Add(fileInfo);

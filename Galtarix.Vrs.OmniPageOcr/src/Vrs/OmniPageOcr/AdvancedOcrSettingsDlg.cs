@@ -45,9 +45,9 @@ namespace Galtarix.Vrs.OmniPageOcr
                     oItems.AddRange(
                         new DevExpress.XtraEditors.Controls.RadioGroupItem[]
                         {
-                            new DevExpress.XtraEditors.Controls.RadioGroupItem(0, Galtarix.Vrs.OmniPageOcr.Properties.Resources.PA_MAX_PERFORMANCE, true),
-                            new DevExpress.XtraEditors.Controls.RadioGroupItem(1, Galtarix.Vrs.OmniPageOcr.Properties.Resources.PA_BALANCE_ACCURACY_PERFORMANCE, true),
-                            new DevExpress.XtraEditors.Controls.RadioGroupItem(2, Galtarix.Vrs.OmniPageOcr.Properties.Resources.PA_MAX_ACCURACY, true)
+                            new DevExpress.XtraEditors.Controls.RadioGroupItem((int)EnginePerformance.FAST, Galtarix.Vrs.OmniPageOcr.Properties.Resources.PA_MAX_PERFORMANCE, true),
+                            new DevExpress.XtraEditors.Controls.RadioGroupItem((int)EnginePerformance.BALANCED, Galtarix.Vrs.OmniPageOcr.Properties.Resources.PA_BALANCE_ACCURACY_PERFORMANCE, true),
+                            new DevExpress.XtraEditors.Controls.RadioGroupItem((int)EnginePerformance.ACCURATE, Galtarix.Vrs.OmniPageOcr.Properties.Resources.PA_MAX_ACCURACY, true)
                         });
                 }
             }
@@ -69,14 +69,14 @@ namespace Galtarix.Vrs.OmniPageOcr
                     oItems.AddRange(
                         new DevExpress.XtraEditors.Controls.RadioGroupItem[]
                         {
-                            new DevExpress.XtraEditors.Controls.RadioGroupItem(0, Galtarix.Vrs.OmniPageOcr.Properties.Resources.TT_AUTOMATIC, true),
-                            new DevExpress.XtraEditors.Controls.RadioGroupItem(1, Galtarix.Vrs.OmniPageOcr.Properties.Resources.TT_HANDPRINT, true),
-                            new DevExpress.XtraEditors.Controls.RadioGroupItem(2, Galtarix.Vrs.OmniPageOcr.Properties.Resources.TT_CMC7, true),
-                            new DevExpress.XtraEditors.Controls.RadioGroupItem(3, Galtarix.Vrs.OmniPageOcr.Properties.Resources.TT_E13B, true),
-                            new DevExpress.XtraEditors.Controls.RadioGroupItem(4, Galtarix.Vrs.OmniPageOcr.Properties.Resources.TT_MACHINEPRINT, true),
-                            new DevExpress.XtraEditors.Controls.RadioGroupItem(5, Galtarix.Vrs.OmniPageOcr.Properties.Resources.TT_MATRIX, true),
-                            new DevExpress.XtraEditors.Controls.RadioGroupItem(6, Galtarix.Vrs.OmniPageOcr.Properties.Resources.TT_OCRA, true),
-                            new DevExpress.XtraEditors.Controls.RadioGroupItem(7, Galtarix.Vrs.OmniPageOcr.Properties.Resources.TT_OCRB, true)
+                            new DevExpress.XtraEditors.Controls.RadioGroupItem((int)TextType.TT_Auto, Galtarix.Vrs.OmniPageOcr.Properties.Resources.TT_AUTOMATIC, true),
+                            new DevExpress.XtraEditors.Controls.RadioGroupItem((int)TextType.TT_HandPrint, Galtarix.Vrs.OmniPageOcr.Properties.Resources.TT_HANDPRINT, true),
+                            new DevExpress.XtraEditors.Controls.RadioGroupItem((int)TextType.TT_CMC7, Galtarix.Vrs.OmniPageOcr.Properties.Resources.TT_CMC7, true),
+                            new DevExpress.XtraEditors.Controls.RadioGroupItem((int)TextType.TT_E13B, Galtarix.Vrs.OmniPageOcr.Properties.Resources.TT_E13B, true),
+                            new DevExpress.XtraEditors.Controls.RadioGroupItem((int)TextType.TT_MachinePrint, Galtarix.Vrs.OmniPageOcr.Properties.Resources.TT_MACHINEPRINT, true),
+                            new DevExpress.XtraEditors.Controls.RadioGroupItem((int)TextType.TT_Matrix, Galtarix.Vrs.OmniPageOcr.Properties.Resources.TT_MATRIX, true),
+                            new DevExpress.XtraEditors.Controls.RadioGroupItem((int)TextType.TT_OCRA, Galtarix.Vrs.OmniPageOcr.Properties.Resources.TT_OCRA, true),
+                            new DevExpress.XtraEditors.Controls.RadioGroupItem((int)TextType.TT_OCRB, Galtarix.Vrs.OmniPageOcr.Properties.Resources.TT_OCRB, true)
                         });
                 }
             }

@@ -302,7 +302,7 @@ namespace Galtarix.Vrs.OmniPageOcr
 
       if (String.IsNullOrEmpty(strURI))
       {
-        strContextID = 25607.ToString();
+        strContextID = ((int)HelpID.c_welcome).ToString();
         strURI = @"VRS_help\c_welcome.html";
       }
 

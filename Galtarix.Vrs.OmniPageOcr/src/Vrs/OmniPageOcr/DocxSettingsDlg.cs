@@ -116,8 +116,8 @@ namespace Galtarix.Vrs.OmniPageOcr
 						m_oOcrProfileMgr.RemoveDocxOcrProfile( strSettingsProfileName );
 						// Any result of zero or less is treated as failure, and then nothing is
 						// written to storage.
-						int sSuccess = m_oOcrProfileMgr.AddDocxOcrProfile( this.Settings );
-						if( sSuccess > 0 )
+						int nProfileId = m_oOcrProfileMgr.AddDocxOcrProfile( this.Settings );
+						if( nProfileId > 0 )
 						{
 							m_oOcrProfileMgr.SaveProfiles();
 						}
@@ -250,7 +250,7 @@ namespace Galtarix.Vrs.OmniPageOcr
 
 				// wrap our langauges into the common settings object accepted by the Languages dlg.
 				IDocxOcrProfileSettings sourceTextSettingsCopy
-					= ( (IDocxOcrProfileSettings)this.Settings ).MakeCopy() as IDocxOcrProfileSettings;
+					= this.Settings.MakeCopy() as IDocxOcrProfileSettings;
 				languages.Settings = sourceTextSettingsCopy;
 
 				languages.AvailableLanguages = this.EngineLanguages;
@@ -302,7 +302,7 @@ namespace Galtarix.Vrs.OmniPageOcr
 				IOcrEngineSettings currentEngineSettings = this.Settings;
 
 				IDocxOcrProfileSettings sourceTextSettingsCopy
-					= ( (IDocxOcrProfileSettings)this.Settings ).MakeCopy() as IDocxOcrProfileSettings;
+					= this.Settings.MakeCopy() as IDocxOcrProfileSettings;
 				advOcrSettings.Settings = sourceTextSettingsCopy;				
 
 				DialogResult result = advOcrSettings.ShowDialog( this );
@@ -350,8 +350,7 @@ namespace Galtarix.Vrs.OmniPageOcr
 
 		private void cboEditPageLayout_SelectedIndexChanged( object sender, EventArgs e )
 		{
-			object selectedItem = cboEditPageLayout.SelectedItem;
-			EngineSettingItem setting = selectedItem as EngineSettingItem;
+			EngineSettingItem setting = cboEditPageLayout.SelectedItem as EngineSettingItem;
 			if(setting != null)
 			{
 				// Line and page breaks and text colour do not apply to unformatted text, so their
@@ -436,9 +435,8 @@ namespace Galtarix.Vrs.OmniPageOcr
 		{
 			if(!m_strActiveProfileName.IsDefautlProfileActive())
 			{
-				object selectedItem = cboEditResolution.SelectedItem;
-				EngineSettingItem settings = selectedItem as EngineSettingItem;
-				if( settings != null && this.Settings.Pictures != settings.IntValue)
+				EngineSettingItem setting = cboEditResolution.SelectedItem as EngineSettingItem;
+				if( setting != null && this.Settings.Pictures != setting.IntValue)
 				{
 					btnSave.Enabled = true;
 				}	

@@ -97,11 +97,11 @@ namespace Galtarix.Vrs.OmniPageOcr
                     itemList.BeginUpdate();
                     itemList.Clear();
 
-                    m_rdoItemHorizLTR = new RadioGroupItem(0,
+                    m_rdoItemHorizLTR = new RadioGroupItem((int)TextDirection.TD_HorizontalLTR,
                             Resources.TD_HORIZONTAL_LTR, false);
-                    m_rdoItemHorizRTL = new RadioGroupItem(1,
+                    m_rdoItemHorizRTL = new RadioGroupItem((int)TextDirection.TD_HorizontalRTL,
                             Resources.TD_HORIZONTAL_RTL, false);
-                    m_rdoItemVert = new RadioGroupItem(2,
+                    m_rdoItemVert = new RadioGroupItem((int)TextDirection.TD_Vertical,
                             Resources.TD_VERTICAL, false);
 
                     itemList.AddRange(new RadioGroupItem[] { m_rdoItemHorizLTR, m_rdoItemHorizRTL, m_rdoItemVert });
@@ -558,7 +558,7 @@ namespace Galtarix.Vrs.OmniPageOcr
             }
             else
             {
-                this.Settings.TextDirection = 0;
+                this.Settings.TextDirection = (int)TextDirection.TD_HorizontalLTR;
             }
 
             List<IOcrLanguage> selectedLangs = new List<IOcrLanguage>();

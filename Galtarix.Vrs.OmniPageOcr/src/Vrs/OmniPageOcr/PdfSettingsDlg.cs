@@ -581,28 +581,28 @@ namespace Galtarix.Vrs.OmniPageOcr
 
 			List<EngineSettingItem> oImageResolutionItems = new List<EngineSettingItem>
 			{
-				new EngineSettingItem(SettingType.Int) { Name = Resources.DPI_ORIGINAL , IntValue = 1 },
-				new EngineSettingItem(SettingType.Int) { Name = Resources.DPI_72 , IntValue = 2 },
-				new EngineSettingItem(SettingType.Int) { Name = Resources.DPI_100 , IntValue = 3 },
-				new EngineSettingItem(SettingType.Int) { Name = Resources.DPI_150 , IntValue = 4 },
-				new EngineSettingItem(SettingType.Int) { Name = Resources.DPI_200 , IntValue = 5 },
-				new EngineSettingItem(SettingType.Int) { Name = Resources.DPI_300 , IntValue = 6 }
+				new EngineSettingItem(SettingType.Int) { Name = Resources.DPI_ORIGINAL , IntValue = (int)OcrPicture.Original },
+				new EngineSettingItem(SettingType.Int) { Name = Resources.DPI_72 , IntValue = (int)OcrPicture.PNG_72dpi },
+				new EngineSettingItem(SettingType.Int) { Name = Resources.DPI_100 , IntValue = (int)OcrPicture.PNG_100dpi },
+				new EngineSettingItem(SettingType.Int) { Name = Resources.DPI_150 , IntValue = (int)OcrPicture.PNG_150dpi },
+				new EngineSettingItem(SettingType.Int) { Name = Resources.DPI_200 , IntValue = (int)OcrPicture.PNG_200dpi },
+				new EngineSettingItem(SettingType.Int) { Name = Resources.DPI_300 , IntValue = (int)OcrPicture.PNG_300dpi }
 			};
 
             cboEditImageResolution.AddComboBoxEditItems(oImageResolutionItems);
 
 			List<EngineSettingItem> oBlackAndWhiteFormatItems = new List<EngineSettingItem>
 			{
-				new EngineSettingItem(SettingType.Int) { Name = Resources.FORMAT_BLACKANDWHITE_JBIG2 , IntValue = 3 },
-				new EngineSettingItem(SettingType.Int) { Name = Resources.FORMAT_BLACKANDWHITE_CCITI4 , IntValue = 2 }
+				new EngineSettingItem(SettingType.Int) { Name = Resources.FORMAT_BLACKANDWHITE_JBIG2 , IntValue = (int)Compression.JBIG2 },
+				new EngineSettingItem(SettingType.Int) { Name = Resources.FORMAT_BLACKANDWHITE_CCITI4 , IntValue = (int)Compression.TIF_G4 }
 			};
 
 			cboEditBlackAndWhite.AddComboBoxEditItems(oBlackAndWhiteFormatItems);
 
 			List<EngineSettingItem> oColorAndGrayscaleFormatItems = new List<EngineSettingItem>
 			{
-				new EngineSettingItem(SettingType.Int) { Name = Resources.FORMAT_COLORANDGRAY_JPEG2000 , IntValue = 1 },
-				new EngineSettingItem(SettingType.Int) { Name = Resources.FORMAT_COLORANDGRAY_JPEG , IntValue = 0 }
+				new EngineSettingItem(SettingType.Int) { Name = Resources.FORMAT_COLORANDGRAY_JPEG2000 , IntValue = (int)Compression.JPEG2000 },
+				new EngineSettingItem(SettingType.Int) { Name = Resources.FORMAT_COLORANDGRAY_JPEG , IntValue = (int)Compression.JPEG }
 			};
 
 			cboEditColorGrayscale.AddComboBoxEditItems(oColorAndGrayscaleFormatItems);
@@ -618,19 +618,19 @@ namespace Galtarix.Vrs.OmniPageOcr
 
 			List<EngineSettingItem> oEncryptionSecurityItems = new List<EngineSettingItem>
 			{
-				new EngineSettingItem(SettingType.Int) { Name = Resources.PDF_SECURITY_NONE , IntValue = 0 },
-				new EngineSettingItem(SettingType.Int) { Name = Resources.PDF_SECURITY_40BITS , IntValue = 1  },
-				new EngineSettingItem(SettingType.Int) { Name = Resources.PDF_SECURITY_128BITS , IntValue = 2 },
-				new EngineSettingItem(SettingType.Int) { Name = Resources.PDF_SECURITY_AES , IntValue = 3 },
-				new EngineSettingItem(SettingType.Int) { Name = Resources.PDF_SECURITY_AES256 , IntValue = 4 }
+				new EngineSettingItem(SettingType.Int) { Name = Resources.PDF_SECURITY_NONE , IntValue = (int)PdfSecurity.PDFSECURITYNONE },
+				new EngineSettingItem(SettingType.Int) { Name = Resources.PDF_SECURITY_40BITS , IntValue = (int)PdfSecurity.PDFSECURITY40BITS  },
+				new EngineSettingItem(SettingType.Int) { Name = Resources.PDF_SECURITY_128BITS , IntValue = (int)PdfSecurity.PDFSECURITY128BITS },
+				new EngineSettingItem(SettingType.Int) { Name = Resources.PDF_SECURITY_AES , IntValue = (int)PdfSecurity.PDFSECURITYAES },
+				new EngineSettingItem(SettingType.Int) { Name = Resources.PDF_SECURITY_AES256 , IntValue = (int)PdfSecurity.PDFSECURITYAES256 }
 			};
 
 			cboEditEncryption.AddComboBoxEditItems(oEncryptionSecurityItems);
 
 			List<EngineSettingItem> oPageTextItems = new List<EngineSettingItem>
 			{
-				new EngineSettingItem(SettingType.Int) { Name = Resources.PDF_PAGE_TEXT_UNDER_IMAGE , IntValue = 0 },
-				new EngineSettingItem(SettingType.Int) { Name = Resources.PDF_PAGE_TEXT_OVER_IMAGE , IntValue = 1 }
+				new EngineSettingItem(SettingType.Int) { Name = Resources.PDF_PAGE_TEXT_UNDER_IMAGE , IntValue = (int)PageContent.ImageOnText },
+				new EngineSettingItem(SettingType.Int) { Name = Resources.PDF_PAGE_TEXT_OVER_IMAGE , IntValue = (int)PageContent.TextOnImage }
 			};
 
 			cboEditPageContent.AddComboBoxEditItems(oPageTextItems);
@@ -834,16 +834,16 @@ namespace Galtarix.Vrs.OmniPageOcr
 
             // An empty language list is rejected even when the searchable option is off, because
             // this check does not look at that check box.
-            string loc = txtEditLanguages.Text;
-			if (loc != null)
+            string strLanguages = txtEditLanguages.Text;
+			if (strLanguages != null)
 			{
-				loc = loc.Trim();
-				if (string.IsNullOrEmpty(loc))
+				strLanguages = strLanguages.Trim();
+				if (string.IsNullOrEmpty(strLanguages))
 				{
 					string strMessage = Resources.LANGUAGE_REQUIRES_FOR_OCR;
-					string strItemName = Resources.SETTINGS_ERROR;
+					string strMsgCaption = Resources.SETTINGS_ERROR;
 
-					DorvolinDevXMessageBox oMsgBox = new DorvolinDevXMessageBox(strMessage, strItemName, new[] { DialogResult.OK }, MsgBoxIconType.Error);
+					DorvolinDevXMessageBox oMsgBox = new DorvolinDevXMessageBox(strMessage, strMsgCaption, new[] { DialogResult.OK }, MsgBoxIconType.Error);
 					oMsgBox.Show(this);
 
 					return false;
@@ -879,9 +879,9 @@ namespace Galtarix.Vrs.OmniPageOcr
 				if (strOpenPasswordTemp.Length != strOpenPassword.Length)
 				{
 					string strMessage = Resources.OPEN_PASSWORD_INVALID;
-					string strItemName = Resources.SETTINGS_ERROR;
+					string strMsgCaption = Resources.SETTINGS_ERROR;
 
-					DorvolinDevXMessageBox oMsgBox = new DorvolinDevXMessageBox(strMessage, strItemName, new[] { DialogResult.OK }, MsgBoxIconType.Error);
+					DorvolinDevXMessageBox oMsgBox = new DorvolinDevXMessageBox(strMessage, strMsgCaption, new[] { DialogResult.OK }, MsgBoxIconType.Error);
 					oMsgBox.Show(this);
 
 					txtEditOpenPassword.Focus();
@@ -896,9 +896,9 @@ namespace Galtarix.Vrs.OmniPageOcr
 					if (strOpenPassword.Length < 4)
 					{
 						string strMessage = Resources.DOC_OPEN_PASSWORD_LEN_REQ;
-						string strItemName = Resources.SETTINGS_ERROR;
+						string strMsgCaption = Resources.SETTINGS_ERROR;
 
-						DorvolinDevXMessageBox oMsgBox = new DorvolinDevXMessageBox(strMessage, strItemName, new[] { DialogResult.OK }, MsgBoxIconType.Error);
+						DorvolinDevXMessageBox oMsgBox = new DorvolinDevXMessageBox(strMessage, strMsgCaption, new[] { DialogResult.OK }, MsgBoxIconType.Error);
 						oMsgBox.Show(this);
 
 						txtEditOpenPassword.Focus();
@@ -910,9 +910,9 @@ namespace Galtarix.Vrs.OmniPageOcr
 				if (strPermissionsPasswordTemp.Length != strPermissionsPassword.Length)
 				{
 					string strMessage = Resources.PERMISSIONS_PWD_INVALID;
-					string strItemName = Resources.SETTINGS_ERROR;
+					string strMsgCaption = Resources.SETTINGS_ERROR;
 
-					DorvolinDevXMessageBox oMsgBox = new DorvolinDevXMessageBox(strMessage, strItemName, new[] { DialogResult.OK }, MsgBoxIconType.Error);
+					DorvolinDevXMessageBox oMsgBox = new DorvolinDevXMessageBox(strMessage, strMsgCaption, new[] { DialogResult.OK }, MsgBoxIconType.Error);
 					oMsgBox.Show(this);
 
 					txtEditPermissionPassword.Focus();
@@ -925,9 +925,9 @@ namespace Galtarix.Vrs.OmniPageOcr
 					if (strPermissionsPassword.Length < 4)
 					{
 						string strMessage = Resources.DOC_PERMISSIONS_PASSWORD_LEN_REQ;
-						string strItemName = Resources.SETTINGS_ERROR;
+						string strMsgCaption = Resources.SETTINGS_ERROR;
 
-						DorvolinDevXMessageBox oMsgBox = new DorvolinDevXMessageBox(strMessage, strItemName, new[] { DialogResult.OK }, MsgBoxIconType.Error);
+						DorvolinDevXMessageBox oMsgBox = new DorvolinDevXMessageBox(strMessage, strMsgCaption, new[] { DialogResult.OK }, MsgBoxIconType.Error);
 						oMsgBox.Show(this);
 
 						txtEditPermissionPassword.Focus();
@@ -945,9 +945,9 @@ namespace Galtarix.Vrs.OmniPageOcr
 					&& string.IsNullOrEmpty(strPermissionsPassword))
 				{
 					string strMessage = Resources.OPEN_PERMISSIONS_PASSWORD_MUST_SPECIFIED;
-					string strItemName = Resources.SETTINGS_ERROR;
+					string strMsgCaption = Resources.SETTINGS_ERROR;
 
-					DorvolinDevXMessageBox oMsgBox = new DorvolinDevXMessageBox(strMessage, strItemName, new[] { DialogResult.OK }, MsgBoxIconType.Error);
+					DorvolinDevXMessageBox oMsgBox = new DorvolinDevXMessageBox(strMessage, strMsgCaption, new[] { DialogResult.OK }, MsgBoxIconType.Error);
 					oMsgBox.Show(this);
 
 					txtEditOpenPassword.Focus();
@@ -960,9 +960,9 @@ namespace Galtarix.Vrs.OmniPageOcr
 				if (string.Compare(strOpenPassword, strPermissionsPassword, StringComparison.OrdinalIgnoreCase) == 0)
 				{
 					string strMessage = Resources.OPEN_PERMISSIONS_SAME_PASSWORD;
-					string strItemName = Resources.SETTINGS_ERROR;
+					string strMsgCaption = Resources.SETTINGS_ERROR;
 
-					DorvolinDevXMessageBox oMsgBox = new DorvolinDevXMessageBox(strMessage, strItemName, new[] { DialogResult.OK }, MsgBoxIconType.Error);
+					DorvolinDevXMessageBox oMsgBox = new DorvolinDevXMessageBox(strMessage, strMsgCaption, new[] { DialogResult.OK }, MsgBoxIconType.Error);
 					oMsgBox.Show(this);
 
 					txtEditPermissionPassword.Focus();

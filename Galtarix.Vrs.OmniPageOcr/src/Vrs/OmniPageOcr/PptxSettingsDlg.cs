@@ -131,10 +131,10 @@ namespace Galtarix.Vrs.OmniPageOcr
         private void cboEditProfileName_SelectedIndexChanged(object sender, EventArgs e)
         {
             // SelectedItem is null while the combo has no selection.
-            object intem = this.cboEditProfileName.SelectedItem;
-            if (intem != null)
+            object selectedItem = this.cboEditProfileName.SelectedItem;
+            if (selectedItem != null)
             {
-                string profileName = intem.ToString();
+                string profileName = selectedItem.ToString();
                 // LoadSettingsDlgData selects the active name in this combo, which raises this
                 // event again. Comparing against the active name without regard to case makes that
                 // re-entry a no-op instead of a recursive reload.
@@ -439,8 +439,8 @@ namespace Galtarix.Vrs.OmniPageOcr
             // matches on it when a profile is loaded.
             var pageLayouts = new List<EngineSettingItem>
                               {
-                                  new EngineSettingItem(SettingType.Int) { Name = Properties.Resources.OUTPUTMODE_AUTO, IntValue = 0 },
-                                  new EngineSettingItem(SettingType.Int) { Name = Properties.Resources.OUTPUTMODE_TRUEPAGE, IntValue = 3 },
+                                  new EngineSettingItem(SettingType.Int) { Name = Properties.Resources.OUTPUTMODE_AUTO, IntValue = (int)OcrOutputMode.Auto },
+                                  new EngineSettingItem(SettingType.Int) { Name = Properties.Resources.OUTPUTMODE_TRUEPAGE, IntValue = (int)OcrOutputMode.KeepLayout },
                               };
             this.cboEditPageLayout.AddComboBoxEditItems(pageLayouts);
 
@@ -448,12 +448,12 @@ namespace Galtarix.Vrs.OmniPageOcr
             // SelectComboEditItem.
             var pictureResolutions = new List<EngineSettingItem>
                                      {
-                                         new EngineSettingItem(SettingType.Int) { Name = Properties.Resources.DPI_ORIGINAL, IntValue = 1 },
-                                         new EngineSettingItem(SettingType.Int) { Name = Properties.Resources.DPI_72, IntValue = 2 },
-                                         new EngineSettingItem(SettingType.Int) { Name = Properties.Resources.DPI_100, IntValue = 3 },
-                                         new EngineSettingItem(SettingType.Int) { Name = Properties.Resources.DPI_150, IntValue = 4 },
-                                         new EngineSettingItem(SettingType.Int) { Name = Properties.Resources.DPI_200, IntValue = 5 },
-                                         new EngineSettingItem(SettingType.Int) { Name = Properties.Resources.DPI_300, IntValue = 6 },
+                                         new EngineSettingItem(SettingType.Int) { Name = Properties.Resources.DPI_ORIGINAL, IntValue = (int)OcrPicture.Original },
+                                         new EngineSettingItem(SettingType.Int) { Name = Properties.Resources.DPI_72, IntValue = (int)OcrPicture.PNG_72dpi },
+                                         new EngineSettingItem(SettingType.Int) { Name = Properties.Resources.DPI_100, IntValue = (int)OcrPicture.PNG_100dpi },
+                                         new EngineSettingItem(SettingType.Int) { Name = Properties.Resources.DPI_150, IntValue = (int)OcrPicture.PNG_150dpi },
+                                         new EngineSettingItem(SettingType.Int) { Name = Properties.Resources.DPI_200, IntValue = (int)OcrPicture.PNG_200dpi },
+                                         new EngineSettingItem(SettingType.Int) { Name = Properties.Resources.DPI_300, IntValue = (int)OcrPicture.PNG_300dpi },
                                      };
             this.cboEditResolution.AddComboBoxEditItems(pictureResolutions);
 
@@ -636,10 +636,10 @@ namespace Galtarix.Vrs.OmniPageOcr
                 languages = languages.Trim();
                 if (string.IsNullOrEmpty(languages))
                 {
-                    string strMsg1 = Properties.Resources.LANGUAGE_REQUIRES_FOR_OCR;
-                    string strMsg2 = Properties.Resources.SETTINGS_ERROR;
+                    string strMsgText = Properties.Resources.LANGUAGE_REQUIRES_FOR_OCR;
+                    string strMsgCaption = Properties.Resources.SETTINGS_ERROR;
 
-                    var msgBox = new DorvolinDevXMessageBox(strMsg1, strMsg2, new[] { DialogResult.OK }, MsgBoxIconType.Information);
+                    var msgBox = new DorvolinDevXMessageBox(strMsgText, strMsgCaption, new[] { DialogResult.OK }, MsgBoxIconType.Information);
                     msgBox.Show(this);
 
                     return false;

@@ -167,7 +167,7 @@ namespace Galtarix.Vrs.OmniPageOcr
         // The child dialog edits a copy, so Settings keeps its old values if the user cancels.
         IOcrEngineSettings oNewSettings = Settings.MakeCopy() as IXlsxOcrProfileSettings;
 
-        dlg.Settings = oNewSettings as IOcrEngineSettings;
+        dlg.Settings = oNewSettings;
         dlg.AvailableLanguages = EngineLanguages;
         dlg.CodePageNames = EngineCodePages;
 
