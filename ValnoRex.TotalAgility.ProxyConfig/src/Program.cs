@@ -239,8 +239,7 @@ namespace ValnoRex.TotalAgility.ProxyConfig
         /// </summary>
         private static void ShowUsage()
         {
-            String usage = Resources.CommandLineHelp;
-            Console.WriteLine(Environment.NewLine + usage);
+            Console.WriteLine(Environment.NewLine + Resources.CommandLineHelp);
         }
 
         /// <summary>

@@ -206,7 +206,7 @@ namespace ValnoRex
         {
         }
 
-        internal HostMapsDebugInfo GetDebugInfo(List<int> buffer)
+        internal HostMapsDebugInfo GetDebugInfo(List<int> featureIds)
         {
             var hostsDebugInfo = new List<HostDebugInfo>();
             lock (this.sessions)
@@ -222,7 +222,7 @@ namespace ValnoRex
                         foreach (var conl in connected)
                         {
                             // Every connected license id is also appended to the caller's buffer.
-                            buffer.Add(conl.LicenseId);
+                            featureIds.Add(conl.LicenseId);
                             connectedLicenses.Add($"licenseId = '{conl.LicenseId}', name = '{conl.LicenseName}', units = {conl.Units}, type = '{conl.Type}'");
 
                         }

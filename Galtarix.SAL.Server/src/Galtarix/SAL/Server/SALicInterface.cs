@@ -457,21 +457,21 @@ namespace Galtarix.SAL.Server
                 for (int i = 0; i < remoteClienthostCount; i++)
                 {
                     string clientID = "";
-                    string extraInfo = "";
-                    string state = "";
+                    string clientSiteName = "";
+                    string centralSiteGuid = "";
                     int featureID = 0;
                     int licCount = 0;
-                    m_oImp.GetRemoteClientInfo(i, ref clientID, ref extraInfo, ref state);
+                    m_oImp.GetRemoteClientInfo(i, ref clientID, ref clientSiteName, ref centralSiteGuid);
 
-                    int remoteClientFeatureCount = m_oImp.GetRemoteClientFeatureCount(clientID, state);
+                    int remoteClientFeatureCount = m_oImp.GetRemoteClientFeatureCount(clientID, centralSiteGuid);
                     for (int j = 0; j < remoteClientFeatureCount; j++)
                     {
-                        m_oImp.GetRemoteClientFeature(clientID, state, j, ref featureID, ref licCount);
+                        m_oImp.GetRemoteClientFeature(clientID, centralSiteGuid, j, ref featureID, ref licCount);
                         // Remote hosts are added once for each license they hold, with no
                         // duplicate check, so a remote host appears as many times as its license
                         // count.
                         while (licCount-- > 0) {
-                            hosts.Add(extraInfo);
+                            hosts.Add(clientSiteName);
                         }
                     }
                 }
@@ -545,19 +545,19 @@ namespace Galtarix.SAL.Server
                 int remoteClienthostCount = m_oImp.GetRemoteClientCount();
                 for (int i = 0; i < remoteClienthostCount; i++) {
                     string clientID = "";
-                    string extraInfo = "";
-                    string state = "";
+                    string clientSiteName = "";
+                    string centralSiteGuid = "";
 
                     int featureID = 0;
                     int licCount = 0;
 
-                    m_oImp.GetRemoteClientInfo(i, ref clientID, ref extraInfo, ref state);
-                    int remoteClientFeatureCount = m_oImp.GetRemoteClientFeatureCount(clientID, state);
+                    m_oImp.GetRemoteClientInfo(i, ref clientID, ref clientSiteName, ref centralSiteGuid);
+                    int remoteClientFeatureCount = m_oImp.GetRemoteClientFeatureCount(clientID, centralSiteGuid);
 
                     for (int j = 0; j < remoteClientFeatureCount; j++) {
-                        m_oImp.GetRemoteClientFeature(clientID, state, j, ref featureID, ref licCount);
+                        m_oImp.GetRemoteClientFeature(clientID, centralSiteGuid, j, ref featureID, ref licCount);
 
-                        lstLicense.Add(new SALicConnectedStationLicense(extraInfo, featureID, m_oImp.GetSystemLicenseName(featureID), licCount, ConnectedStationType.HostOnly));
+                        lstLicense.Add(new SALicConnectedStationLicense(clientSiteName, featureID, m_oImp.GetSystemLicenseName(featureID), licCount, ConnectedStationType.HostOnly));
                     }
                 }
 
@@ -672,7 +672,7 @@ namespace Galtarix.SAL.Server
         {
 
             var licConnectionInfos = m_oLicConnections.Values
-                .Where(with => !with.IsDisposed)
+                .Where(conn => !conn.IsDisposed)
                 .Select(conn =>
                 {
                     // Connection text is masked before it goes into the debug info, so machine
@@ -707,9 +707,7 @@ namespace Galtarix.SAL.Server
             });
 
 
-            var debugInfo = new DebugInfo(licConnectionInfos, hostMapsInfos, featureUsages.ToList());
-
-            return debugInfo;
+            return new DebugInfo(licConnectionInfos, hostMapsInfos, featureUsages.ToList());
 
 
         }
@@ -795,10 +793,10 @@ namespace Galtarix.SAL.Server
             {
                 // On success the server returns the license info serialized as bytes in oReturn.
                 // Any other type there is reported as a protocol mismatch, not thrown.
-                var pReturnArray = SALicObjectSerializer.DeserializeObject(oReturn as byte[]);
-                if (pReturnArray is SALicenseInfo)
+                var deserializedReturn = SALicObjectSerializer.DeserializeObject(oReturn as byte[]);
+                if (deserializedReturn is SALicenseInfo)
                 {
-                    licInfo = (SALicenseInfo)pReturnArray;
+                    licInfo = (SALicenseInfo)deserializedReturn;
                     retEx = null;
                 } else
                 {

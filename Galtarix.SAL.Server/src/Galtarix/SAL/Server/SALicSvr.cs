@@ -89,8 +89,8 @@ namespace Galtarix.SAL.Server
             this.m_WcfServiceHost.Open();
             return;
          }
-         Uri uri2 = new Uri(string.Format(StringDecoder.Decode("ᓑᓝᓝᓙᒣᒘᒘᓕᓘᓌᓊᓕᓑᓘᓜᓝᒣᓤᒙᓦᒘᒼᒪᒵ"), this.m_nWcfServerPort));
-         this.m_WcfServiceHost = new ServiceHost(this.m_oLicInterface, new Uri[] { uri2 });
+         Uri httpUri = new Uri(string.Format(StringDecoder.Decode("ᓑᓝᓝᓙᒣᒘᒘᓕᓘᓌᓊᓕᓑᓘᓜᓝᒣᓤᒙᓦᒘᒼᒪᒵ"), this.m_nWcfServerPort));
+         this.m_WcfServiceHost = new ServiceHost(this.m_oLicInterface, new Uri[] { httpUri });
          this.m_WcfServiceHost.AddServiceEndpoint(typeof(ISALicInterface), new BasicHttpBinding
          {
             MaxReceivedMessageSize = 2147483647L
@@ -99,9 +99,9 @@ namespace Galtarix.SAL.Server
          {
             MaxReceivedMessageSize = 2147483647L
          }, string.Format(StringDecoder.Decode("ᓑᓝᓝᓙᒣᒘᒘᓕᓘᓌᓊᓕᓑᓘᓜᓝᒣᓤᒙᓦᒘᒼᒪᒵᒶᓎᓝᓊᓍᓊᓝᓊ"), this.m_nWcfServerPort)).Behaviors.Add(new WebHttpBehavior());
-         ServiceMetadataBehavior serviceMetadataBehavior2 = new ServiceMetadataBehavior();
-         serviceMetadataBehavior2.HttpGetEnabled = true;
-         this.m_WcfServiceHost.Description.Behaviors.Add(serviceMetadataBehavior2);
+         ServiceMetadataBehavior httpMetadataBehavior = new ServiceMetadataBehavior();
+         httpMetadataBehavior.HttpGetEnabled = true;
+         this.m_WcfServiceHost.Description.Behaviors.Add(httpMetadataBehavior);
          this.m_WcfServiceHost.Open();
       }
 
@@ -127,8 +127,8 @@ namespace Galtarix.SAL.Server
          {
             throw new InvalidOperationException(StringDecoder.Decode("ᒼᒪᒵᓒᓌᒼᓟᓛᒗᒲᓗᓒᓝᒉᓖᓞᓜᓝᒉᓋᓎᒉᓌᓊᓕᓕᓎᓍᒉᓋᓎᓏᓘᓛᓎᒉᒼᒪᒵᓒᓌᒼᓟᓛᒗᒲᓗᓒᓝᒬᓑᓊᓗᓗᓎᓕ"));
          }
-         Exception ex = null;
-         Exception ex2 = null;
+         Exception legacyException = null;
+         Exception wcfException = null;
          try
          {
             if (this.m_WcfServerType == eSALLicSvrWcfType.LEGACYONLY || this.m_WcfServerType == eSALLicSvrWcfType.BOTH)
@@ -136,10 +136,10 @@ namespace Galtarix.SAL.Server
                this.StartLegacyRemoting();
             }
          }
-         catch (Exception ex3)
+         catch (Exception ex)
          {
-            SAEventLogger.WriteErrorToEventLog(ex3.Message);
-            ex = ex3;
+            SAEventLogger.WriteErrorToEventLog(ex.Message);
+            legacyException = ex;
          }
          try
          {
@@ -148,39 +148,39 @@ namespace Galtarix.SAL.Server
                this.StartWcfService();
             }
          }
-         catch (Exception ex4)
+         catch (Exception ex)
          {
-            ex2 = ex4;
-            string text = string.Empty;
-            if (ex4 is AddressAccessDeniedException)
+            wcfException = ex;
+            string accessDeniedHint = string.Empty;
+            if (ex is AddressAccessDeniedException)
             {
                WindowsIdentity windowsIdentity = WindowsIdentity.GetCurrent();
-               string text2 = (windowsIdentity != null) ? windowsIdentity.Name : string.Empty;
-               text = Environment.NewLine + string.Format(StringDecoder.Decode("ᒹᓕᓎᓊᓜᓎᒉᓊᓍᓍᒉᓞᓛᓕᓊᓌᓕᒉᒋᓤᒙᓦᒋᒉᓊᓗᓍᒉᒋᓤᒚᓦᒋᒉᓏᓘᓛᒉᓞᓜᓎᓛᒉᓤᒛᓦᒗ"), StringDecoder.Decode("ᓞᓛᓕᒦᓑᓝᓝᓙᒣᒘᒘᒔᒣᒜᒞᒡᒚᒘᒼᒪᒵ"), StringDecoder.Decode("ᓞᓛᓕᒦᓑᓝᓝᓙᒣᒘᒘᒔᒣᒜᒞᒡᒚᒘᒼᒪᒵᒶᓎᓝᓊᓍᓊᓝᓊ"), text2);
+               string userName = (windowsIdentity != null) ? windowsIdentity.Name : string.Empty;
+               accessDeniedHint = Environment.NewLine + string.Format(StringDecoder.Decode("ᒹᓕᓎᓊᓜᓎᒉᓊᓍᓍᒉᓞᓛᓕᓊᓌᓕᒉᒋᓤᒙᓦᒋᒉᓊᓗᓍᒉᒋᓤᒚᓦᒋᒉᓏᓘᓛᒉᓞᓜᓎᓛᒉᓤᒛᓦᒗ"), StringDecoder.Decode("ᓞᓛᓕᒦᓑᓝᓝᓙᒣᒘᒘᒔᒣᒜᒞᒡᒚᒘᒼᒪᒵ"), StringDecoder.Decode("ᓞᓛᓕᒦᓑᓝᓝᓙᒣᒘᒘᒔᒣᒜᒞᒡᒚᒘᒼᒪᒵᒶᓎᓝᓊᓍᓊᓝᓊ"), userName);
             }
-            SAEventLogger.WriteErrorToEventLog(string.Format(StringDecoder.Decode("ᓤᒙᓦᓤᒚᓦ"), ex4.Message, text));
+            SAEventLogger.WriteErrorToEventLog(string.Format(StringDecoder.Decode("ᓤᒙᓦᓤᒚᓦ"), ex.Message, accessDeniedHint));
          }
          if (this.m_WcfServerType == eSALLicSvrWcfType.BOTH)
          {
-            if (ex2 != null && ex != null)
+            if (wcfException != null && legacyException != null)
             {
-               throw ex2;
+               throw wcfException;
             }
-            if (ex != null)
+            if (legacyException != null)
             {
-               Console.Error.WriteLine(StringDecoder.Decode("ᒲᓐᓗᓘᓛᓎᓍᒉᓎᓡᓌᓎᓙᓝᓒᓘᓗᒉᓜᓝᓊᓛᓝᓒᓗᓐᒉᓕᓎᓐᓊᓌᓢᒉᓜᓎᓛᓟᓒᓌᓎᒣᒉ") + ex.Message);
+               Console.Error.WriteLine(StringDecoder.Decode("ᒲᓐᓗᓘᓛᓎᓍᒉᓎᓡᓌᓎᓙᓝᓒᓘᓗᒉᓜᓝᓊᓛᓝᓒᓗᓐᒉᓕᓎᓐᓊᓌᓢᒉᓜᓎᓛᓟᓒᓌᓎᒣᒉ") + legacyException.Message);
             }
          }
          else if (this.m_WcfServerType == eSALLicSvrWcfType.WCFONLY)
          {
-            if (ex2 != null)
+            if (wcfException != null)
             {
-               throw ex2;
+               throw wcfException;
             }
          }
-         else if (this.m_WcfServerType == eSALLicSvrWcfType.LEGACYONLY && ex != null)
+         else if (this.m_WcfServerType == eSALLicSvrWcfType.LEGACYONLY && legacyException != null)
          {
-            throw ex;
+            throw legacyException;
          }
       }
 

@@ -10,8 +10,8 @@ namespace Galtarix.SAL.Server
 
       public int MaxSessionsNonEnterprise = 2;
 
-      public int WcfServerPort = 3581;
+      public int WcfServerPort = SALicSvr.WCF_DEFAULT_PORT;
 
-      public int LegacyServerPort = 2424;
+      public int LegacyServerPort = SALicSvr.DEFAULT_PORT;
    }
 }

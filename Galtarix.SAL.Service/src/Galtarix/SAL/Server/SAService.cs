@@ -80,16 +80,16 @@ namespace Galtarix.SAL.Server
                                 options.WcfServerType = eSALLicSvrWcfType.WITHHTTPS;
                                 // The HTTPS default is 3582, and a stored 0 also falls back to
                                 // 3582, so HTTPS always has a port.
-                                options.WcfServerPort = (int)key.GetValue(StringDecoder.Decode("ᓀᓌᓏᒼᓎᓛᓟᓎᓛᒹᓘᓛᓝ"), 3582);
-                                if (options.WcfServerPort == 0) options.WcfServerPort = 3582;
+                                options.WcfServerPort = (int)key.GetValue(StringDecoder.Decode("ᓀᓌᓏᒼᓎᓛᓟᓎᓛᒹᓘᓛᓝ"), SALicSvr.WCF_HTTPS_DEFAULT_PORT);
+                                if (options.WcfServerPort == 0) options.WcfServerPort = SALicSvr.WCF_HTTPS_DEFAULT_PORT;
                             }
                             else
                             {
-                                options.WcfServerPort = (int)key.GetValue(StringDecoder.Decode("ᓀᓌᓏᒼᓎᓛᓟᓎᓛᒹᓘᓛᓝ"), 3581);
+                                options.WcfServerPort = (int)key.GetValue(StringDecoder.Decode("ᓀᓌᓏᒼᓎᓛᓟᓎᓛᒹᓘᓛᓝ"), SALicSvr.WCF_DEFAULT_PORT);
                                 // A zero WCF port selects LEGACY. A zero legacy port then sets
                                 // WITHHTTPS instead. Both ports zero is rejected below.
                                 if (options.WcfServerPort == 0) options.WcfServerType = eSALLicSvrWcfType.LEGACY;
-                                options.LegacyServerPort = (int)key.GetValue(StringDecoder.Decode("ᒵᓎᓐᓊᓌᓢᒼᓎᓛᓟᓎᓛᒹᓘᓛᓝ"), 2424);
+                                options.LegacyServerPort = (int)key.GetValue(StringDecoder.Decode("ᒵᓎᓐᓊᓌᓢᒼᓎᓛᓟᓎᓛᒹᓘᓛᓝ"), SALicSvr.DEFAULT_PORT);
                                 if (options.LegacyServerPort == 0) options.WcfServerType = eSALLicSvrWcfType.WITHHTTPS;
                                 if (options.LegacyServerPort == 0 && options.WcfServerPort == 0)
                                 {
