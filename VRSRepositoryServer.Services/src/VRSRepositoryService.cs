@@ -57,6 +57,8 @@ namespace VRSRepositoryServer.Services
 
         private string PasswordFile { get { return Path.Combine(RepositoryDirectory, c_PasswordFile); } }
 
+        private string ServiceLogFile { get { return Path.Combine(RepositoryDirectory, c_ServiceLog); } }
+
         private string ProfilesFolder { get { return Path.Combine(RepositoryDirectory, c_Profiles); } }
 
         public string RepositoryDirectory { get; set; }
@@ -78,7 +80,7 @@ namespace VRSRepositoryServer.Services
             if (virtualPath.LastIndexOf(".") < 0 && getFileInfo.Profile) virtualPath += c_ProfileExt;
             string filepath = Path.Combine(Profile, virtualPath);
 
-            if (!IsInsideFolder(filepath, ProfilesFolder) || IsInsideFolder(filepath, PasswordFile) || IsInsideFolder(filepath, Path.Combine(RepositoryDirectory, c_ServiceLog)))
+            if (!IsInsideFolder(filepath, ProfilesFolder) || IsInsideFolder(filepath, PasswordFile) || IsInsideFolder(filepath, ServiceLogFile))
             {
                 Log($"GetFile rejected path {filepath} outside the repository.");
                 return null;
@@ -366,7 +368,7 @@ namespace VRSRepositoryServer.Services
             {
                 if (!string.IsNullOrEmpty(msg))
                 {
-                    string filepath = Path.Combine(RepositoryDirectory, c_ServiceLog);
+                    string filepath = ServiceLogFile;
                     lock (_lockerLog)
                     {
                         using (StreamWriter sw = File.Exists(filepath) ? File.AppendText(filepath) : File.CreateText(filepath))
