@@ -1,8 +1,8 @@
 // Work-around for a defect of Mono's ODBC provider (not part of the product): Mono's System.Data lacks the
 // embedded metadata description that OdbcConnection.GetSchema reads, so every GetSchema call throws
 // ArgumentNullException (xmlStream). Apply() patches the provider's metadata factory with Harmony to read this
-// description instead: the collections DataSourceInformation, Tables, Views and Columns, which the provider
-// fills from the driver (SQLGetInfo, SQLTables, SQLColumns). It does nothing where the provider has its own.
+// description instead: the collections DataSourceInformation, DataTypes, Tables, Views and Columns, which the
+// provider fills from the driver (SQLGetInfo, SQLGetTypeInfo, SQLTables, SQLColumns). It does nothing where the provider has its own.
 using System;
 using System.Data;
 using System.Data.Common;
@@ -60,6 +60,7 @@ namespace MonoFixes
             oCollections.Rows.Add(DbMetaDataCollectionNames.MetaDataCollections, 0, 0, "DataTable", DbMetaDataCollectionNames.MetaDataCollections);
             oCollections.Rows.Add(DbMetaDataCollectionNames.DataSourceInformation, 0, 0, "PrepareCollection", "");
             oCollections.Rows.Add(DbMetaDataCollectionNames.Restrictions, 0, 0, "DataTable", DbMetaDataCollectionNames.Restrictions);
+            oCollections.Rows.Add(DbMetaDataCollectionNames.DataTypes, 0, 0, "PrepareCollection", "");
             oCollections.Rows.Add("Tables", 3, 3, "PrepareCollection", "");
             oCollections.Rows.Add("Views", 3, 3, "PrepareCollection", "");
             oCollections.Rows.Add("Columns", 4, 4, "PrepareCollection", "");
@@ -76,6 +77,25 @@ namespace MonoFixes
                 oRestrictions.Rows.Add(strCollection, "Table", "TABLE_NAME", 3);
             }
             oRestrictions.Rows.Add("Columns", "Column", "COLUMN_NAME", 4);
+
+            // No rows: the provider adds one for each type that the driver lists.
+            DataTable oTypes = oSet.Tables.Add(DbMetaDataCollectionNames.DataTypes);
+            foreach (string strColumn in new[] { DbMetaDataColumnNames.TypeName, DbMetaDataColumnNames.CreateParameters, DbMetaDataColumnNames.DataType,
+                DbMetaDataColumnNames.LiteralPrefix, DbMetaDataColumnNames.LiteralSuffix })
+            {
+                oTypes.Columns.Add(strColumn);
+            }
+            foreach (string strColumn in new[] { DbMetaDataColumnNames.IsAutoIncrementable, DbMetaDataColumnNames.IsCaseSensitive, DbMetaDataColumnNames.IsFixedLength,
+                DbMetaDataColumnNames.IsFixedPrecisionScale, DbMetaDataColumnNames.IsLong, DbMetaDataColumnNames.IsNullable, DbMetaDataColumnNames.IsSearchable,
+                DbMetaDataColumnNames.IsSearchableWithLike, DbMetaDataColumnNames.IsUnsigned })
+            {
+                oTypes.Columns.Add(strColumn, typeof(bool));
+            }
+            oTypes.Columns.Add(DbMetaDataColumnNames.ProviderDbType, typeof(int));
+            oTypes.Columns.Add(DbMetaDataColumnNames.ColumnSize, typeof(long));
+            oTypes.Columns.Add(DbMetaDataColumnNames.MaximumScale, typeof(short));
+            oTypes.Columns.Add(DbMetaDataColumnNames.MinimumScale, typeof(short));
+            oTypes.Columns.Add("SQLType", typeof(short));
 
             // One row, which the provider fills from the driver.
             DataTable oInformation = oSet.Tables.Add(DbMetaDataCollectionNames.DataSourceInformation);
