@@ -56,10 +56,10 @@ Friend Class DbValConnection
     Implements IDbValConnection
 
     ''' <summary>
-    ''' Shared, so AppendAliases opens its ADODB connection with the string built by the most
-    ''' recently constructed instance.
+    ''' Per instance, so AppendAliases opens its ADODB connection with the string built by this
+    ''' instance's constructor.
     ''' </summary>
-    Private Shared csm_strConnectionString As String
+    Private csm_strConnectionString As String
     Private dbConnection As Common.DbConnection
     Private config As DbValConnectionConfig
     Private m_bEnableRetrictions As Boolean = False              ' Indicates if Restrictions are enabled (Used by Schema only)
@@ -618,6 +618,7 @@ Friend Class DbValConnection
             ' Columns are rebuilt from scratch. Empty names and repeated names are skipped,
             ' and the first occurrence is kept.
             oTable.Columns.Clear()
+            Dim dtTypes As System.Data.DataTable = dbConnection.GetSchema("DataTypes")
 
             Using tbl As System.Data.DataTable = dbConnection.GetSchema("COLUMNS", criteria)
                 For Each row As System.Data.DataRow In tbl.Rows
@@ -627,8 +628,9 @@ Friend Class DbValConnection
                         If Not oTable.Columns.ContainsKey(strColumName) Then
                             Dim dbvColumn As New DbValColumn()
                             dbvColumn.Name = strColumName
-                            dbvColumn.IsNumeric = IsNumeric(row("DATA_TYPE"))
-                            dbvColumn.IsDate = IsDate(row("DATA_TYPE"))
+                            Dim oTypeName As Object = GetDataTypeName(dtTypes, row("DATA_TYPE"))
+                            dbvColumn.IsNumeric = IsNumeric(oTypeName)
+                            dbvColumn.IsDate = IsDate(oTypeName)
                             oTable.Columns.Add(dbvColumn.Name, dbvColumn)
                         End If
                     End If
@@ -642,7 +644,7 @@ Friend Class DbValConnection
 
     ''' <summary>
     ''' Inside this class, this public member hides the Visual Basic IsNumeric. It compares the
-    ''' text of the DATA_TYPE value against the listed type names; any other text gives False.
+    ''' text of the given type value against the listed type names; any other text gives False.
     ''' </summary>
     Public Function IsNumeric(ByVal dataType As Object) As Boolean
         Select Case dataType.ToString()
@@ -656,11 +658,22 @@ Friend Class DbValConnection
     End Function
 
     ''' <summary>
-    ''' Inside this class, this hides the Visual Basic IsDate. It is True only when the value
-    ''' itself is a DateTime.
+    ''' Inside this class, this hides the Visual Basic IsDate. It is True when the value
+    ''' itself is a DateTime or names the DateTime type.
     ''' </summary>
     Public Function IsDate(ByVal dataType As Object) As Boolean
-        Return TypeOf dataType Is DateTime
+        Return TypeOf dataType Is DateTime OrElse dataType.ToString() = "System.DateTime"
+    End Function
+
+    ' Maps a provider type code to the .NET type name listed in the DataTypes collection.
+    Private Function GetDataTypeName(ByVal oTypes As System.Data.DataTable, ByVal dataType As Object) As Object
+        Dim strKey As String = If(oTypes.Columns.Contains("SQLType"), "SQLType", "ProviderDbType")
+        For Each typeRow As System.Data.DataRow In oTypes.Rows
+            If Not Convert.IsDBNull(typeRow(strKey)) AndAlso typeRow(strKey).ToString() = dataType.ToString() Then
+                Return typeRow("DataType")
+            End If
+        Next
+        Return dataType
     End Function
 
 End Class

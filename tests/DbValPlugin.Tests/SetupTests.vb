@@ -63,6 +63,7 @@ Public Class SetupTests
       Assert.Equal(41, oSetup.RuntimeEventsCaught)
       Assert.Equal(1, m_nApplied)
       Assert.DoesNotContain("dbval", oSetup.CustomStorageString)
+      Assert.Equal("1", XElement.Parse(oSetup.CustomStorageString).Descendants("Column").Single(Function(c) c.Attribute("Match") IsNot Nothing).Attribute("IsNumeric")?.Value)
       Dim oDocument As ValPluginRuntimeData = Nothing
       Assert.Equal(DorvolinValPluginRuntimeResult.DorvolinValPluginRuntimeResultNonCustom, RunDocument(oSetup.CustomStorageString, oDocument, "CustomerId=1003"))
       Assert.Equal({"Miller", "Munich", "87.25"}, {"Name", "City", "Balance"}.Select(Function(n) oDocument.IndexFields(n).Value))
