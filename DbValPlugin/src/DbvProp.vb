@@ -871,6 +871,7 @@ Friend Class DbvProp
             eSelectedDatabaseType = GetDatabaseType()
             m_oValidation.Config.DatabaseType = eSelectedDatabaseType
             OnUpdateDatabaseType(eSelectedDatabaseType)
+            SetKCNServerControlEnabledStates()
             cmdApply.Enabled = True
 
         Else

@@ -177,13 +177,16 @@ Public Class SetupTests
       Directory.CreateDirectory(strSite)
       File.WriteAllText(Path.Combine(strSite, "customers.xml"), "<List Id=""customers"" Title=""Customers""><Field Name=""Title"" Title=""Customer Id""/><Field Name=""Town"" Title=""City""/>" &
                         "<Item Title=""1001"" Town=""Berlin""/><Item Title=""1003"" Town=""Munich""/></List>")
+      Dim bRemoteEnabled As Boolean = True
       Dim oSetup As ValPluginSetupData = ShowProperties(New Answerer().On(AddressOf IsProperties,
          Sub(f)
             Connect(f, 2, New Uri(strSite).AbsoluteUri)
+            bRemoteEnabled = Find(Of GroupBox)(f, "fraACIServer").Enabled
             ChooseTable(f, "CustomerId", "Customers", "Customer Id", "City=City")
             Click(f, "cmdOK")
          End Sub))
 
+      Assert.False(bRemoteEnabled)
       Dim oDocument As ValPluginRuntimeData = Nothing
       RunDocument(oSetup.CustomStorageString, oDocument, "CustomerId=1003")
       Assert.Equal("Munich", oDocument.IndexFields("City").Value)
