@@ -59,7 +59,7 @@ Friend Class DbValConnection
     ''' Per instance, so AppendAliases opens its ADODB connection with the string built by this
     ''' instance's constructor.
     ''' </summary>
-    Private csm_strConnectionString As String
+    Private m_strConnectionString As String
     Private dbConnection As Common.DbConnection
     Private config As DbValConnectionConfig
     Private m_bEnableRetrictions As Boolean = False              ' Indicates if Restrictions are enabled (Used by Schema only)
@@ -85,43 +85,43 @@ Friend Class DbValConnection
                 ' provider; .mdb and anything else get the older one.
                 If config.Name.ToLower.EndsWith(".accdb") Then
                     bIsAccDB = True
-                    csm_strConnectionString = String.Format("Provider=Microsoft.ACE.OLEDB.12.0;Data Source={0};Mode=Read;User ID={1}", config.Name, config.UserName)
+                    m_strConnectionString = String.Format("Provider=Microsoft.ACE.OLEDB.12.0;Data Source={0};Mode=Read;User ID={1}", config.Name, config.UserName)
                 Else
-                    csm_strConnectionString = String.Format("Provider=Microsoft.Jet.OLEDB.4.0;Data Source={0};Mode=Read;User ID={1}", config.Name, config.UserName)
+                    m_strConnectionString = String.Format("Provider=Microsoft.Jet.OLEDB.4.0;Data Source={0};Mode=Read;User ID={1}", config.Name, config.UserName)
                 End If
 
                 If Not String.IsNullOrEmpty(config.WorkgroupFilename) Then
-                    csm_strConnectionString = csm_strConnectionString + ";Jet OLEDB:System Database=" + config.WorkgroupFilename
+                    m_strConnectionString = m_strConnectionString + ";Jet OLEDB:System Database=" + config.WorkgroupFilename
                 End If
 
                 If Not String.IsNullOrEmpty(config.Password) Then
                     ' For .accdb files the password is the database password. Other files pass
                     ' it as the plain Password key.
                     If bIsAccDB Then
-                        csm_strConnectionString = csm_strConnectionString + ";Jet OLEDB:Database Password=" + config.Password
+                        m_strConnectionString = m_strConnectionString + ";Jet OLEDB:Database Password=" + config.Password
                     Else
-                        csm_strConnectionString = csm_strConnectionString + ";Password=" + config.Password
+                        m_strConnectionString = m_strConnectionString + ";Password=" + config.Password
                     End If
                 End If
 
 
             Case Else
                 dbFactory = System.Data.Odbc.OdbcFactory.Instance
-                csm_strConnectionString = "DSN=" & config.Name
+                m_strConnectionString = "DSN=" & config.Name
 
                 ' uid and pwd are added only when non-empty. When they are absent, the DSN
                 ' alone decides the login.
                 If Not String.IsNullOrEmpty(config.UserName) Then
-                    csm_strConnectionString = csm_strConnectionString + ";uid=" + config.UserName
+                    m_strConnectionString = m_strConnectionString + ";uid=" + config.UserName
                 End If
 
                 If Not String.IsNullOrEmpty(config.Password) Then
-                    csm_strConnectionString = csm_strConnectionString + ";pwd=" + config.Password
+                    m_strConnectionString = m_strConnectionString + ";pwd=" + config.Password
                 End If
 
         End Select
         dbConnection = dbFactory.CreateConnection
-        dbConnection.ConnectionString = csm_strConnectionString
+        dbConnection.ConnectionString = m_strConnectionString
     End Sub
 
     ''' <summary>
@@ -524,7 +524,7 @@ Friend Class DbValConnection
         Dim views As ADODB.Recordset = Nothing
         Dim bOpened As Boolean = False
         Try
-            cnn.ConnectionString = csm_strConnectionString
+            cnn.ConnectionString = m_strConnectionString
             cnn.Open()
             bOpened = True
             If IsEnableRestriction() Then
