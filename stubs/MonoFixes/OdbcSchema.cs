@@ -2,7 +2,8 @@
 // embedded metadata description that OdbcConnection.GetSchema reads, so every GetSchema call throws
 // ArgumentNullException (xmlStream). Apply() patches the provider's metadata factory with Harmony to read this
 // description instead: the collections DataSourceInformation, DataTypes, Tables, Views and Columns, which the
-// provider fills from the driver (SQLGetInfo, SQLGetTypeInfo, SQLTables, SQLColumns). It does nothing where the provider has its own.
+// provider fills from the driver (SQLGetInfo, SQLGetTypeInfo, SQLTables, SQLColumns). It does nothing where the
+// provider has its own.
 using System;
 using System.Data;
 using System.Data.Common;
