@@ -418,7 +418,7 @@ namespace VRSRepositoryServer.Services
                 start = fullname.IndexOf(projectFolder) + projectFolder.Length + 1;
                 end = fullname.Length - start - c_DeletedProfileExt.Length;
             }
-            else if(requestedType == RequestedDataType.TrainData)
+            else if(requestedType == RequestedDataType.TrainData || requestedType == RequestedDataType.Unknown)
             {
                 string profilePath = projectFolder;
                 start = fullname.IndexOf(profilePath) + profilePath.Length + 1;

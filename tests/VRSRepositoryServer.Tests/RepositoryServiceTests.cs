@@ -90,6 +90,8 @@ namespace VRSRepositoryServer.Tests
             Assert.Equal(4, profiles.Single(p => p.VirtualPath == "Front").Size);
             Assert.Equal("t1.dat", training.Single().VirtualPath);
             Assert.False(training.Single().Profile);
+            // The repository root lists every file under its path in the repository.
+            Assert.Contains(VPath("Top", "Scan1", "APC", "t1.dat"), m_client.List("").Select(p => p.VirtualPath));
         }
 
         [Fact]
