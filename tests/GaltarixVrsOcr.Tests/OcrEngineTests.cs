@@ -148,6 +148,20 @@ namespace GaltarixVrsOcr.Tests
         }
 
         [Fact]
+        public void OutputThatCannotBeWrittenFailsTheRun()
+        {
+            int nResult;
+            List<OcrEventArgs> events = Execute(Output(Path.Combine("missing", "out.docx")), OcrType.DOCX, out nResult, m_fixture.Png);
+            Assert.Equal(0, nResult);
+            Assert.DoesNotContain(events, e => e.Completed);
+
+            Execute(Output(Path.Combine("missing", "images.pdf")), (OcrType)(-1), out nResult, m_fixture.Png);
+            m_fixture.Factory.UnInitializeEngine();
+            m_fixture.Factory.InitializeEngine();
+            Assert.Equal(0, nResult);
+        }
+
+        [Fact]
         public void ProgressCountsPagesWithFormattedStatusTexts()
         {
             int nResult;

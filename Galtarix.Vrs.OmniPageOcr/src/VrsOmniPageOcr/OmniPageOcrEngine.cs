@@ -349,7 +349,7 @@ namespace Galtarix.VrsOmniPageOcr
             }
 
             //Sections 
-            err = CSDK.CAPI.RecAPI.kRecSetIntSetting(m_nSid, "Converters.Text.DOCX.RetainLineNumberingZones", ((m_DocxSettings.LineNumberingZones) ? 0 : 1));
+            err = CSDK.CAPI.RecAPI.kRecSetIntSetting(m_nSid, "Converters.Text.DOCX.RetainLineNumberingZones", ((m_DocxSettings.LineNumberingZones) ? 1 : 0));
             AppendToLogFile(string.Format("kRecSetIntSetting(Converters.Text.DOCX.RetainLineNumberingZones, {0}) returns RecApi Error Code: {1}.", m_DocxSettings.LineNumberingZones, err));
             err = CSDK.CAPI.RecAPI.kRecSetIntSetting(m_nSid, "Converters.Text.DOCX.RuleLines", (m_DocxSettings.RuleLines ? 1 : 0));
             AppendToLogFile(string.Format("kRecSetIntSetting(Converters.Text.DOCX.RuleLines, {0}) returns RecApi Error Code: {1}.", m_DocxSettings.RuleLines, err));
@@ -1290,8 +1290,8 @@ namespace Galtarix.VrsOmniPageOcr
             if (!m_bInitialized)
             {
                 AppendToLogFile("Engine has not initialized.");
-                // A 0 return means the engine was not initialized. A successful run returns 1 from
-                // the end of the method.
+                // A 0 return means the engine was not initialized, or that the run was cancelled
+                // or failed. A successful run returns 1 from the end of the method.
                 return 0;
             }
             try
@@ -1437,12 +1437,20 @@ namespace Galtarix.VrsOmniPageOcr
 
                         // The document is converted and written to strOutputFilePath only if no
                         // cancel was seen and no file failed. Otherwise it is closed without
-                        // writing, and cancellation is reported.
+                        // writing, cancellation is reported and the run returns 0.
                         if (cancelPending == false && failedFiles.Count == 0)
                         {
                             ReportProgressChanged(worker, currentPage, totalPage, Resources.ZPREPROCESS_EXPORT);
                             err = CSDK.CAPI.RecAPIPlus.RecConvert2Doc(m_nSid, hDocument, strOutputFilePath);
+                            bool bConverted = (err == RECERR.REC_OK);
                             err = CSDK.CAPI.RecAPIPlus.RecCloseDoc(m_nSid, hDocument);
+                            // A failed conversion or write is reported as the failed pages are,
+                            // and the run returns 0.
+                            if (!bConverted)
+                            {
+                                ReportProgressChanged(worker, currentPage, totalPage, "An error has occurred.", true);
+                                return 0;
+                            }
                             // bFireCompletedEvent only sets the completed flag on the final
                             // report. The output file is written either way.
                             if (bFireCompletedEvent)
@@ -1458,17 +1466,19 @@ namespace Galtarix.VrsOmniPageOcr
                         {
                             err = CSDK.CAPI.RecAPIPlus.RecCloseDoc(m_nSid, hDocument);
                             ReportProgressChanged(worker, currentPage, totalPage, "", true);
+                            return 0;
                         }
                     }
                 }
-                else
+                else if (GeneratesPdfImageOnly(worker, strOutputFilePath) != 0)
                 {
-                    GeneratesPdfImageOnly(worker, strOutputFilePath);
+                    return 0;
                 }
             }
-            catch (Exception)
+            catch (Exception ex)
             {
-
+                AppendToLogFile(string.Format("Ocr_Execute->Exception: {0}", ex.Message));
+                return 0;
             }
             finally
             {
@@ -2243,16 +2253,16 @@ namespace Galtarix.VrsOmniPageOcr
                 }
 
                 // Completion is reported even after a cancel or a failed save, and the method
-                // returns 0 in those cases too. Only a failed open of the output file returns the
-                // nonzero error code.
+                // returns 0 in those cases too. Only a failed open or close of the output file
+                // returns the nonzero error code.
                 ReportProgressChanged(worker, currentPage, totalPage, "", false, true);
                 releaseErr = CSDK.CAPI.RecAPI.kRecCloseImgFile(hOutputImageFile);
                 AppendToLogFile(string.Format("kRecCloseImgFile.2: File {0} => {1}", strOutputFilePath, releaseErr.ToString()));
                 hOutputImageFile = new IntPtr(0);
-                return 0;
+                return (int)releaseErr;
             }
-            // The RECERR of the failed output open is returned as an int. Ocr_Execute does not use
-            // this return value.
+            // The RECERR of the failed output open is returned as an int. Ocr_Execute returns 0
+            // for any nonzero value.
             return (int)err;
         }
 
