@@ -514,6 +514,8 @@ SELECT DISTINCT FieldDefID FROM IndexField WHERE FieldDefID IN (Select FieldDefI
             }
             catch (Exception)
             {
+                // A failed batch class has been rolled back; the caller is told.
+                throw;
             }
         }
 

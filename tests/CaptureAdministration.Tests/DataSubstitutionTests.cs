@@ -1,5 +1,9 @@
 using System.Collections.Generic;
+using System.IO;
+using Galtarix.ASBU.Configuration;
+using Galtarix.ASBU.Error;
 using Galtarix.AscentCapture.AdminDataSubstitution;
+using Galtarix.IKdoLib;
 using Xunit;
 
 namespace CaptureAdministration.Tests
@@ -43,6 +47,23 @@ namespace CaptureAdministration.Tests
                 Assert.Contains(@"Connection=""D:\New""", strXml);
                 Assert.Contains(@"Workgroup=""D:\New""", strXml);
                 Assert.Contains(@"Table=""C:\OLD""", strXml);
+            }
+        }
+
+        [Fact]
+        public void AFailedSubstitutionIsRolledBackAndPassedOn()
+        {
+            using (Site oSite = new Site())
+            {
+                AdminHost.Program.OpenSession(true);
+                oSite.WriteConfig(@"<ACConfig><AdminDataSubstitution><Replace Old='C:\Capture\Images\Invoices' New='E:\Images\Invoices'/>
+                    <Replace Old='C:\Capture\Backup' New='" + oSite.File("Missing") + "'/></AdminDataSubstitution></ACConfig>");
+                KdoDatabase oDatabase = new KdoDatabase();
+                oDatabase.Open(Path.Combine(AscentInfo.ServerPath, "AdminDB.sqlite"));
+
+                // The backup folder, a path property, names a folder that does not exist.
+                Assert.Throws<DorvolinException>(() => new PathSubstitutions { ValidatePath = true }.DoSubstitutionsEx(oDatabase, new[] { 1 }, 1, false));
+                Assert.Equal(new[] { @"C:\Capture\Images\Invoices" }, oSite.Values("SELECT ImageDir AS V FROM BatchDef WHERE Name = @p0", "Invoices"));
             }
         }
 
