@@ -364,9 +364,10 @@ Public Class DbValPluginRuntime
                ElseIf (strDataType = "System.Double") Or (strDataType = "System.Single") Or (strDataType = "System.Decimal") Then
                   Dim dblValue As Double = 0.0
                   ' The invariant parse comes first, so a dot decimal is read correctly. For
-                  ' example, 1234.5 renders as 1234,5 under a comma-decimal culture. Unparseable
-                  ' text is kept as is.
-                  If Double.TryParse(element.ElementText, Globalization.NumberStyles.Number, Globalization.CultureInfo.InvariantCulture.NumberFormat, dblValue) Then
+                  ' example, 1234.5 renders as 1234,5 under a comma-decimal culture. It takes no
+                  ' thousands separators, so a comma decimal goes to the current culture's parse.
+                  ' Unparseable text is kept as is.
+                  If Double.TryParse(element.ElementText, Globalization.NumberStyles.Number And Not Globalization.NumberStyles.AllowThousands, Globalization.CultureInfo.InvariantCulture.NumberFormat, dblValue) Then
                      dRow(strColumnName) = dblValue.ToString(Globalization.CultureInfo.CurrentUICulture.NumberFormat)
                      element.ElementText = dblValue.ToString(Globalization.CultureInfo.CurrentUICulture.NumberFormat)
                   ElseIf Double.TryParse(element.ElementText, dblValue) Then
